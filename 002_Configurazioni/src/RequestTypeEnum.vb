@@ -1,0 +1,8 @@
+''' <summary>
+''' Members are numbered 0 to 2 in order; inserting one shifts later values.
+''' </summary>
+Public Enum RequestTypeEnum
+    VerificaAssistenza
+    AcquistoLicenza
+    RinnovoAssistenza
+End Enum
