@@ -1,0 +1,23 @@
+Imports System.Net
+
+Public Class GestioneWeb
+
+    ' Lo stesso sito di Configurazioni.SiteClass.WebUrl (005 non può riferire 002).
+    Private Const WebUrl As String = "www.vendor.example"
+
+    Public Function WebSiteIsAvailable() As Boolean
+        Try
+            Dim Richiesta As HttpWebRequest = CType(WebRequest.Create("http://" & WebUrl), HttpWebRequest)
+            Richiesta.Method = "HEAD"
+            Richiesta.Timeout = 5000
+            Using Risposta As WebResponse = Richiesta.GetResponse()
+                Return True
+            End Using
+        Catch ex As WebException When ex.Response IsNot Nothing
+            Return True
+        Catch
+            Return False
+        End Try
+    End Function
+
+End Class
