@@ -127,6 +127,8 @@ Public Class Gestione
             .Top = -1000
             .Left = -1000
             .Visible = False
+            ' a list-only combo keeps Text in step with SelectedIndex (the moves test Text)
+            .DropDownStyle = ComboBoxStyle.DropDownList
         End With
         Controls.Add(cmbArchiviMuovi)
 
@@ -340,8 +342,15 @@ Public Class Gestione
                             cmbArchiviMuovi.DataSource = dvArchiviMuovi
                         End If
 
-                        ' Selects the new record in the navigation list by its displayed ID.
-                        cmbArchiviMuovi.Text = txtID.Text
+                        ' Selects the new record in the navigation list by its ID (the combo's own
+                        ' item texts may lag behind the re-sorted view).
+                        cmbArchiviMuovi.SelectedIndex = dvArchiviMuovi.Find(CInt(txtID.Text))
+                    Else
+                        ' salvataggio rifiutato: tolgo la riga aggiunta, il record resta nuovo
+                        GestioneArchivi.dtArchivio.Rows.Remove(rwAppoggio)
+                        txtID.Text = String.Empty
+                        Me.Cursor = Cursors.Default
+                        Exit Sub
                     End If
                 Else
                     If ConfigurazioniSoftware.SalvataggioDati(Me, RowArchivio) Then bModifica = False

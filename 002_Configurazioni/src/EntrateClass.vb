@@ -141,9 +141,9 @@ Public Class Entrate
                     Do Until DataDaEval > DataMassimaValida 'Fine visualizzazione
                         If DataDaEval >= DataMinimaValida Then 'Visualizza solo se è >= della prima data del mese
                             Dim GiornoVisualizzato As Integer = DataDaEval.Day
-                            If DataDaEval.Month = DataMinimaValida.Month AndAlso DataDaEval.Day > DateTime.DaysInMonth(DataMinimaValida.Year, DataMinimaValida.Month) Then
+                            If DataDaEval.Year = DataMinimaValida.Year AndAlso DataDaEval.Month = DataMinimaValida.Month AndAlso DataDaEval.Day > DateTime.DaysInMonth(DataMinimaValida.Year, DataMinimaValida.Month) Then
                                 GiornoVisualizzato = DateTime.DaysInMonth(DataMinimaValida.Year, DataMinimaValida.Month)
-                            ElseIf DataDaEval.Month = DataMassimaValida.Month AndAlso DataDaEval.Day > DateTime.DaysInMonth(DataMassimaValida.Year, DataMassimaValida.Month) Then
+                            ElseIf DataDaEval.Year = DataMassimaValida.Year AndAlso DataDaEval.Month = DataMassimaValida.Month AndAlso DataDaEval.Day > DateTime.DaysInMonth(DataMassimaValida.Year, DataMassimaValida.Month) Then
                                 GiornoVisualizzato = DateTime.DaysInMonth(DataMassimaValida.Year, DataMassimaValida.Month)
                             End If
 

@@ -52,12 +52,12 @@ Public Class Licenza
         End If
 
         If FunzioniFiles.File.TestaEsistenza(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\bpwqafegrm.dll") Then
-            System.IO.File.Copy(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\bpwqafegrm.dll", ConfigurazioniSoftware.FileTrial)
+            System.IO.File.Copy(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\bpwqafegrm.dll", ConfigurazioniSoftware.FileTrial, True)
             FunzioniFiles.File.Delete(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\bpwqafegrm.dll")
         End If
 
         If FunzioniFiles.File.TestaEsistenza(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\tfpewtrw.dll") Then
-            System.IO.File.Copy(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\tfpewtrw.dll", ConfigurazioniSoftware.FileLicenza)
+            System.IO.File.Copy(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\tfpewtrw.dll", ConfigurazioniSoftware.FileLicenza, True)
             FunzioniFiles.File.Delete(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\tfpewtrw.dll")
         End If
         With ConfigurazioniSoftware.CurrentUser

@@ -5,4 +5,5 @@ Public Enum RequestTypeEnum
     VerificaAssistenza
     AcquistoLicenza
     RinnovoAssistenza
+    Software
 End Enum

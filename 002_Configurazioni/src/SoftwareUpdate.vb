@@ -116,7 +116,7 @@ Public Class SoftwareUpdate
                 ' Italian users get a localized page opened in addition to the update page
                 ' below.
                 If .CurrentOptions.LinguaUtente = "ITALIANO" Then
-                    Process.Start("http://" & .Constants.Site.WebUrl & "/it/" & .Constants.Application.NomeSoftware & "-aggiornamenti.htm" & "?&Email=" & .CurrentUser.Mail & "&Rel=" & .Constants.Application.Release & "to" & html)
+                    FunzioniWeb.ApriIndirizzo("http://" & .Constants.Site.WebUrl & "/it/" & .Constants.Application.NomeSoftware & "-aggiornamenti.htm" & "?&Email=" & .CurrentUser.Mail & "&Rel=" & .Constants.Application.Release & "to" & html)
                 End If
 
                 Dim myHostUrl As New System.Text.StringBuilder
@@ -125,7 +125,7 @@ Public Class SoftwareUpdate
                 myHostUrl.Append("&Email=" & .CurrentUser.Mail)
                 myHostUrl.Append("&Rel=" & .Constants.Application.Release & "to" & html)
 
-                Process.Start(myHostUrl.ToString)
+                FunzioniWeb.ApriIndirizzo(myHostUrl.ToString)
                 ' This is set only after the user accepted the update.
                 Me._HasUpdates = True
             End If

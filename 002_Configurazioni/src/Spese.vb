@@ -154,9 +154,9 @@ Public Class Spese
                         If tmpData >= dataDa Then
                             tmpGiorno = tmpData.Day
 
-                            If tmpData.Month = dataDa.Month AndAlso tmpData.Day > Date.DaysInMonth(dataDa.Year, dataDa.Month) Then
+                            If tmpData.Year = dataDa.Year AndAlso tmpData.Month = dataDa.Month AndAlso tmpData.Day > Date.DaysInMonth(dataDa.Year, dataDa.Month) Then
                                 tmpGiorno = Date.DaysInMonth(dataDa.Year, dataDa.Month)
-                            ElseIf tmpData.Month = dataA.Month AndAlso tmpData.Day > Date.DaysInMonth(dataA.Year, dataA.Month) Then
+                            ElseIf tmpData.Year = dataA.Year AndAlso tmpData.Month = dataA.Month AndAlso tmpData.Day > Date.DaysInMonth(dataA.Year, dataA.Month) Then
                                 tmpGiorno = Date.DaysInMonth(dataA.Year, dataA.Month)
                             End If
                             Dim trovato As Boolean = False

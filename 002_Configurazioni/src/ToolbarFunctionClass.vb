@@ -17,4 +17,26 @@ Public Enum ToolbarFunctionClass
     Preview
     Pdf
     [Excel]
+    ' Italian and older names used by the forms, as aliases so that no value shifts.
+    Nuovo = [New]
+    ItemNew = [New]
+    Salva = Save
+    ItemSave = Save
+    Abbandona = Cancel
+    ItemAbord = Cancel
+    Elimina = Delete
+    ItemDelete = Delete
+    Primo = First
+    Move_First = First
+    Precedente = Previous
+    Move_Previous = Previous
+    Successivo = [Next]
+    Move_Next = [Next]
+    Ultimo = Last
+    Move_Last = Last
+    Trova = Find
+    Search = Find
+    Stampa = Print
+    Video = Preview
+    PrintPreview = Preview
 End Enum

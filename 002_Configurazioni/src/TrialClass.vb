@@ -224,7 +224,7 @@ End Class
 ''' </summary>
 Public Enum ControlloTrialResult
     ''' <summary>
-    ''' ControlloTrialResult = Disabled: Applicazione Attiva
+    ''' ControlloTrialResult = Disabled: periodo di prova scaduto o bloccato, applicazione in sola lettura
     ''' </summary>        
     Disabled
     ''' <summary>
@@ -232,8 +232,9 @@ Public Enum ControlloTrialResult
     ''' </summary>        
     TrialMode
     ''' <summary>
-    ''' ControlloTrialResult = Licensed: Licenza scaduta, applicazione Bloccata
+    ''' ControlloTrialResult = Licensed (alias OK): licenza valida, applicazione attiva
     ''' </summary>        
     Licensed
+    OK = Licensed
 
 End Enum

@@ -125,7 +125,7 @@ Public Class Waiting
             End If
 
             If LastExecutedProcess < ActiveOperation Then
-                If LastExecutionProgress.Contains(LastExecutedProcess) = False OrElse LastExecutionProgress.Item(LastExecutedProcess) = 0 Then
+                If LastExecutionProgress.Count <= LastExecutedProcess OrElse LastExecutionProgress.Item(LastExecutedProcess) = 0 Then
                     If LastExecutionProgress.Count > LastExecutedProcess Then
                         WaitingTimer.Interval = WaitingTimer.Interval * ProgressExport.Value / 10
                     End If

@@ -742,7 +742,11 @@ Public Class Registrazione
             End If
         End If
 
-        System.Text.RegularExpressions.Regex.IsMatch(Me.txtMail.Text.Trim, "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)$")
+        If Not System.Text.RegularExpressions.Regex.IsMatch(Me.txtMail.Text.Trim, "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)$") Then
+            MessageBox.Show(Me.ConfigurazioniSoftware.DescrizioniInLingua(Me.txtMail.IndiceMsg), Me.ConfigurazioniSoftware.DescrizioniInLingua(Me.ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Me.txtMail.Focus()
+            Exit Sub
+        End If
         ' The wait cursor is set only after the checks above. Every later early exit resets it to
         ' the default before showing its message.
         Me.Cursor = Cursors.WaitCursor
@@ -815,6 +819,8 @@ Public Class Registrazione
         ' The test key is generated before GetSoftwareRequestsPage receives GestioneLicenza, both
         ' for the browser and for the offline file.
         Me.GestioneLicenza.GeneraChiaveLicenzaTest()
+        ' The request date it sets is kept in the trial file.
+        Me.ConfigurazioniSoftware.CurrentUser.Trial.Write()
 
         Dim webConnection As New FunzioniComuni.GestioneWeb
 
@@ -824,7 +830,7 @@ Public Class Registrazione
             If Not webConnection.WebSiteIsAvailable() Then
                 GenerateFileRequest()
             Else
-                Process.Start(Me.ConfigurazioniSoftware.GetSoftwareRequestsPage(Me.GestioneLicenza, RequestTypeEnum.Software))
+                webConnection.ApriIndirizzo(Me.ConfigurazioniSoftware.GetSoftwareRequestsPage(Me.GestioneLicenza, RequestTypeEnum.Software))
             End If
         Catch ex As Exception
             GenerateFileRequest()
@@ -866,8 +872,10 @@ Public Class Registrazione
                 ' On success the key is saved and written, and frmAvvio is disposed. On failure
                 ' the key is cleared in memory only, without Write, and the box is emptied for a
                 ' new attempt.
+                ' The typed key is set first: when the online check passes, TestaLicenza replaces it
+                ' with the computed key, which is then kept.
+                .CurrentUser.License.RegistrationKey = Me.txtRegistrazione.Text
                 If Me.GestioneLicenza.TestaLicenza(Me.txtRegistrazione.Text) Then
-                    .CurrentUser.License.RegistrationKey = Me.txtRegistrazione.Text
                     .CurrentUser.License.Write()
                     MessageBox.Show(.DescrizioniInLingua(115) & Environment.NewLine & Environment.NewLine & .DescrizioniInLingua(116), .DescrizioniInLingua(.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Information)
                     .frmAvvio.Dispose()

@@ -395,6 +395,8 @@ Public Class Controlla
 		dtCol.Add("Consuntivo", GetType(Double))
 		dtCol.Add("Importo", GetType(Double))
 		dtCol.Add("Pagato", GetType(Boolean))
+		dtCol.Add("Categoria", GetType(String))
+		dtCol.Add("Allegati", GetType(Object))
 
 		'carica tutte le spese comprese nel periodo
 		Dim SpeseElenco As List(Of Configurazioni.SpesaClass) = (New Configurazioni.Spese With {.ConfigurazioniSoftware = ConfigurazioniSoftware}).Load(DataInizio.Month, DataInizio.Year, DataFine.Month, DataFine.Year, chkSpesePagate.Checked, True, True)
@@ -419,6 +421,8 @@ Public Class Controlla
 						.Item("Importo") = spesa.Preventivo
 					End If
 					.Item("Pagato") = spesa.Pagato
+					.Item("Categoria") = spesa.Categoria
+					.Item("Allegati") = spesa.Allegati
 
 				End With
 			End If

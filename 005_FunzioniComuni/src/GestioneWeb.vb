@@ -20,4 +20,14 @@ Public Class GestioneWeb
         End Try
     End Function
 
+    ' Apre un indirizzo (pagina o file) nel browser. Il Mono di Debian non passa Process.Start(indirizzo)
+    ' a xdg-open: qui lo si chiama per nome.
+    Public Sub ApriIndirizzo(Indirizzo As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & Indirizzo & """")
+        Else
+            Process.Start(Indirizzo)
+        End If
+    End Sub
+
 End Class

@@ -414,10 +414,6 @@ Public Class Parametri
 
         ConfigurazioniSoftware.ConfigurazioneStandardOggetti(Me, Nothing)
 
-        With tlbBtnHelp
-            .TooltipText &= " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
-        End With
-
         With panelGiorniGiallo
             .Left = lblLingua.Left
         End With

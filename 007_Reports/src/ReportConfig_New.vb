@@ -19,6 +19,8 @@ Public Class ReportConfig_New
         Video
         Stampante
         Pdf
+        AnteprimaDiStampa = Video
+        StampaDiretta = Stampante
     End Enum
 
     Private _ReportName As String
@@ -215,6 +217,8 @@ Public Class ReportConfig_New
                     rptViewer.Document = rpt.Document
                 End If
         End Select
+        ' Under Mono a form hidden in Load is never activated, so the other modes end the dialog here.
+        If TipoDiStampa <> valTipoDiStampa.Video Then Me.DialogResult = DialogResult.Cancel
         If TipoDiStampa = valTipoDiStampa.Video Then
             ' The form wraps the viewer with equal margins plus a scaled border allowance. With
             ' Left 0, a viewer width of 1344 and a factor of 1, the width is 1359.

@@ -382,17 +382,17 @@ Public Class MovimentiRicorrenti
 
         valRipetiOgni = New GenericListClass
         valRipetiOgni.ID = 0
-        valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(34) 'Giorno
+        valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(34) 'Giorni
         dtComboRiptiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
         valRipetiOgni.ID = 1
-        valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(35) 'Settimana
+        valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(35) 'Mesi
         dtComboRiptiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
         valRipetiOgni.ID = 2
-        valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(36) 'Mese
+        valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(36) 'Anni
         dtComboRiptiOgni.Add(valRipetiOgni)
 
         With cmbRipetiOgni
@@ -408,11 +408,13 @@ Public Class MovimentiRicorrenti
             .DisplayMember = "Descrizione"
             .ValueMember = "ID"
             .DataSource = dtComboRiptiOgni
-            .SelectedValue = 1 'Setttimana
+            .SelectedValue = 1 'Mesi
         End With
 
         'cmbMove
         cmbMove.Visible = False
+        ' a list-only combo keeps Text in step with SelectedIndex (the moves test Text)
+        cmbMove.DropDownStyle = ComboBoxStyle.DropDownList
         Me.Controls.Add(cmbMove)
 
         'BtnAnnulla
@@ -634,7 +636,7 @@ Public Class MovimentiRicorrenti
 
                 txtCodice.Text = String.Empty
                 ' Blank-entry defaults, the same as those set in Load: no end date, repeat every 1
-                ' of item 1. List positions equal IDs, so index 1 is the Settimana item.
+                ' of item 1. List positions equal IDs, so index 1 is the Mesi item.
                 cmbDataFine.SelectedIndex = 0
                 txtRipetiOgni.Text = 1
                 cmbRipetiOgni.SelectedIndex = 1
@@ -710,6 +712,10 @@ Public Class MovimentiRicorrenti
                     End With
 
                     bModifica = False
+                ElseIf rowArchivioCorrente IsNot RowArchivio Then
+                    ' nuovo movimento rifiutato: tolgo la riga aggiunta
+                    GestioneSpeseConfigura.dtArchivio.Rows.Remove(rowArchivioCorrente)
+                    txtCodice.Text = String.Empty
                 End If
 
                 ' Marks dtArchivio for writing. Changes stay in memory until the form is disposed
@@ -974,6 +980,9 @@ Public Class MovimentiRicorrenti
         ' The Visible check skips changes made while the form is hidden. That covers Load and the
         ' archive restore that RicercaMovimento performs while the search dialog is open.
         If Me.Visible AndAlso cmbArchivioCorrente.SelectedValue IsNot Nothing Then
+            ' i movimenti sono per archivio: salvo quelli dell'archivio lasciato e poi carico quelli del nuovo
+            Dim bCambioArchivio As Boolean = cmbArchivioCorrente.SelectedValue <> ConfigurazioniSoftware.CurrentArchiveID
+            If bCambioArchivio AndAlso bSalvataggioArchivio Then GestioneSpeseConfigura.SaveTable()
             ConfigurazioniSoftware.CurrentArchiveID = cmbArchivioCorrente.SelectedValue
 
             FunzioniFiles.Directory.Create(ConfigurazioniSoftware.PercorsoFilesDB)
@@ -991,6 +1000,15 @@ Public Class MovimentiRicorrenti
                 End If
                 .Text = String.Empty
             End With
+
+            If bCambioArchivio Then
+                bSalvataggioArchivio = False
+                GestioneSpeseConfigura.dtArchivio.Clear()
+                cmbMove.DataSource = GestioneSpeseConfigura.Load(TipoMovimento, "Descrizione")
+                bModifica = False
+                FunzioniToolbar(ToolbarFunctionClass.ItemNew)
+                FunzioniToolbar(ToolbarFunctionClass.Move_First)
+            End If
         End If
     End Sub
 

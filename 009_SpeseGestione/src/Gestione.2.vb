@@ -8,7 +8,6 @@ Imports Configurazioni.SqlDB1
 
 Imports Scanner
 
-Imports Excel = Microsoft.Office.Interop.Excel
 
 Imports SpreadsheetGear
 

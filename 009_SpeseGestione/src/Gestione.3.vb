@@ -17,10 +17,10 @@ Partial Public Class Gestione
         If e.KeyCode = ConfigurazioniSoftware.Constants.Key.Help Then
             ' Only the exact value "ITALIANO" opens the Italian topic; every other language gets
             ' the English one.
-            If CurrentOptions.LinguaUtente = "ITALIANO" Then
-                Help_Avvia("Gestione Spese")
+            If ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then
+                ConfigurazioniSoftware.Help_Avvia("Gestione Spese")
             Else
-                Help_Avvia("Expense Management")
+                ConfigurazioniSoftware.Help_Avvia("Expense Management")
             End If
             Exit Sub
         End If
@@ -39,7 +39,7 @@ Partial Public Class Gestione
         If bModifica Then
             ' Button2 makes No the default, so pressing Enter keeps the form open and the unsaved
             ' edits survive. Answering Yes discards them.
-            If MessageBox.Show(DescrizioniInLingua(121) & Environment.NewLine & DescrizioniInLingua(122), DescrizioniInLingua(123), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
+            If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(121) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(122), ConfigurazioniSoftware.DescrizioniInLingua(123), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
                 e.Cancel = True
                 Exit Sub
             End If
@@ -51,18 +51,18 @@ Partial Public Class Gestione
 #Region "Inizializzazione Controlli"
     Private Sub ConfiguraOggetti()
         'Inizializzazione controlli
-        ConfigurazioneStandardOggetti(Me, Nothing)
+        ConfigurazioniSoftware.ConfigurazioneStandardOggetti(Me, Nothing)
 
         panelArchivio.Left = 10 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
 
         ' This drops the last three characters of the designer caption and appends the currency.
         ' For example, "Importo (X)" with Valuta "EUR" becomes "Importo (EUR)". A caption shorter
         ' than three characters throws.
-        gridEntrate_colPreventivo.Caption = gridEntrate_colPreventivo.Caption.Substring(0, gridEntrate_colPreventivo.Caption.Length - 3) & "(" & CurrentOptions.Valuta & ")"
-        gridEntrate_colConsuntivo.Caption = gridEntrate_colConsuntivo.Caption.Substring(0, gridEntrate_colConsuntivo.Caption.Length - 3) & "(" & CurrentOptions.Valuta & ")"
+        gridEntrate_colPreventivo.Caption = gridEntrate_colPreventivo.Caption.Substring(0, gridEntrate_colPreventivo.Caption.Length - 3) & "(" & ConfigurazioniSoftware.CurrentOptions.Valuta & ")"
+        gridEntrate_colConsuntivo.Caption = gridEntrate_colConsuntivo.Caption.Substring(0, gridEntrate_colConsuntivo.Caption.Length - 3) & "(" & ConfigurazioniSoftware.CurrentOptions.Valuta & ")"
 
-        gridGestione_colPreventivo.Caption = gridGestione_colPreventivo.Caption.Substring(0, gridGestione_colPreventivo.Caption.Length - 3) & "(" & CurrentOptions.Valuta & ")"
-        gridGestione_colConsuntivo.Caption = gridGestione_colConsuntivo.Caption.Substring(0, gridGestione_colConsuntivo.Caption.Length - 3) & "(" & CurrentOptions.Valuta & ")"
+        gridGestione_colPreventivo.Caption = gridGestione_colPreventivo.Caption.Substring(0, gridGestione_colPreventivo.Caption.Length - 3) & "(" & ConfigurazioniSoftware.CurrentOptions.Valuta & ")"
+        gridGestione_colConsuntivo.Caption = gridGestione_colConsuntivo.Caption.Substring(0, gridGestione_colConsuntivo.Caption.Length - 3) & "(" & ConfigurazioniSoftware.CurrentOptions.Valuta & ")"
 
         panelEntrate.Left = 10 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
         ' Moving the label up by half its height makes it straddle the panel's top edge. For
@@ -133,8 +133,8 @@ Partial Public Class Gestione
             .DataField = "Preventivo"
             ' Planned amounts cannot be negative. Actual amounts below allow the range -999999999
             ' to 999999999.
-            .Definisci_Limiti(999999999, 0, CurrentOptions.Decimali)
-            .NumberFormat = GetFormatoNumeri()
+            .Definisci_Limiti(999999999, 0, ConfigurazioniSoftware.CurrentOptions.Decimali)
+            .NumberFormat = ConfigurazioniSoftware.GetFormatoNumeri()
             ' Planned values cannot be typed into the cell.
             .Locked = True
         End With
@@ -150,8 +150,8 @@ Partial Public Class Gestione
         With gridGestione_colConsuntivo
             .IndiceDescrizione = 62
             .DataField = "Consuntivo"
-            .Definisci_Limiti(999999999, -999999999, CurrentOptions.Decimali)
-            .NumberFormat = GetFormatoNumeri()
+            .Definisci_Limiti(999999999, -999999999, ConfigurazioniSoftware.CurrentOptions.Decimali)
+            .NumberFormat = ConfigurazioniSoftware.GetFormatoNumeri()
         End With
         With gridGestione_colPagato
             .IndiceDescrizione = 59
@@ -192,7 +192,7 @@ Partial Public Class Gestione
             .AllowAddNew = False
             .AllowDelete = False
             ' The row limit comes from the user options, separately for expenses and income.
-            .MaxRow = CurrentOptions.NumeroRigheGridSpese
+            .MaxRow = ConfigurazioniSoftware.CurrentOptions.NumeroRigheGridSpese
             .CellTips = C1.Win.C1TrueDBGrid.CellTipEnum.Floating
 
             .Columns.Add(gridGestione_colLock)
@@ -200,7 +200,7 @@ Partial Public Class Gestione
             .Columns.Add(gridGestione_colCodice)
             ' Columns display in the order added. With default categories the category comes
             ' before the description.
-            If CurrentOptions.HasCategorieDefault Then
+            If ConfigurazioniSoftware.CurrentOptions.HasCategorieDefault Then
                 .Columns.Add(gridGestione_colCategoria)
                 .Columns.Add(gridGestione_colSpesa)
             Else
@@ -220,7 +220,7 @@ Partial Public Class Gestione
             ' The buttons show on every row, not only the current one.
             .Splits(0).DisplayColumns(gridGestione_colAllegatiBtn).ButtonAlways = True
             .Splits(0).DisplayColumns(gridGestione_colDeleteRow).ButtonAlways = True
-            .Splits(0).DisplayColumns(gridGestione_colDeleteRow).Style.ForegroundImage = imlStandard.Images.Item("ELIMINA")
+            .Splits(0).DisplayColumns(gridGestione_colDeleteRow).Style.ForegroundImage = ConfigurazioniSoftware.imlStandard.Images.Item("ELIMINA")
         End With
         panelSpese.Controls.Add(gridGestione)
 
@@ -244,8 +244,8 @@ Partial Public Class Gestione
         With gridEntrate_colPreventivo
             .IndiceDescrizione = 61
             .DataField = "Preventivo"
-            .Definisci_Limiti(999999999, 0, CurrentOptions.Decimali)
-            .NumberFormat = GetFormatoNumeri()
+            .Definisci_Limiti(999999999, 0, ConfigurazioniSoftware.CurrentOptions.Decimali)
+            .NumberFormat = ConfigurazioniSoftware.GetFormatoNumeri()
             .Locked = True
         End With
         With gridEntrate_colPreventivoToConsuntivo
@@ -260,8 +260,8 @@ Partial Public Class Gestione
         With gridEntrate_colConsuntivo
             .IndiceDescrizione = 62
             .DataField = "Consuntivo"
-            .Definisci_Limiti(999999999, -999999999, CurrentOptions.Decimali)
-            .NumberFormat = GetFormatoNumeri()
+            .Definisci_Limiti(999999999, -999999999, ConfigurazioniSoftware.CurrentOptions.Decimali)
+            .NumberFormat = ConfigurazioniSoftware.GetFormatoNumeri()
         End With
         With gridEntrate_colIsIncassata
             .IndiceDescrizione = 813
@@ -298,12 +298,12 @@ Partial Public Class Gestione
 
             .AllowAddNew = False
             .AllowDelete = False
-            .MaxRow = CurrentOptions.NumeroRigheGridEntrate
+            .MaxRow = ConfigurazioniSoftware.CurrentOptions.NumeroRigheGridEntrate
             .CellTips = C1.Win.C1TrueDBGrid.CellTipEnum.Floating
 
             .Columns.Add(gridEntrate_colLock)
             .Columns.Add(gridEntrate_colGiorno)
-            If CurrentOptions.HasCategorieDefault Then
+            If ConfigurazioniSoftware.CurrentOptions.HasCategorieDefault Then
                 .Columns.Add(gridEntrate_colCategoria)
                 .Columns.Add(gridEntrate_colEntrata)
             Else
@@ -322,7 +322,7 @@ Partial Public Class Gestione
 
             .Splits(0).DisplayColumns(gridEntrate_colAllegatiBtn).ButtonAlways = True
             .Splits(0).DisplayColumns(gridEntrate_colDeleteRow).ButtonAlways = True
-            .Splits(0).DisplayColumns(gridEntrate_colDeleteRow).Style.ForegroundImage = imlStandard.Images.Item("ELIMINA")
+            .Splits(0).DisplayColumns(gridEntrate_colDeleteRow).Style.ForegroundImage = ConfigurazioniSoftware.imlStandard.Images.Item("ELIMINA")
         End With
         panelEntrate.Controls.Add(gridEntrate)
 
@@ -369,11 +369,11 @@ Partial Public Class Gestione
         If Me.Visible Then
             If Not cmbArchivioCorrente.SelectedValue Is Nothing Then
                 ' DirectCast needs SelectedValue to be a boxed Integer; any other type throws.
-                CurrentArchiveID = DirectCast(cmbArchivioCorrente.SelectedValue, Integer)
+                ConfigurazioniSoftware.CurrentArchiveID = DirectCast(cmbArchivioCorrente.SelectedValue, Integer)
                 ' Both folders for the newly chosen archive are created before its month is
                 ' loaded.
-                FunzioniFiles.Directory.Create(PercorsoFilesDB)
-                FunzioniFiles.Directory.Create(PercorsoFilesAllegati)
+                FunzioniFiles.Directory.Create(ConfigurazioniSoftware.PercorsoFilesDB)
+                FunzioniFiles.Directory.Create(ConfigurazioniSoftware.PercorsoFilesAllegati)
                 cmbMese_SelectedIndexChanged(Nothing, Nothing)
             End If
         End If
@@ -383,7 +383,7 @@ Partial Public Class Gestione
         If bModifica Then
             ' This is the same prompt as on closing. Answering No leaves the current month and its
             ' edits untouched.
-            If MessageBox.Show(DescrizioniInLingua(121) & Environment.NewLine & DescrizioniInLingua(122), DescrizioniInLingua(123), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
+            If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(121) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(122), ConfigurazioniSoftware.DescrizioniInLingua(123), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
                 Exit Sub
             End If
         End If

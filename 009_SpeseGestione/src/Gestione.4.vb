@@ -11,7 +11,6 @@ Partial Public Class Gestione
 
 #End Region
 
-    Public Property ConfigurazioniSoftware As ConfigurazioniSoftware
 
     Private Sub btnNextMonth_Click(ByVal sender As Object, ByVal e As EventArgs)
 
@@ -430,6 +429,7 @@ Partial Public Class Gestione
             tmp.Item("IsIncassata") = ConfigurazioniSoftware.CurrentOptions.EntrateIncassateAsDefault
             tmp.Item("LastRow") = True
             tmp.Item("Elimina") = False
+            tmp.Item("HasAllegati") = False
             gridEntrate.MoveLast()
         End If
 
@@ -453,6 +453,7 @@ Partial Public Class Gestione
             tmp.Item("Imposta") = False
             tmp.Item("Pagato") = ConfigurazioniSoftware.CurrentOptions.SpesePagateAsDefault
             tmp.Item("Elimina") = False
+            tmp.Item("HasAllegati") = False
             gridGestione.MoveLast()
         End If
 

@@ -674,6 +674,8 @@ Public Class InserimentoRapido
                             .Categoria = cmbCategoria.Text.TrimEnd
                             .Consuntivo = Double.Parse(txtImporto.Text)
                             .IsIncassata = chkPagateIncassate.Checked
+
+                            .Allegati = AllegatiList
                         End With
 
                         Dim Entrate As New Entrate
@@ -701,6 +703,8 @@ Public Class InserimentoRapido
                                 .Descrizione = cmbDescrizione.Text.Trim
                                 .Consuntivo = Double.Parse(txtImporto.Text)
                                 .Pagato = chkPagateIncassate2.Checked
+
+                                .Allegati = AllegatiList
                             End With
 
                             Dim Spese As New Spese

@@ -76,6 +76,10 @@ Public Class ParametriStampa
   Private Sub ParametriStampa_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
     AddHandler btnOK.Click, AddressOf Me.btnOK_Click
     AddHandler btnAnnulla.Click, AddressOf Me.btnAnnulla_Click
+    AddHandler btnColoreSfondoEntrateSaldo.Click, AddressOf Me.btnColore_Click
+    AddHandler btnColoreTestoEntrateSaldo.Click, AddressOf Me.btnColore_Click
+    AddHandler btnColoreSfondoSpeseSaldo.Click, AddressOf Me.btnColore_Click
+    AddHandler btnColoreTestoSpeseSaldo.Click, AddressOf Me.btnColore_Click
 
     ' The form stays hidden while controls are added and positioned, and is shown again at the end
     ' of Load.
@@ -328,6 +332,20 @@ Public Class ParametriStampa
   End Sub
   Private Sub btnAnnulla_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
     Me.Close()
+  End Sub
+  ''' <summary>
+  ''' Each colour button sets the background (853) or the text colour (854) of the sample on its row,
+  ''' which btnOK saves into the options.
+  ''' </summary>
+  Private Sub btnColore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Dim Campione As MyLabel = If(sender Is btnColoreSfondoEntrateSaldo OrElse sender Is btnColoreTestoEntrateSaldo, txtColoreEntrateSaldo, txtColoreSpeseSaldo)
+    Dim Sfondo As Boolean = sender Is btnColoreSfondoEntrateSaldo OrElse sender Is btnColoreSfondoSpeseSaldo
+    Using Dialogo As New ColorDialog
+      Dialogo.Color = If(Sfondo, Campione.BackgroundStyle.BackColor, Campione.BackgroundStyle.TextColor)
+      If Dialogo.ShowDialog() = DialogResult.OK Then
+        If Sfondo Then Campione.BackgroundStyle.BackColor = Dialogo.Color Else Campione.BackgroundStyle.TextColor = Dialogo.Color
+      End If
+    End Using
   End Sub
   Private Sub tlbBtnHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
     If ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then

@@ -106,8 +106,8 @@ Public Class Stampa
             ' Widths are multiplied by the screen factor so the layout scales with the display.
             .Width = 40 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
             Dim AnnoIndex As Integer = -1
-            ' The current year is selected if it is listed, otherwise the last year. An empty list
-            ' leaves nothing selected.
+            ' The year given in AnnoDal is selected, else the current year if it is listed, otherwise
+            ' the last year.
             For Each anno As Integer In lista
                 .Items.Add(anno.ToString)
                 If anno = Now.Date.Year Then
@@ -119,6 +119,7 @@ Public Class Stampa
             ElseIf .Items.Count > 0 Then
                 .SelectedIndex = .Items.Count - 1
             End If
+            If AnnoDal IsNot Nothing Then .Text = AnnoDal
         End With
         panelLimiti.Controls.Add(panelLimiti_cmbAnnoDal)
 
@@ -167,6 +168,7 @@ Public Class Stampa
             ElseIf .Items.Count > 0 Then
                 .SelectedIndex = .Items.Count - 1
             End If
+            If AnnoAl IsNot Nothing Then .Text = AnnoAl
         End With
         panelLimiti.Controls.Add(panelLimiti_cmbAnnoAl)
 
@@ -387,7 +389,7 @@ Public Class Stampa
 
         ' The type ID is 0 for spese and 1 for entrate, the same values as the list built in Load.
         If DirectCast(panelLimiti_cmbTipo.SelectedValue, Integer) = 0 Then
-            Dim Lista As List(Of SpesaClass) = New Spese() With {
+            Dim Lista As List(Of SpesaClass) = New Configurazioni.Spese() With {
             .ConfigurazioniSoftware = ConfigurazioniSoftware
             }.Load(DirectCast(panelLimiti_cmbMeseDal.SelectedValue, Integer), Integer.Parse(panelLimiti_cmbAnnoDal.Text), DirectCast(panelLimiti_cmbMeseAl.SelectedValue, Integer), Integer.Parse(panelLimiti_cmbAnnoAl.Text), True, False, True)
             For Each Spesa As SpesaClass In Lista
