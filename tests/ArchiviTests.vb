@@ -25,6 +25,16 @@ Public Class ArchiviTests
         Application.DoEvents()
     End Sub
 
+    ''' <summary>Help della barra del form: il frammento della pagina aperta nel browser finto (stubs/bin/xdg-open).</summary>
+    Friend Shared Function Aiuto(frm As Form) As String
+        If Not Environment.GetEnvironmentVariable("PATH").StartsWith(SitoFinto.Radice & "/stubs/bin:") Then
+            Environment.SetEnvironmentVariable("PATH", SitoFinto.Radice & "/stubs/bin:" & Environment.GetEnvironmentVariable("PATH"))
+        End If
+        IO.File.Delete(SitoFinto.LogBrowser)
+        Premi(frm, 3)
+        Return New Uri(SitoFinto.PagineAperte().Last).Fragment
+    End Function
+
     Private Shared Function Apri(cfg As ConfigurazioniSoftware) As Global.Archivi.Gestione
         Dim frm As New Global.Archivi.Gestione With {.ConfigurazioniSoftware = cfg, .GestioneArchivi = New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}}
         frm.Show()
@@ -81,6 +91,15 @@ Public Class ArchiviTests
             frm.Close()
         End Using
         Assert.Equal("0=" & cfg.DescrizioniInLingua(752) & ",1=Casa al mare,2=Lavoro", Salvati(cfg))
+    End Sub
+
+    <Fact>
+    Public Sub HelpOpensTheTopicOfTheUserLanguage()
+        Dim cfg As ConfigurazioniSoftware = NuovaConfigurazione()
+        cfg.CurrentOptions.LinguaUtente = "ITALIANO"
+        Dim frm = Apri(cfg)
+        Assert.Equal("#Gestione_Archivi", Aiuto(frm))
+        frm.Close()
     End Sub
 
     <Fact>

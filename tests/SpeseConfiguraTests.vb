@@ -78,6 +78,35 @@ Public Class SpeseConfiguraTests
     End Sub
 
     <Fact>
+    Public Sub HelpOpensTheExpenseTopic()
+        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        cfg.CurrentOptions.LinguaUtente = "ENGLISH"
+        Dim frm = Apri(cfg, TipoMovimentoClass.Entrata)
+        Assert.Equal("#Expense_Configuration", ArchiviTests.Aiuto(frm))
+        frm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub VideoWritesPendingEntriesBeforeTheReport()
+        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim frm = Apri(cfg)
+        Crea(frm, "Affitto", "500")
+        Dim Dialogo As Form = Nothing
+        Dim Scritti As String = Nothing
+        Using d As New ChiudiDialoghi()
+            d.AltroDialogo = Sub(f)
+                                 Dialogo = f
+                                 Scritti = Salvati(cfg)
+                                 f.Close()
+                             End Sub
+            ArchiviTests.Premi(frm, 26)
+        End Using
+        Assert.IsType(Of Reports.ReportConfig_New)(Dialogo)
+        Assert.Equal("0:1:Affitto:", Scritti)
+        frm.Close()
+    End Sub
+
+    <Fact>
     Public Sub AbbandonaRestoresTheEntry()
         Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)

@@ -9,7 +9,7 @@ Public Class VisualizzazioneAvanzataTests
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Spese = {SpeseControllaTests.Spesa(New Date(2023, 3, 10), "Luce", 10, "Casa", True), SpeseControllaTests.Spesa(New Date(2023, 4, 10), "Luce", 20, "Casa", True),
                      SpeseControllaTests.Spesa(New Date(2023, 4, 15), "Gas", 40, "Casa", True), SpeseControllaTests.Spesa(New Date(2023, 5, 10), "Luce", 30, "Casa", True),
-                     SpeseControllaTests.Spesa(New Date(2023, 6, 10), "Luce", 50, "Casa", True)}.ToList
+                     SpeseControllaTests.Spesa(New Date(2023, 6, 10), "Luce", 50, "Casa", True), SpeseControllaTests.Spesa(New Date(2024, 1, 10), "Luce", 60, "Casa", True)}.ToList
         Call New Configurazioni.Spese With {.ConfigurazioniSoftware = cfg}.Save(Spese)
         Dim Utilizzate As New SpeseUtilizzate With {.ConfigurazioniSoftware = cfg}
         Utilizzate.LoadTable()

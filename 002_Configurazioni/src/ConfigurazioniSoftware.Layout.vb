@@ -148,7 +148,6 @@ Partial Public Class ConfigurazioniSoftware
         If TypeOf c Is MyDateBox Then Return CType(c, MyDateBox).PosizioneRiga
         If TypeOf c Is MyPanel Then Return CType(c, MyPanel).PosizioneRiga
         If TypeOf c Is MyDataGrid Then Return CType(c, MyDataGrid).PosizioneRiga
-        If TypeOf c Is MyMonthCalendar Then Return CType(c, MyMonthCalendar).PosizioneRiga
         Return 0
     End Function
 

@@ -504,6 +504,8 @@ Public Class Controlla
 						If rowGrid.Item("Pagato") IsNot DBNull.Value Then
 							.Pagato = CBool(rowGrid.Item("Pagato"))
 						End If
+						.Categoria = rowGrid.Item("Categoria").ToString
+						If rowGrid.Item("Allegati") IsNot DBNull.Value Then .Allegati = rowGrid.Item("Allegati")
 
 					End With
 

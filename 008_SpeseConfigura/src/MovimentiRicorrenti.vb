@@ -1004,6 +1004,7 @@ Public Class MovimentiRicorrenti
             If bCambioArchivio Then
                 bSalvataggioArchivio = False
                 GestioneSpeseConfigura.dtArchivio.Clear()
+                GestioneSpeseConfigura.LoadTable()
                 cmbMove.DataSource = GestioneSpeseConfigura.Load(TipoMovimento, "Descrizione")
                 bModifica = False
                 FunzioniToolbar(ToolbarFunctionClass.ItemNew)

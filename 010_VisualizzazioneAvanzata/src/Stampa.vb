@@ -415,7 +415,8 @@ Public Class Stampa
                 .ConfigurazioniSoftware = ConfigurazioniSoftware
                 }.Load(DirectCast(panelLimiti_cmbMeseDal.SelectedValue, Integer), Integer.Parse(panelLimiti_cmbAnnoDal.Text), DirectCast(panelLimiti_cmbMeseAl.SelectedValue, Integer), Integer.Parse(panelLimiti_cmbAnnoAl.Text), panelLimiti_chkSpeseNonPagate.Checked, True)
             For Each Entrata As EntrataClass In Lista
-                If Entrata.Descrizione.ToUpper = panelLimiti_cmbEntata.Text.ToUpper Then
+                If (panelLimiti_cmbEntata.Text.Trim.Length > 0 AndAlso Entrata.Descrizione.ToUpper = panelLimiti_cmbEntata.Text.ToUpper) OrElse
+                    (panelLimiti_cmbCategoria.Text.Trim.Length > 0 AndAlso Entrata.Categoria.ToUpper = panelLimiti_cmbCategoria.Text.ToUpper) Then
                     With dt.Rows.Add
                         .Item("Data") = Entrata.Data
                         .Item("Descrizione") = Entrata.Descrizione

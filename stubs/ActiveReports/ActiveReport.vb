@@ -111,7 +111,7 @@ Namespace DataDynamics.ActiveReports
         End Function
     End Class
 
-    ''' <summary>The document's PrintDocument: page k of the job draws Pages(k).</summary>
+    ''' <summary>The document's PrintDocument: page k of the job prints Pages(k).</summary>
     Public Class Printer
         Inherits PrintDocument
         Private ReadOnly Documento As Document
@@ -127,7 +127,13 @@ Namespace DataDynamics.ActiveReports
         End Sub
 
         Protected Overrides Sub OnPrintPage(ByVal e As PrintPageEventArgs)
-            If Indice < Documento.Pages.Count Then Documento.Pages(Indice).Draw(e.Graphics, 100 / 72.0F)
+            ' Drawn as an image: Mono's print surface misplaces text drawn on it directly.
+            If Indice < Documento.Pages.Count Then
+                Using bmp As Bitmap = Documento.Pages(Indice).Render(200)
+                    e.Graphics.PageUnit = GraphicsUnit.Display
+                    e.Graphics.DrawImage(bmp, 0, 0, Page.Width * 100 / 72, Page.Height * 100 / 72)
+                End Using
+            End If
             Indice += 1
             e.HasMorePages = Indice < Documento.Pages.Count
         End Sub

@@ -200,6 +200,13 @@ Namespace DevComponents.DotNetBar
                                If t IsNot Nothing Then t.Bar = Me
                                Invalidate()
                            End Sub
+            tip.OwnerDraw = True
+            AddHandler tip.Popup, Sub(s, e) e.ToolTipSize = TextRenderer.MeasureText(If(sopra?.TooltipText, " "), If(TooltipFont, Font)) + New Size(10, 6)
+            AddHandler tip.Draw, Sub(s, e)
+                                     e.DrawBackground()
+                                     e.DrawBorder()
+                                     TextRenderer.DrawText(e.Graphics, e.ToolTipText, If(TooltipFont, Font), e.Bounds, tip.ForeColor, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+                                 End Sub
         End Sub
 
         ''' <summary>Each visible button with the rectangle it takes in the bar.</summary>
@@ -211,7 +218,7 @@ Namespace DevComponents.DotNetBar
                 If Not c.Visible Then Continue For
                 If c.Left < Width \ 2 Then Sinistra = Math.Max(Sinistra, c.Right) Else Destra = Math.Min(Destra, c.Left)
             Next
-            Dim Passo As Integer = ImageSizeLarge.Width + 4
+            Dim Passo As Integer = Math.Min(ImageSizeLarge.Width + 4, (Destra - Sinistra) \ Math.Max(1, Pulsanti.Count))
             Dim x As Integer = Sinistra + Math.Max(0, (Destra - Sinistra - Passo * Pulsanti.Count) \ 2)
             For Each b In Pulsanti
                 Elenco.Add(New KeyValuePair(Of BubbleButton, Rectangle)(b, New Rectangle(x, 0, Passo, Height)))
@@ -252,6 +259,12 @@ Namespace DevComponents.DotNetBar
             Else
                 tip.Show(b.TooltipText, Me, e.X, Height)
             End If
+        End Sub
+
+        ''' <summary>Child controls moved or resized change the room left for the buttons.</summary>
+        Protected Overrides Sub OnLayout(e As LayoutEventArgs)
+            MyBase.OnLayout(e)
+            Invalidate()
         End Sub
 
         Protected Overrides Sub OnMouseLeave(e As EventArgs)

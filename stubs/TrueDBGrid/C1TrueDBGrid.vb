@@ -87,10 +87,9 @@ Namespace C1.Win.C1TrueDBGrid
         Public Property CellStyle As New Style
     End Class
 
-    ''' <summary>Colours, alignment and image of a cell; empty colours keep the grid's own.</summary>
+    ''' <summary>Text colour, alignment and image of a cell; an empty colour keeps the grid's own.</summary>
     Public Class Style
         Public Property ForeColor As Color
-        Public Property BackColor As Color
         Public Property ForegroundImage As Image
         Public Property HorizontalAlignment As AlignHorzEnum
     End Class
@@ -479,12 +478,17 @@ Namespace C1.Win.C1TrueDBGrid
             End Get
             Set(v As String)
                 _Caption = If(v, String.Empty)
-                AltezzaTitolo = If(_Caption.Length = 0, 0, Font.Height + 6)
-                ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
-                ColumnHeadersHeight = Font.Height + 9 + AltezzaTitolo
-                Invalidate()
+                OnFontChanged(EventArgs.Empty)
             End Set
         End Property
+
+        Protected Overrides Sub OnFontChanged(e As EventArgs)
+            MyBase.OnFontChanged(e)
+            AltezzaTitolo = If(String.IsNullOrEmpty(_Caption), 0, Font.Height + 6)
+            ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
+            ColumnHeadersHeight = Font.Height + 9 + AltezzaTitolo
+            Invalidate()
+        End Sub
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
@@ -695,10 +699,8 @@ Namespace C1.Win.C1TrueDBGrid
                 Dim a As New FetchCellStyleEventArgs With {.Row = e.RowIndex, .Col = e.ColumnIndex}
                 RaiseEvent FetchCellStyle(Me, a)
                 If Not a.CellStyle.ForeColor.IsEmpty Then e.CellStyle.ForeColor = a.CellStyle.ForeColor
-                If Not a.CellStyle.BackColor.IsEmpty Then e.CellStyle.BackColor = a.CellStyle.BackColor
             End If
             If Not d.Style.ForeColor.IsEmpty Then e.CellStyle.ForeColor = d.Style.ForeColor
-            If Not d.Style.BackColor.IsEmpty Then e.CellStyle.BackColor = d.Style.BackColor
             e.Value = If(TypeOf e.Value Is String AndAlso e.RowIndex >= RowCount, e.Value, Testo(c, e.Value))
             e.FormattingApplied = True
             MyBase.OnCellFormatting(e)

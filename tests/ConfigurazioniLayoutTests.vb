@@ -91,11 +91,11 @@ Public Class ConfigurazioniLayoutTests
     <Fact>
     Public Sub HelpOpensTheTopicOfTheShippedPage()
         Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
-        Dim Radice As String = RegistrazioneTests.Radice
+        Dim Radice As String = SitoFinto.Radice
         If Not Environment.GetEnvironmentVariable("PATH").StartsWith(Radice & "/stubs/bin:") Then
             Environment.SetEnvironmentVariable("PATH", Radice & "/stubs/bin:" & Environment.GetEnvironmentVariable("PATH"))
         End If
-        Dim Log As String = Environment.GetEnvironmentVariable("HOME") & "/xdg-open.log"
+        Dim Log As String = SitoFinto.LogBrowser
         File.Delete(Log)
         cfg.Help_Avvia("Controllo Pagamenti")
         For i As Integer = 1 To 50
