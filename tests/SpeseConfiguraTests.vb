@@ -200,15 +200,23 @@ Public Class SpeseConfiguraTests
         Dim Elenco As New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}
         Elenco.dtArchivio.Rows.Add(1, "Casa al mare")
         Elenco.SaveTable()
+        cfg.CurrentArchiveID = 1
+        IO.Directory.CreateDirectory(cfg.PercorsoFilesDB)
+        Dim Mare As New MovimentiConfigura With {.ConfigurazioniSoftware = cfg}
+        Mare.LoadTable()
+        Mare.dtArchivio.Rows.Add(0, 1, "Mutuo", 700, "", Date.Today, 1, 1, 0)
+        Mare.SaveTable()
+        cfg.CurrentArchiveID = 0
+
         Dim frm = Apri(cfg)
         Crea(frm, "Affitto", "500")
         CType(Testo(frm, "cmbArchivioCorrente"), MyComboBox).SelectedValue = 1
         Application.DoEvents()
         Assert.Equal(1, cfg.CurrentArchiveID)
-        Assert.Equal("", Testo(frm, "txtDescrizione").Text)
-        Crea(frm, "Mutuo", "700")
+        Assert.Equal("Mutuo", Testo(frm, "txtDescrizione").Text)
+        Crea(frm, "Condominio", "90")
         frm.Close()
-        Assert.Equal("0:1:Mutuo:", Salvati(cfg))
+        Assert.Equal("0:1:Mutuo:,0:2:Condominio:", Salvati(cfg))
         cfg.CurrentArchiveID = 0
         Assert.Equal("0:1:Affitto:", Salvati(cfg))
     End Sub

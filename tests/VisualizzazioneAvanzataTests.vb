@@ -10,6 +10,7 @@ Public Class VisualizzazioneAvanzataTests
         Dim Spese = {SpeseControllaTests.Spesa(New Date(2023, 3, 10), "Luce", 10, "Casa", True), SpeseControllaTests.Spesa(New Date(2023, 4, 10), "Luce", 20, "Casa", True),
                      SpeseControllaTests.Spesa(New Date(2023, 4, 15), "Gas", 40, "Casa", True), SpeseControllaTests.Spesa(New Date(2023, 5, 10), "Luce", 30, "Casa", True),
                      SpeseControllaTests.Spesa(New Date(2023, 6, 10), "Luce", 50, "Casa", True), SpeseControllaTests.Spesa(New Date(2024, 1, 10), "Luce", 60, "Casa", True)}.ToList
+        Spese(1).Allegati.Add(New AllegatoMovimentoClass With {.Descrizione = "Bolletta", .FileName = "aprile.pdf"})
         Call New Configurazioni.Spese With {.ConfigurazioniSoftware = cfg}.Save(Spese)
         Dim Utilizzate As New SpeseUtilizzate With {.ConfigurazioniSoftware = cfg}
         Utilizzate.LoadTable()
@@ -54,6 +55,23 @@ Public Class VisualizzazioneAvanzataTests
             Assert.Equal("Luce", Griglia.Caption)
             Assert.Equal({10.0, 30.0, 60.0}, Vista.Cast(Of DataRowView).Select(Function(r) CDbl(r("Progressivo"))))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AttachmentCellOpensAllegatiReadOnly()
+        Dim Aperto As SpeseGestione.Allegati = Nothing
+        Using frm = Apri(Configurazione(), 3, 5), d As New ChiudiDialoghi()
+            ArchiviTests.Campo(Of MyComboBox)(frm, "panelLimiti_cmbSpesa").SelectedValue = "Luce"
+            ArchiviTests.Campo(Of MyButton)(frm, "btnVisualizza").PerformClick()
+            d.AltroDialogo = Sub(f)
+                                 Aperto = f
+                                 f.Close()
+                             End Sub
+            SpeseControllaTests.Clic(ArchiviTests.Campo(Of MyDataGrid)(frm, "gridVisualizza"), ArchiviTests.Campo(Of MyDataGridTextColumn)(frm, "gridVisualizza_colAllegatiBtn"), 1)
+        End Using
+
+        Assert.False(Aperto.CanEdit)
+        Assert.Equal("aprile.pdf", Assert.Single(Aperto.AllegatiList).FileName)
     End Sub
 
     <Fact>

@@ -77,6 +77,8 @@ Public Class MovimentiRicorrenti
     ''' Dirty flag for unsaved edits, checked before New, navigation, search, print and close.
     ''' </summary>
     Private bModifica As Boolean = False
+    ''' <summary>The archive whose movements dtArchivio holds.</summary>
+    Private ArchivioMovimenti As Integer
     Private _TipoMovimento As TipoMovimentoClass = 0
 #End Region
 
@@ -195,6 +197,7 @@ Public Class MovimentiRicorrenti
             .DisplayMember = "Descrizione"
             .DataSource = GestioneArchivi.Load(True)
             .SelectedValue = ConfigurazioniSoftware.CurrentArchiveID
+            ArchivioMovimenti = ConfigurazioniSoftware.CurrentArchiveID
         End With
 
         'TxtCodice
@@ -980,9 +983,6 @@ Public Class MovimentiRicorrenti
         ' The Visible check skips changes made while the form is hidden. That covers Load and the
         ' archive restore that RicercaMovimento performs while the search dialog is open.
         If Me.Visible AndAlso cmbArchivioCorrente.SelectedValue IsNot Nothing Then
-            ' i movimenti sono per archivio: salvo quelli dell'archivio lasciato e poi carico quelli del nuovo
-            Dim bCambioArchivio As Boolean = cmbArchivioCorrente.SelectedValue <> ConfigurazioniSoftware.CurrentArchiveID
-            If bCambioArchivio AndAlso bSalvataggioArchivio Then GestioneSpeseConfigura.SaveTable()
             ConfigurazioniSoftware.CurrentArchiveID = cmbArchivioCorrente.SelectedValue
 
             FunzioniFiles.Directory.Create(ConfigurazioniSoftware.PercorsoFilesDB)
@@ -1001,16 +1001,31 @@ Public Class MovimentiRicorrenti
                 .Text = String.Empty
             End With
 
-            If bCambioArchivio Then
-                bSalvataggioArchivio = False
-                GestioneSpeseConfigura.dtArchivio.Clear()
-                GestioneSpeseConfigura.LoadTable()
-                cmbMove.DataSource = GestioneSpeseConfigura.Load(TipoMovimento, "Descrizione")
-                bModifica = False
-                FunzioniToolbar(ToolbarFunctionClass.ItemNew)
-                FunzioniToolbar(ToolbarFunctionClass.Move_First)
-            End If
+            ' AzzeraForm passes through other archives and back: the movements follow the archive once the change is over
+            BeginInvoke(New MethodInvoker(AddressOf CaricaMovimentiArchivio))
         End If
+    End Sub
+
+    ''' <summary>
+    ''' The recurring movements belong to an archive: when another one is chosen, those of the archive
+    ''' left are written (if changed) and those of the chosen one are loaded.
+    ''' </summary>
+    Private Sub CaricaMovimentiArchivio()
+        Dim ArchivioScelto As Integer = ConfigurazioniSoftware.CurrentArchiveID
+        If IsDisposed OrElse ArchivioScelto = ArchivioMovimenti Then Exit Sub
+        If bSalvataggioArchivio Then
+            ConfigurazioniSoftware.CurrentArchiveID = ArchivioMovimenti
+            GestioneSpeseConfigura.SaveTable()
+            ConfigurazioniSoftware.CurrentArchiveID = ArchivioScelto
+            bSalvataggioArchivio = False
+        End If
+        ArchivioMovimenti = ArchivioScelto
+        GestioneSpeseConfigura.dtArchivio.Clear()
+        GestioneSpeseConfigura.LoadTable()
+        cmbMove.DataSource = GestioneSpeseConfigura.Load(TipoMovimento, "Descrizione")
+        bModifica = False
+        FunzioniToolbar(ToolbarFunctionClass.ItemNew)
+        FunzioniToolbar(ToolbarFunctionClass.Move_First)
     End Sub
 
 #End Region

@@ -26,6 +26,7 @@ Public Class Allegati
     Private ReadOnly gridAllegati As New MyDataGrid
     Private ReadOnly gridAllegati_colDescrizione As New MyDataGridTextColumn
     Private ReadOnly gridAllegati_colFileName As New MyDataGridTextColumn
+    Private ReadOnly panelPulsanti As New MyPanel
     Private ReadOnly btnAggiungi As New MyButton(1)
     Private ReadOnly btnApri As New MyButton(1)
     Private ReadOnly btnElimina As New MyButton(1)
@@ -65,11 +66,13 @@ Public Class Allegati
             .IndiceDescrizione = 28
             .DataField = "Descrizione"
             .MaxLength = 200
+            .Width = CInt(My.Computer.Screen.Bounds.Width * 0.2)
             .Locked = Not CanEdit
         End With
         With gridAllegati_colFileName
             .IndiceDescrizione = 838
             .DataField = "FileName"
+            .Width = CInt(My.Computer.Screen.Bounds.Width * 0.2)
             .Locked = True
         End With
         With gridAllegati
@@ -84,28 +87,28 @@ Public Class Allegati
         Controls.Add(gridAllegati)
         gridAllegati.SetDataBinding(New DataView(dtAllegati), String.Empty, True)
 
-        ' One row of buttons; only Apri and Annulla stay enabled when the list is read-only.
+        ' One row of buttons in their own panel; only Apri and Annulla stay enabled when the list is
+        ' read-only.
+        panelPulsanti.PosizioneRiga = 3
+        Controls.Add(panelPulsanti)
         Dim Colonna As Integer = 1
         For Each Voce As (Pulsante As MyButton, Codice As Integer) In {(btnAggiungi, ConfigurazioniSoftware.Constants.Messages.AllegatiSearch), (btnApri, ConfigurazioniSoftware.Constants.Messages.AllegatiOpen),
                                                                          (btnElimina, ConfigurazioniSoftware.Constants.StandardDescriptions.Elimina), (btnOK, ConfigurazioniSoftware.Constants.StandardDescriptions.OK),
                                                                          (btnAnnulla, ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla)}
             Voce.Pulsante.IndiceDescrizione = Voce.Codice
-            Voce.Pulsante.PosizioneRiga = 3
+            Voce.Pulsante.PosizioneRiga = 1
             Voce.Pulsante.PosizioneColonna = Colonna
             Voce.Pulsante.Enabled = CanEdit OrElse Voce.Pulsante Is btnApri OrElse Voce.Pulsante Is btnAnnulla
-            Controls.Add(Voce.Pulsante)
+            panelPulsanti.Controls.Add(Voce.Pulsante)
             Colonna += 1
         Next
 
         ConfigurazioniSoftware.ConfigurazioneStandardOggetti(Me, Nothing)
 
-        gridAllegati_colDescrizione.Width = CInt(My.Computer.Screen.Bounds.Width * 0.2)
-        gridAllegati_colFileName.Width = CInt(My.Computer.Screen.Bounds.Width * 0.2)
-        gridAllegati.Width = Math.Max(gridAllegati.Width, btnAnnulla.Left + btnAnnulla.Width - gridAllegati.Left)
-        txtMovimento.Left = gridAllegati.Left
+        panelPulsanti.Left = gridAllegati.Left
         txtMovimento.Width = gridAllegati.Width
-        Width = CInt(gridAllegati.Left + gridAllegati.Width + 20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
-        Height = CInt(btnAnnulla.Top + btnAnnulla.Height + 45 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo)
+        Width = CInt(Math.Max(gridAllegati.Right, panelPulsanti.Right) + 20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
+        Height = CInt(panelPulsanti.Bottom + 45 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo)
         CenterToScreen()
     End Sub
 
@@ -128,7 +131,7 @@ Public Class Allegati
 
     Private Sub btnApri_Click(ByVal sender As Object, ByVal e As EventArgs)
         If gridAllegati.RowCount > 0 AndAlso gridAllegati_colFileName.Value IsNot DBNull.Value Then
-            Process.Start((ConfigurazioniSoftware.PercorsoFilesAllegati & gridAllegati_colFileName.Value.ToString).Replace("\"c, IO.Path.DirectorySeparatorChar))
+            Call New FunzioniComuni.GestioneWeb().ApriIndirizzo((ConfigurazioniSoftware.PercorsoFilesAllegati & gridAllegati_colFileName.Value.ToString).Replace("\"c, IO.Path.DirectorySeparatorChar))
         End If
     End Sub
 

@@ -110,6 +110,8 @@ Partial Public Class Gestione
         For Each Controllo As Control In New Control() {gridGestione, gridEntrate, panelSituazioneAnnuale, panelSituazioneMensile}
             Controllo.Visible = True
         Next
+        ' The totals panels are sized on their labels, which now hold the new figures.
+        Form_Resize(Nothing, Nothing)
     End Sub
 
     ''' <summary>
