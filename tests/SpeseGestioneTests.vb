@@ -322,6 +322,14 @@ Public Class SpeseGestioneTests
         Assert.False(frm.bSeleziona)
     End Sub
 
+    <Fact>
+    Public Sub HelpOpensTheExpenseManagementTopic()
+        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim frm = Apri(cfg, 2, 2025)
+        Assert.Equal(If(cfg.CurrentOptions.LinguaUtente = "ITALIANO", "#Gestione_Spese", "#Expense_Management"), ArchiviTests.Aiuto(frm))
+        frm.Close()
+    End Sub
+
     Private Shared Function Discendenti(c As Control) As List(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Discendenti(x))).ToList
     End Function

@@ -303,7 +303,7 @@ Partial Public Class ConfigurazioniSoftware
             End If
             If TypeOf Valore Is String AndAlso Tipo IsNot GetType(String) Then
                 If CStr(Valore).Length = 0 Then
-                    Valore = DBNull.Value
+                    Valore = If(TypeOf c Is MyNumericBox, CObj(0), DBNull.Value)
                 ElseIf Tipo.IsPrimitive OrElse Tipo Is GetType(Decimal) Then
                     Valore = Double.Parse(CStr(Valore), NumberStyles.Any, CultureInfo.CurrentCulture)
                 End If

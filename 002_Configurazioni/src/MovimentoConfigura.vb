@@ -78,9 +78,8 @@ Public Class MovimentiConfigura
     End Sub
 
     Public Overloads Function Load(ByVal TipoMovimento As Configurazioni.TipoMovimentoClass, Optional ByVal OrderBy As String = "") As List(Of Configurazioni.MovimentoConfiguratoClass)
-        ' The file is reloaded only while the table has no rows. Once the last row is removed,
-        ' each call reads the file again.
-        If dtArchivio Is Nothing OrElse dtArchivio.Rows.Count = 0 Then LoadTable()
+        ' The file is read only while the table has no columns yet.
+        If dtArchivio Is Nothing OrElse dtArchivio.Columns.Count = 0 Then LoadTable()
 
         Dim Lista As New List(Of Configurazioni.MovimentoConfiguratoClass)
 
@@ -114,7 +113,7 @@ Public Class MovimentiConfigura
         Return Lista
     End Function
     Public Function GetConfigurazioneRow(ByVal IDConfigurazione As Integer) As DataRow
-        If dtArchivio Is Nothing OrElse dtArchivio.Rows.Count = 0 Then LoadTable()
+        If dtArchivio Is Nothing OrElse dtArchivio.Columns.Count = 0 Then LoadTable()
 
         ' The live row is returned, not a copy, so changes to it are written by the next
         ' SaveTable. With duplicate codes only the first match is returned, and Nothing when

@@ -10,4 +10,19 @@ Public Class MyForm
     Public Sub New()
         KeyPreview = True
     End Sub
+
+    ''' <summary>
+    ''' After Load the form is widened where its toolbar buttons would not fit beside the clock and
+    ''' the navigation buttons.
+    ''' </summary>
+    Protected Overrides Sub OnLoad(e As EventArgs)
+        MyBase.OnLoad(e)
+        For Each Barra As MyBubbleBar In Controls.OfType(Of MyBubbleBar)()
+            Dim Larghezza As Integer = Barra.Controls.Cast(Of Control)().Sum(Function(c) c.Width) + Barra.MenuBarTab.Buttons.Count * (Barra.ImageSizeLarge.Width + 4)
+            If ClientSize.Width < Larghezza Then
+                ClientSize = New Drawing.Size(Larghezza, ClientSize.Height)
+                CenterToScreen()
+            End If
+        Next
+    End Sub
 End Class

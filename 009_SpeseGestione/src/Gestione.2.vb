@@ -418,9 +418,8 @@ Partial Public Class Gestione
 			.Font = lblEntrate.Font
 			.AutoSize = True
 			.IsMultiLine = False
-			' The caption is built once, at load, with today's date in both date slots. It is not
-			' refreshed if the form stays open past midnight. The same holds for the other yearly
-			' captions.
+			' Today's date fills both date slots until VisualizzaSituazioneAnnoInCorso writes the
+			' period of the month shown into this and the other yearly captions.
 			.Text = ConfigurazioniSoftware.DescrizioniInLingua(777) & " " & ConfigurazioniSoftware.DescrizioniInLingua(775) & " " & Now.Date.ToShortDateString & " " &
 			   ConfigurazioniSoftware.DescrizioniInLingua(776) & " " & Now.Date.ToShortDateString & " (" & ConfigurazioniSoftware.CurrentOptions.Valuta & ")"
 			.BackgroundStyle.TextAlignment = eStyleTextAlignment.Center
