@@ -5,11 +5,6 @@ Imports Xunit
 ''' <summary>001 Gestione archivi, aperta come dal lanciatore (GestioneArchivi dato, non ancora letto).</summary>
 Public Class ArchiviTests
 
-    Friend Shared Function NuovaConfigurazione() As ConfigurazioniSoftware
-        Call New FunzioniComuni.GestioneFiles().Directory.Delete(New ConfigurazioniSoftware().MainDirectory)
-        Return New ConfigurazioniSoftware
-    End Function
-
     Friend Shared Function Campo(Of T)(frm As Object, Nome As String) As T
         Return CType(frm.GetType().GetField(Nome, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm), T)
     End Function
@@ -59,7 +54,7 @@ Public Class ArchiviTests
 
     <Fact>
     Public Sub NewArchivesTakeNextIdAndAreWrittenOnClose()
-        Dim cfg As ConfigurazioniSoftware = NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Using d As New ChiudiDialoghi()
             Dim frm = Apri(cfg)
             Crea(frm, "Casa")
@@ -74,7 +69,7 @@ Public Class ArchiviTests
 
     <Fact>
     Public Sub MovesBrowseByIdAndRenameKeepsId()
-        Dim cfg As ConfigurazioniSoftware = NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Using New ChiudiDialoghi()
             Dim frm = Apri(cfg)
             Assert.Equal(cfg.DescrizioniInLingua(752), Descrizione(frm).Text)
@@ -95,7 +90,7 @@ Public Class ArchiviTests
 
     <Fact>
     Public Sub HelpOpensTheTopicOfTheUserLanguage()
-        Dim cfg As ConfigurazioniSoftware = NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         cfg.CurrentOptions.LinguaUtente = "ITALIANO"
         Dim frm = Apri(cfg)
         Assert.Equal("#Gestione_Archivi", Aiuto(frm))
@@ -104,7 +99,7 @@ Public Class ArchiviTests
 
     <Fact>
     Public Sub AbbandonaRestoresTheStoredDescription()
-        Dim cfg As ConfigurazioniSoftware = NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Using New ChiudiDialoghi()
             Dim frm = Apri(cfg)
             Crea(frm, "Casa")
@@ -117,7 +112,7 @@ Public Class ArchiviTests
 
     <Fact>
     Public Sub DeleteRemovesArchiveAndItsFolderAndIdIsNotReused()
-        Dim cfg As ConfigurazioniSoftware = NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Cartella As String = cfg.MainDirectory & "\Dati1"
         IO.Directory.CreateDirectory(Cartella & "\2024")
         Using d As New ChiudiDialoghi(DialogResult.OK, DialogResult.OK, DialogResult.Yes)
@@ -136,7 +131,7 @@ Public Class ArchiviTests
 
     <Fact>
     Public Sub MainArchiveCannotBeDeleted()
-        Dim cfg As ConfigurazioniSoftware = NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Using d As New ChiudiDialoghi(DialogResult.Yes)
             Dim frm = Apri(cfg)
             Premi(frm, 24)
@@ -149,7 +144,7 @@ Public Class ArchiviTests
 
     <Fact>
     Public Sub EmptyOrDuplicateDescriptionIsRefused()
-        Dim cfg As ConfigurazioniSoftware = NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Using d As New ChiudiDialoghi()
             Dim frm = Apri(cfg)
             Crea(frm, "  ")

@@ -3,13 +3,6 @@ Imports Xunit
 
 Public Class AvvioTests
 
-    Private Shared Function NuovaInstallazione() As ConfigurazioniSoftware
-        Dim Files As New FunzioniComuni.GestioneFiles
-        Files.Directory.Delete(New ConfigurazioniSoftware().MainDirectory)
-        Files.File.Delete(New FunzioniComuni.GestioneSicurezza().SecurityFile)
-        Return New ConfigurazioniSoftware
-    End Function
-
     Private Shared Function Avvia() As Avvio.Avvio
         Using New ChiudiDialoghi(DialogResult.No, DialogResult.No)
             Return Avvio.Programma.Avvia()
@@ -18,7 +11,7 @@ Public Class AvvioTests
 
     <Fact>
     Public Sub FirstStartBeginsTheTrial()
-        NuovaInstallazione()
+        ConfigurazioniTests.NuovaConfigurazione()
         Using frm As Avvio.Avvio = Avvia()
             Dim cfg As ConfigurazioniSoftware = frm.ConfigurazioniSoftware
             Assert.True(IO.File.Exists(cfg.FileTrial))
@@ -30,7 +23,7 @@ Public Class AvvioTests
 
     <Fact>
     Public Sub ExpiredTrialLeavesOnlyReadOnlyJobs()
-        Dim cfg As ConfigurazioniSoftware = NuovaInstallazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Controllo As New Licenza With {.ConfigurazioniSoftware = cfg}
         Using New ChiudiDialoghi()
             Controllo.ControllaLicenza()
@@ -55,7 +48,7 @@ Public Class AvvioTests
 
     <Fact>
     Public Sub WrongPasswordEndsTheStart()
-        Dim cfg As ConfigurazioniSoftware = NuovaInstallazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         cfg.CurrentOptions.HasPassword = True
         cfg.CurrentOptions.Save()
         Dim Sicurezza As New FunzioniComuni.GestioneSicurezza
@@ -70,6 +63,29 @@ Public Class AvvioTests
                              End Sub
             Assert.Null(Avvio.Programma.Avvia())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub EachJobButtonOpensItsForm()
+        ConfigurazioniTests.NuovaConfigurazione()
+        Dim Aperti As New List(Of Form)
+        Using frm As Avvio.Avvio = Avvia()
+            frm.Show()
+            Application.DoEvents()
+            Using d As New ChiudiDialoghi()
+                d.AltroDialogo = Sub(f)
+                                     If Not Aperti.Contains(f) Then Aperti.Add(f)
+                                     f.Close()
+                                 End Sub
+                For Each Pulsante As MyBubbleBarButton In frm.Controls.OfType(Of MyBubbleBar)().First().MenuBarTab.Buttons.Cast(Of MyBubbleBarButton)().Take(9)
+                    Pulsante.PerformClick()
+                Next
+            End Using
+            frm.Close()
+        End Using
+        Assert.Equal({"SpeseGestione.Gestione", "SpeseGestione.InserimentoRapido", "SpeseControlla.Controlla", "SpeseConfigura.MovimentiRicorrenti", "SpeseConfigura.MovimentiRicorrenti",
+                      "VisualizzazioneAvanzata.Spese", "Archivi.Gestione", "Opzioni.Parametri", "Registrazione.Registrazione"}, Aperti.Select(Function(f) f.GetType().FullName))
+        Assert.Equal({CInt(TipoMovimentoClass.Spesa), CInt(TipoMovimentoClass.Entrata)}, Aperti.OfType(Of SpeseConfigura.MovimentiRicorrenti)().Select(Function(f) CInt(f.TipoMovimento)))
     End Sub
 
 End Class

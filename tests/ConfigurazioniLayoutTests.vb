@@ -42,7 +42,7 @@ Public Class ConfigurazioniLayoutTests
 
     <Fact>
     Public Sub LayoutPlacesRowsBelowTheToolbarWithTheirTexts()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Using frm As New Scheda(cfg)
             frm.Show()
             Application.DoEvents()
@@ -58,7 +58,7 @@ Public Class ConfigurazioniLayoutTests
 
     <Fact>
     Public Sub FillSaveAndClearRoundTripATypedRow()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim dt As DataTable = Tabella()
         Dim Origine As DataRow = dt.Rows.Add("Affitto", 450.5, New Date(2024, 5, 3), 2)
         Using frm As New Scheda(cfg)
@@ -77,7 +77,7 @@ Public Class ConfigurazioniLayoutTests
 
     <Fact>
     Public Sub SaveRefusesAnEmptyMandatoryField()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Riga As DataRow = Tabella().Rows.Add()
         Using frm As New Scheda(cfg), d As New ChiudiDialoghi()
             frm.Show()
@@ -90,7 +90,7 @@ Public Class ConfigurazioniLayoutTests
 
     <Fact>
     Public Sub HelpOpensTheTopicOfTheShippedPage()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Radice As String = SitoFinto.Radice
         If Not Environment.GetEnvironmentVariable("PATH").StartsWith(Radice & "/stubs/bin:") Then
             Environment.SetEnvironmentVariable("PATH", Radice & "/stubs/bin:" & Environment.GetEnvironmentVariable("PATH"))

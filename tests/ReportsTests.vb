@@ -53,7 +53,7 @@ Public Class ReportsTests
 
     <Fact>
     Public Sub MonthlyReportFromParametriStampaGroupsIncomesAndExpensesWithTotals()
-        Dim cfg = ArchiviTests.NuovaConfigurazione()
+        Dim cfg = ConfigurazioniTests.NuovaConfigurazione()
         Call New Configurazioni.Spese With {.ConfigurazioniSoftware = cfg}.Save({SpeseControllaTests.Spesa(New Date(2023, 3, 1), "Affitto", 600, "Casa", True),
                                                                                    SpeseControllaTests.Spesa(New Date(2023, 3, 10), "Luce", 80.5, "Casa", True)}.ToList)
         Call New Configurazioni.Entrate With {.ConfigurazioniSoftware = cfg}.Save({New EntrataClass With {.ID = -1, .Data = New Date(2023, 3, 27), .DataOld = New Date(2023, 3, 27), .Descrizione = "Stipendio", .Consuntivo = 1500}}.ToList)
@@ -72,7 +72,7 @@ Public Class ReportsTests
 
     <Fact>
     Public Sub AdvancedReportFromStampaListsTheItemByDateWithItsTotal()
-        Dim cfg = ArchiviTests.NuovaConfigurazione()
+        Dim cfg = ConfigurazioniTests.NuovaConfigurazione()
         Dim Spese = {SpeseControllaTests.Spesa(New Date(2023, 4, 10), "Luce", 20, "Casa", True), SpeseControllaTests.Spesa(New Date(2023, 3, 10), "Luce", 10.25, "Casa", False),
                      SpeseControllaTests.Spesa(New Date(2023, 3, 12), "Gas", 40, "Casa", True)}.ToList
         Call New Configurazioni.Spese With {.ConfigurazioniSoftware = cfg}.Save(Spese)
@@ -114,7 +114,7 @@ Public Class ReportsTests
 
     <Fact>
     Public Sub RecurringReportFromMovimentiRicorrentiListsBothKinds()
-        Dim cfg = ArchiviTests.NuovaConfigurazione()
+        Dim cfg = ConfigurazioniTests.NuovaConfigurazione()
         Ricorrenti(cfg, 1)
         Dim frm = Configura(cfg)
 
@@ -128,7 +128,7 @@ Public Class ReportsTests
 
     <Fact>
     Public Sub PdfButtonOfThePreviewWritesOnePagePerReportPage()
-        Dim cfg = ArchiviTests.NuovaConfigurazione()
+        Dim cfg = ConfigurazioniTests.NuovaConfigurazione()
         Ricorrenti(cfg, 100)
         Dim frm = Configura(cfg)
         Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), "Ricorrenti " & Guid.NewGuid.ToString & ".pdf")
@@ -171,7 +171,7 @@ Public Class ReportsTests
 
     <Fact>
     Public Sub DirectPrintWithoutPrinterEndsWithTheMessage()
-        Dim cfg = ArchiviTests.NuovaConfigurazione()
+        Dim cfg = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm As New SpeseGestione.ParametriStampa With {.ConfigurazioniSoftware = cfg, .OutputStampa = Reports.ReportConfig_New.valTipoDiStampa.Stampante, .MeseVisualizzato = 3, .AnnoVisualizzato = 2023}
         frm.Show()
         Application.DoEvents()

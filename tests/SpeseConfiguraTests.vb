@@ -32,7 +32,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub TwoExpensesAreWrittenOnClose()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Affitto", "500", "Casa")
         Crea(frm, "Luce", "80")
@@ -44,7 +44,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub MovesFollowDescriptionOrder()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Telefono", "30")
         Crea(frm, "Affitto", "500")
@@ -64,7 +64,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub DeleteIsWrittenOnClose()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Affitto", "500")
         Crea(frm, "Luce", "80")
@@ -79,7 +79,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub HelpOpensTheExpenseTopic()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         cfg.CurrentOptions.LinguaUtente = "ENGLISH"
         Dim frm = Apri(cfg, TipoMovimentoClass.Entrata)
         Assert.Equal("#Expense_Configuration", ArchiviTests.Aiuto(frm))
@@ -88,7 +88,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub VideoWritesPendingEntriesBeforeTheReport()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Affitto", "500")
         Dim Dialogo As Form = Nothing
@@ -108,7 +108,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub AbbandonaRestoresTheEntry()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Affitto", "500")
         Testo(frm, "txtImporto").Text = "1"
@@ -119,7 +119,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub TrovaLoadsThePickedEntry()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Telefono", "30")
         Crea(frm, "Affitto", "500")
@@ -141,7 +141,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub TrovaCancelledClosesTheForm()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Affitto", "500")
         Using d As New ChiudiDialoghi()
@@ -154,7 +154,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub IncomesAndExpensesShareTheFileButNotTheList()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Entrate = Apri(cfg, TipoMovimentoClass.Entrata)
         Crea(Entrate, "Stipendio", "2000")
         Entrate.Close()
@@ -167,7 +167,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub DuplicateDescriptionIsRefused()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Affitto", "500")
         Using d As New ChiudiDialoghi()
@@ -180,7 +180,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub RefusedSaveLeavesNoBlankRow()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Affitto", "500")
         ' la categoria resa obbligatoria: SalvataggioDati rifiuta il nuovo movimento senza
@@ -196,7 +196,7 @@ Public Class SpeseConfiguraTests
 
     <Fact>
     Public Sub ArchiveSwitchLoadsAndSavesThatArchive()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Elenco As New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}
         Elenco.dtArchivio.Rows.Add(1, "Casa al mare")
         Elenco.SaveTable()

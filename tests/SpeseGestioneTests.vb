@@ -62,7 +62,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub RecurringExpenseIsSetFromPlanSavedAndReloadedPaid()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Configura As New MovimentiConfigura With {.ConfigurazioniSoftware = cfg}
         Configura.LoadTable()
         Configura.dtArchivio.Rows.Add(TipoMovimentoClass.Spesa, 1, "Affitto", 500.0, "Casa", New Date(2025, 1, 5), RipetizioneMovimentoCalss.Mesi, 1, DataFineOpzioneClass.Nessuna, Nothing)
@@ -87,7 +87,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub TypedExpenseIsStoredUnpaidAndShownSoOnNextLoad()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg, 4, 2025)
         Digita(frm, "gridGestione", 0, "Giorno", "10")
         Assert.Equal(2, Campo(Of DataTable)(frm, "dtGestione").Rows.Count)
@@ -107,7 +107,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub DeletedRowIsRemovedOnSave()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Spesa(cfg, New Date(2025, 5, 2), "Luce", 80, True)
         Spesa(cfg, New Date(2025, 5, 9), "Gas", 40, True)
         Dim frm = Apri(cfg, 5, 2025)
@@ -122,7 +122,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub MonthlyAndYearlyTotalsAddUp()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim GestioneEntrate As New Entrate With {.ConfigurazioniSoftware = cfg}
         GestioneEntrate.SaveOne(New EntrataClass With {.Data = New Date(2025, 1, 27), .Descrizione = "Stipendio", .Consuntivo = 1000, .IsIncassata = True})
         GestioneEntrate.SaveOne(New EntrataClass With {.Data = New Date(2025, 2, 27), .Descrizione = "Rimborso", .Consuntivo = 200, .IsIncassata = False})
@@ -141,7 +141,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub NextMonthWrapsDecemberIntoJanuaryOfNextYear()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Spesa(cfg, New Date(2026, 1, 15), "Assicurazione", 300, False)
         Dim frm = Apri(cfg, 12, 2025)
         Campo(Of MyButton)(frm, "btnNextMonth").PerformClick()
@@ -153,7 +153,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub QuickEntryStoresSingleAndDoubleMovement()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Archivi As New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}
         Archivi.dtArchivio.Rows.Add(1, "Lavoro")
         Archivi.SaveTable()
@@ -179,7 +179,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub BalancesListEachMonthAndTheFirstQuarter()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Spesa(cfg, New Date(2025, 2, 3), "Gas", 40, True)
         Spesa(cfg, New Date(2025, 4, 3), "Luce", 60, True)
         Dim frm = Apri(cfg, 4, 2025)
@@ -197,7 +197,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub AttachmentIsCopiedAndListedOnNextLoad()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Spesa(cfg, New Date(2025, 7, 1), "Dentista", 90, True)
         Dim Origine As String = IO.Path.Combine(IO.Path.GetTempPath(), "ricevuta.txt")
         IO.File.WriteAllText(Origine, "ricevuta")
@@ -236,7 +236,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub AbandonDropsTheEditsAndSavesNothing()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg, 8, 2025)
         Digita(frm, "gridGestione", 0, "Giorno", "4")
         Digita(frm, "gridGestione", 0, "Consuntivo", "15")
@@ -249,7 +249,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub PrintOptionsOpenOnTheMonthShown()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg, 9, 2025)
         Dim Aperta As String = Nothing
         Using d As New ChiudiDialoghi()
@@ -266,7 +266,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub ExcelWritesBothGridsToAWorkbook()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Spesa(cfg, New Date(2025, 10, 2), "Luce", 80, True)
         Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), "mese.xlsx")
         IO.File.Delete(File)
@@ -288,7 +288,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub OptionsChangeTheCurrencyShown()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg, 11, 2025)
         Using d As New ChiudiDialoghi()
             d.AltroDialogo = Sub(f)
@@ -305,7 +305,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub ReadOnlyAttachmentsCanOnlyBeOpened()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm As New SpeseGestione.Allegati With {.ConfigurazioniSoftware = cfg, .CanEdit = False,
             .AllegatiList = New List(Of AllegatoMovimentoClass) From {New AllegatoMovimentoClass With {.Descrizione = "Ricevuta", .FileName = "r.txt"}}}
         frm.Show()
@@ -324,7 +324,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub HelpOpensTheExpenseManagementTopic()
-        Dim cfg As ConfigurazioniSoftware = ArchiviTests.NuovaConfigurazione()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg, 2, 2025)
         Assert.Equal(If(cfg.CurrentOptions.LinguaUtente = "ITALIANO", "#Gestione_Spese", "#Expense_Management"), ArchiviTests.Aiuto(frm))
         frm.Close()
