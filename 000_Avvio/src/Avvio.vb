@@ -63,7 +63,6 @@ Public Class Avvio
         End Using
         If IsDisposed Then Return
         If ConfigurazioniSoftware.CurrentOptions.IsLinguaModificata Then
-            ConfigurazioniSoftware.CaricaDescrizioni()
             ConfigurazioniSoftware.CurrentOptions.IsLinguaModificata = False
             ImpostaTitolo()
             For Each Pulsante As KeyValuePair(Of MyBubbleBarButton, Integer) In CodiciPulsanti

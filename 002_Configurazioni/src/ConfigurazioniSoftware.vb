@@ -119,11 +119,10 @@ Partial Public Class ConfigurazioniSoftware
 
 #Region "Metodi"
     ''' <summary>
-    ''' (Re)reads Testi.xml, shipped beside this assembly: one Testo element per code, with the
-    ''' Codice attribute and one attribute per language. The launcher calls it after a change of
-    ''' language, though DescrizioniInLingua already follows LinguaUtente.
+    ''' Reads Testi.xml, shipped beside this assembly: one Testo element per code, with the
+    ''' Codice attribute and one attribute per language.
     ''' </summary>
-    Public Sub CaricaDescrizioni()
+    Private Sub CaricaDescrizioni()
         Testi = New Dictionary(Of String, Dictionary(Of Integer, String))
         Dim Documento As New Xml.XmlDocument
         Documento.Load(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ConfigurazioniSoftware).Assembly.Location), "Testi.xml"))

@@ -20,6 +20,11 @@ Public Class MyForm
         For Each Barra As MyBubbleBar In Controls.OfType(Of MyBubbleBar)()
             Dim Larghezza As Integer = Barra.Controls.Cast(Of Control)().Sum(Function(c) c.Width) + Barra.MenuBarTab.Buttons.Count * (Barra.ImageSizeLarge.Width + 4)
             If ClientSize.Width < Larghezza Then
+                ' What stands in the right half (the clock) keeps its place at the right edge.
+                Dim Aggiunta As Integer = Larghezza - ClientSize.Width
+                For Each c As Control In Barra.Controls
+                    If c.Left + c.Width \ 2 >= Barra.Width \ 2 Then c.Left += Aggiunta
+                Next
                 ClientSize = New Drawing.Size(Larghezza, ClientSize.Height)
                 CenterToScreen()
             End If

@@ -216,7 +216,7 @@ Namespace DevComponents.DotNetBar
             Dim Sinistra As Integer = 0, Destra As Integer = Width
             For Each c As Control In Controls
                 If Not c.Visible Then Continue For
-                If c.Left < Width \ 2 Then Sinistra = Math.Max(Sinistra, c.Right) Else Destra = Math.Min(Destra, c.Left)
+                If c.Left + c.Width \ 2 < Width \ 2 Then Sinistra = Math.Max(Sinistra, c.Right) Else Destra = Math.Min(Destra, c.Left)
             Next
             Dim Passo As Integer = Math.Min(ImageSizeLarge.Width + 4, (Destra - Sinistra) \ Math.Max(1, Pulsanti.Count))
             Dim x As Integer = Sinistra + Math.Max(0, (Destra - Sinistra - Passo * Pulsanti.Count) \ 2)
@@ -300,6 +300,12 @@ Namespace DevComponents.DotNetBar.Controls
             SetStyle(ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw, True)
         End Sub
 
+        ''' <summary>An auto-sized label is as wide as TextRenderer draws its text, plus the left padding.</summary>
+        Protected Overrides Sub SetBoundsCore(x As Integer, y As Integer, width As Integer, height As Integer, specified As BoundsSpecified)
+            If AutoSize Then width = TextRenderer.MeasureText(Text, Font).Width + BackgroundStyle.PaddingLeft
+            MyBase.SetBoundsCore(x, y, width, height, specified)
+        End Sub
+
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             Dim s As ElementStyle = BackgroundStyle
             Dim r As New Rectangle(0, 0, Width - 1, Height - 1)
@@ -318,7 +324,7 @@ Namespace DevComponents.DotNetBar.Controls
                 End If
                 If s.Border = eStyleBorderType.Solid Then e.Graphics.DrawPath(Pens.DimGray, Percorso)
             End Using
-            Dim Flags As TextFormatFlags = TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPrefix Or TextFormatFlags.WordBreak
+            Dim Flags As TextFormatFlags = TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPrefix Or If(AutoSize, TextFormatFlags.SingleLine, TextFormatFlags.WordBreak)
             Flags = Flags Or If(s.TextAlignment = eStyleTextAlignment.Center, TextFormatFlags.HorizontalCenter, If(s.TextAlignment = eStyleTextAlignment.Far, TextFormatFlags.Right, TextFormatFlags.Left))
             Dim Testo As New Rectangle(s.PaddingLeft, s.PaddingTop, Width - s.PaddingLeft, Height - s.PaddingTop)
             TextRenderer.DrawText(e.Graphics, Text, Font, Testo, If(s.TextColor.IsEmpty, ForeColor, s.TextColor), Flags)
