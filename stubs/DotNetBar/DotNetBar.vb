@@ -300,11 +300,33 @@ Namespace DevComponents.DotNetBar.Controls
             SetStyle(ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw, True)
         End Sub
 
-        ''' <summary>An auto-sized label is as wide as TextRenderer draws its text, plus the left padding.</summary>
+        ''' <summary>Width last set on its own: an auto-sized label keeps it as its least width.</summary>
+        Private LarghezzaMinima As Integer
+        ''' <summary>Room left and right of the text.</summary>
+        Private Const Margine As Integer = 2
+
         Protected Overrides Sub SetBoundsCore(x As Integer, y As Integer, width As Integer, height As Integer, specified As BoundsSpecified)
-            If AutoSize Then width = TextRenderer.MeasureText(Text, Font).Width + BackgroundStyle.PaddingLeft
+            If AutoSize AndAlso specified = BoundsSpecified.Width Then LarghezzaMinima = width
             MyBase.SetBoundsCore(x, y, width, height, specified)
         End Sub
+
+        ''' <summary>An auto-sized label is as wide as its text is drawn, with the padding and margins.</summary>
+        Public Overrides Function GetPreferredSize(proposedSize As Size) As Size
+            Dim Misura As Size = MyBase.GetPreferredSize(proposedSize)
+            If AutoSize Then
+                Using Immagine As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(Immagine), f As StringFormat = Formato()
+                    Misura.Width = Math.Max(LarghezzaMinima, CInt(Math.Ceiling(g.MeasureString(Text, Font, PointF.Empty, f).Width)) + BackgroundStyle.PaddingLeft + 2 * Margine)
+                End Using
+            End If
+            Return Misura
+        End Function
+
+        Private Function Formato() As StringFormat
+            Dim f As New StringFormat With {.LineAlignment = StringAlignment.Center, .HotkeyPrefix = Drawing.Text.HotkeyPrefix.None}
+            f.Alignment = If(BackgroundStyle.TextAlignment = eStyleTextAlignment.Center, StringAlignment.Center, If(BackgroundStyle.TextAlignment = eStyleTextAlignment.Far, StringAlignment.Far, StringAlignment.Near))
+            If AutoSize Then f.FormatFlags = StringFormatFlags.NoWrap
+            Return f
+        End Function
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             Dim s As ElementStyle = BackgroundStyle
@@ -324,10 +346,10 @@ Namespace DevComponents.DotNetBar.Controls
                 End If
                 If s.Border = eStyleBorderType.Solid Then e.Graphics.DrawPath(Pens.DimGray, Percorso)
             End Using
-            Dim Flags As TextFormatFlags = TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPrefix Or If(AutoSize, TextFormatFlags.SingleLine, TextFormatFlags.WordBreak)
-            Flags = Flags Or If(s.TextAlignment = eStyleTextAlignment.Center, TextFormatFlags.HorizontalCenter, If(s.TextAlignment = eStyleTextAlignment.Far, TextFormatFlags.Right, TextFormatFlags.Left))
-            Dim Testo As New Rectangle(s.PaddingLeft, s.PaddingTop, Width - s.PaddingLeft, Height - s.PaddingTop)
-            TextRenderer.DrawText(e.Graphics, Text, Font, Testo, If(s.TextColor.IsEmpty, ForeColor, s.TextColor), Flags)
+            Dim Testo As New Rectangle(s.PaddingLeft + Margine, s.PaddingTop, Width - s.PaddingLeft - 2 * Margine, Height - s.PaddingTop)
+            Using Pennello As New SolidBrush(If(s.TextColor.IsEmpty, ForeColor, s.TextColor)), f As StringFormat = Formato()
+                e.Graphics.DrawString(Text, Font, Pennello, Testo, f)
+            End Using
         End Sub
     End Class
 
