@@ -9,29 +9,38 @@ Public Class ExcelTests
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Discendenti(x)))
     End Function
 
+    ''' <summary>Gives the file dialog f the file name and returns its button with that text (without "&").</summary>
+    Friend Shared Function DialogoFile(f As Form, NomeFile As String, Pulsante As String) As Button
+        Discendenti(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = NomeFile
+        Return Discendenti(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = Pulsante)
+    End Function
+
     ''' <summary>
-    ''' Clicks the form's Excel button, then Esporta in the ExportGrid it opens, and gives the file
-    ''' dialog a new file name, which is returned.
+    ''' Shows the form, clicks its Excel button, then Esporta in the ExportGrid it opens, and gives
+    ''' the file dialog a new file name, which is returned once the form is disposed.
     ''' </summary>
     Private Shared Function Esporta(frm As Form, cfg As ConfigurazioniSoftware) As String
         Dim NomeFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString & ".xlsx")
         Dim Fatti As New List(Of Form)
-        Dim Pulsante As MyBubbleBarButton = ArchiviTests.Barra(frm).MenuBarTab.Buttons.Cast(Of MyBubbleBarButton)().First(Function(b) b.TooltipText = cfg.DescrizioniInLingua(97))
-        Using d As New ChiudiDialoghi()
-            d.AltroDialogo = Sub(f)
-                                 If Fatti.Contains(f) Then Return
-                                 Fatti.Add(f)
-                                 Dim Conferma As Button
-                                 If TypeOf f Is Excel.ExportGrid Then
-                                     Conferma = f.Controls.OfType(Of MyButton)().First(Function(b) b.Text = cfg.DescrizioniInLingua(97))
-                                 Else
-                                     Discendenti(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = NomeFile
-                                     Conferma = Discendenti(f).OfType(Of Button)().First(Function(b) b.Text = "Save")
-                                 End If
-                                 f.BeginInvoke(New Action(AddressOf Conferma.PerformClick))
-                             End Sub
-            Pulsante.PerformClick()
-            Assert.Equal({cfg.DescrizioniInLingua(887)}, d.Messaggi)
+        Using frm
+            frm.Show()
+            Application.DoEvents()
+            Dim Pulsante As MyBubbleBarButton = ArchiviTests.Barra(frm).MenuBarTab.Buttons.Cast(Of MyBubbleBarButton)().First(Function(b) b.TooltipText = cfg.DescrizioniInLingua(97))
+            Using d As New ChiudiDialoghi()
+                d.AltroDialogo = Sub(f)
+                                     If Fatti.Contains(f) Then Return
+                                     Fatti.Add(f)
+                                     Dim Conferma As Button
+                                     If TypeOf f Is Excel.ExportGrid Then
+                                         Conferma = f.Controls.OfType(Of MyButton)().First(Function(b) b.Text = cfg.DescrizioniInLingua(97))
+                                     Else
+                                         Conferma = DialogoFile(f, NomeFile, "Save")
+                                     End If
+                                     f.BeginInvoke(New Action(AddressOf Conferma.PerformClick))
+                                 End Sub
+                Pulsante.PerformClick()
+                Assert.Equal({cfg.DescrizioniInLingua(887)}, d.Messaggi)
+            End Using
         End Using
         Return NomeFile
     End Function
@@ -42,12 +51,7 @@ Public Class ExcelTests
         cfg.CurrentOptions.Excel_BordiColore = Color.Red.ToArgb.ToString
         Call New Spese With {.ConfigurazioniSoftware = cfg}.SaveOne(New SpesaClass With {.Data = Today, .DataOld = Today, .Codice = 7, .Descrizione = "Affitto",
                                                                                             .Consuntivo = 450.5, .Categoria = "", .Allegati = New List(Of AllegatoMovimentoClass)})
-        Dim NomeFile As String
-        Using frm As New SpeseControlla.Controlla With {.ConfigurazioniSoftware = cfg}
-            frm.Show()
-            Application.DoEvents()
-            NomeFile = Esporta(frm, cfg)
-        End Using
+        Dim NomeFile As String = Esporta(New SpeseControlla.Controlla With {.ConfigurazioniSoftware = cfg}, cfg)
 
         Using Cartella As New XLWorkbook(NomeFile)
             Dim Foglio As IXLWorksheet = Cartella.Worksheet(1)
@@ -72,13 +76,8 @@ Public Class ExcelTests
     <Fact>
     Public Sub SaldiExportsEverySplitAndLeavesOutTheRealColumnsItHides()
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
-        Dim NomeFile As String
-        Using frm As New SpeseGestione.Saldi With {.ConfigurazioniSoftware = cfg, .MeseVisualizzato = 1, .AnnoVisualizzato = 2026,
-                                                   .EntrateMensileTotale = 1000, .SpeseMensileTotale = 400, .EntrateMensileReale = 1000, .SpeseMensileReale = 400}
-            frm.Show()
-            Application.DoEvents()
-            NomeFile = Esporta(frm, cfg)
-        End Using
+        Dim NomeFile As String = Esporta(New SpeseGestione.Saldi With {.ConfigurazioniSoftware = cfg, .MeseVisualizzato = 1, .AnnoVisualizzato = 2026,
+                                                   .EntrateMensileTotale = 1000, .SpeseMensileTotale = 400, .EntrateMensileReale = 1000, .SpeseMensileReale = 400}, cfg)
 
         Using Cartella As New XLWorkbook(NomeFile)
             Dim Foglio As IXLWorksheet = Cartella.Worksheet(1)

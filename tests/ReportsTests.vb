@@ -145,14 +145,7 @@ Public Class ReportsTests
                                                                          f.Close()
                                                                      End Sub))
                                  ElseIf f.Text = cfg.DescrizioniInLingua(789) Then
-                                     ' Mono's SaveFileDialog: the file name box is the combo left empty.
-                                     Dim Controlli As New List(Of Control)({f})
-                                     For i As Integer = 0 To Integer.MaxValue
-                                         If i >= Controlli.Count Then Exit For
-                                         Controlli.AddRange(Controlli(i).Controls.Cast(Of Control))
-                                     Next
-                                     Controlli.OfType(Of ComboBox).First(Function(c) c.Text = "").Text = File
-                                     Controlli.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+                                     ExcelTests.DialogoFile(f, File, "Save").PerformClick()
                                  End If
                              End Sub
             ArchiviTests.Premi(frm, 26)

@@ -216,9 +216,7 @@ Public Class SpeseGestioneTests
                                      End If
                                  ElseIf Passo = 1 Then
                                      Passo = 2
-                                     Dim Controlli = Discendenti(f)
-                                     Controlli.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = Origine
-                                     Controlli.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
+                                     ExcelTests.DialogoFile(f, Origine, "Open").PerformClick()
                                  End If
                              End Sub
             Clic(frm, "gridGestione", 0, "AllegatiBtn")
@@ -273,9 +271,7 @@ Public Class SpeseGestioneTests
         Dim frm = Apri(cfg, 10, 2025)
         Using d As New ChiudiDialoghi()
             d.AltroDialogo = Sub(f)
-                                 Dim Controlli = Discendenti(f)
-                                 Controlli.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = File
-                                 Controlli.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
+                                 ExcelTests.DialogoFile(f, File, "Save").PerformClick()
                              End Sub
             ArchiviTests.Premi(frm, 97)
         End Using
@@ -329,9 +325,5 @@ Public Class SpeseGestioneTests
         Assert.Equal(If(cfg.CurrentOptions.LinguaUtente = "ITALIANO", "#Gestione_Spese", "#Expense_Management"), ArchiviTests.Aiuto(frm))
         frm.Close()
     End Sub
-
-    Private Shared Function Discendenti(c As Control) As List(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Discendenti(x))).ToList
-    End Function
 
 End Class

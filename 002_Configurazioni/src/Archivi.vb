@@ -29,11 +29,7 @@ Public Class Archivi
     End Property
 
     Public Sub SaveTable()
-        Dim dsTemp As New DataSet
-        dsTemp.Tables.Add(dtArchivio)
-        dsTemp.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-        dsTemp.Tables.Clear()
-        dsTemp.Dispose()
+        ConfigurazioniSoftware.SalvaXml(dtArchivio, FileArchivio)
     End Sub
 
     ''' <summary>

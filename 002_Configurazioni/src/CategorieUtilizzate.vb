@@ -42,11 +42,7 @@ Public MustInherit Class CategorieUtilizzate(Of TCategoria As {CategoriaUtilizza
     End Function
 
     Public Sub SaveTable()
-        Dim dsTemp As New DataSet
-        dsTemp.Tables.Add(dtArchivio)
-        dsTemp.WriteXml(FileArchivio, XmlWriteMode.WriteSchema)
-        dsTemp.Tables.Clear()
-        dsTemp.Dispose()
+        ConfigurazioniSoftware.SalvaXml(dtArchivio, FileArchivio)
     End Sub
 
     ''' <summary>
@@ -54,11 +50,12 @@ Public MustInherit Class CategorieUtilizzate(Of TCategoria As {CategoriaUtilizza
     ''' </summary>
     Protected Sub AddCategoria(ByVal Categoria As String)
         If dtArchivio.Columns.Count = 0 Then LoadTable()
-        If Categoria.TrimEnd.Length = 0 Then Exit Sub
+        Dim Nome As String = Categoria.TrimEnd
+        If Nome.Length = 0 Then Exit Sub
 
-        Dim Trovate As DataRow() = dtArchivio.Select("Categoria = '" & Categoria.TrimEnd.Replace("'", "''") & "'")
+        Dim Trovate As DataRow() = dtArchivio.Select("Categoria = '" & Nome.Replace("'", "''") & "'")
         If Trovate.Length = 0 Then
-            dtArchivio.Rows.Add(Categoria.TrimEnd, 1)
+            dtArchivio.Rows.Add(Nome, 1)
         Else
             Trovate(0)("Ricorrenze") = If(Trovate(0)("Ricorrenze") Is DBNull.Value, 0, CInt(Trovate(0)("Ricorrenze"))) + 1
         End If

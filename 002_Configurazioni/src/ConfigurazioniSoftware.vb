@@ -156,6 +156,15 @@ Partial Public Class ConfigurazioniSoftware
         End Using
     End Sub
 
+    ''' <summary>Writes one table with its schema, as FastOpenXml reads it back.</summary>
+    Public Sub SalvaXml(ByVal Tabella As DataTable, ByVal NomeFile As String)
+        Dim dsTemp As New DataSet
+        dsTemp.Tables.Add(Tabella)
+        dsTemp.WriteXml(NomeFile, XmlWriteMode.WriteSchema)
+        dsTemp.Tables.Clear()
+        dsTemp.Dispose()
+    End Sub
+
     ''' <summary>
     ''' Thousands separator and CurrentOptions.Decimali decimals, e.g. "#,##0.00": the text parses
     ''' back with Double.Parse in the current culture.

@@ -34,7 +34,6 @@ Public Class ExportGrid
         btnEsporta.Location = New Point(20, 20)
         btnAnnulla.Location = New Point(btnEsporta.Right + 10, 20)
         FormBorderStyle = FormBorderStyle.FixedDialog
-        MaximizeBox = False
         MinimizeBox = False
         ClientSize = New Size(btnAnnulla.Right + 20, btnAnnulla.Bottom + 20)
         CenterToScreen()
