@@ -88,4 +88,22 @@ Public Class AvvioTests
         Assert.Equal({CInt(TipoMovimentoClass.Spesa), CInt(TipoMovimentoClass.Entrata)}, Aperti.OfType(Of SpeseConfigura.MovimentiRicorrenti)().Select(Function(f) CInt(f.TipoMovimento)))
     End Sub
 
+    <Fact>
+    Public Sub LauncherComesBackAfterADialogThatDisposesItself()
+        ConfigurazioniTests.NuovaConfigurazione()
+        Using frm As Avvio.Avvio = Avvia()
+            frm.Show()
+            Application.DoEvents()
+            Dim Pulsanti As List(Of MyBubbleBarButton) = frm.Controls.OfType(Of MyBubbleBar)().First().MenuBarTab.Buttons.Cast(Of MyBubbleBarButton)().ToList()
+            Using d As New ChiudiDialoghi()
+                d.AltroDialogo = Sub(f) ArchiviTests.Campo(Of MyButton)(f, "btnAnnulla").PerformClick()
+                Pulsanti(8).PerformClick()
+            End Using
+            Assert.True(frm.Enabled)
+            Pulsanti.Last().PerformClick()
+            Application.DoEvents()
+            Assert.True(frm.IsDisposed)
+        End Using
+    End Sub
+
 End Class

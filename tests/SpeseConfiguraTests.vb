@@ -110,10 +110,13 @@ Public Class SpeseConfiguraTests
     Public Sub AbbandonaRestoresTheEntry()
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
-        Crea(frm, "Affitto", "500")
+        Crea(frm, "Affitto", "500", "Casa")
+        Crea(frm, "Luce", "80")
+        ArchiviTests.Barra(frm).tlbBtnPrimo.PerformClick()
         Testo(frm, "txtImporto").Text = "1"
         ArchiviTests.Premi(frm, 23)
         Assert.Equal("500", Testo(frm, "txtImporto").Text)
+        Assert.Equal("Casa", Testo(frm, "cmbCategoria").Text)
         frm.Close()
     End Sub
 

@@ -140,6 +140,37 @@ Public Class SpeseGestioneTests
     End Sub
 
     <Fact>
+    Public Sub TotalBoxesShowTheWholeAmounts()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
+        Dim GestioneEntrate As New Entrate With {.ConfigurazioniSoftware = cfg}
+        For Mese As Integer = 2 To 3
+            GestioneEntrate.SaveOne(New EntrataClass With {.Data = New Date(2025, Mese, 27), .Descrizione = "Stipendio", .Consuntivo = 12345.67, .IsIncassata = True})
+            Spesa(cfg, New Date(2025, Mese, 3), "Affitto", 3600, True)
+        Next
+        Dim frm = Apri(cfg, 3, 2025)
+        For Each Nome As String In {"txtTotaleEntrateAnnuali", "txtTotaleIncassatoAnnuale", "txtTotaleSpeseAnnuali", "txtTotalePagatoAnnuale", "txtTotaleEntrate", "txtTotaleIncassato", "txtTotaleMensile", "txtTotalePagato"}
+            Dim Casella As MyLabel = Campo(Of MyLabel)(frm, Nome)
+            Assert.Contains(Casella.Text, {Importo(cfg, 12345.67), Importo(cfg, 3600)})
+            Assert.InRange(TextRenderer.MeasureText(Casella.Text, Casella.Font).Width, 1, Casella.ClientSize.Width)
+        Next
+        frm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ArchiveChosenIsOpenedAtTheNextStart()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
+        Dim Archivi As New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}
+        Archivi.dtArchivio.Rows.Add(1, "Lavoro")
+        Archivi.SaveTable()
+        Dim frm = Apri(cfg, 3, 2025)
+        Campo(Of MyComboBox)(frm, "cmbArchivioCorrente").SelectedValue = 1
+        frm.Close()
+        Dim NuovoAvvio As New ConfigurazioniSoftware
+        Assert.Equal(1, NuovoAvvio.CurrentArchiveID)
+        Assert.EndsWith("\Dati1\", NuovoAvvio.PercorsoFilesDB)
+    End Sub
+
+    <Fact>
     Public Sub NextMonthWrapsDecemberIntoJanuaryOfNextYear()
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Spesa(cfg, New Date(2026, 1, 15), "Assicurazione", 300, False)

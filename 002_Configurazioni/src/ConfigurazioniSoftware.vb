@@ -34,7 +34,8 @@ Partial Public Class ConfigurazioniSoftware
     Public Property frmAvvio As Form
 
     ''' <summary>
-    ''' The archive in use; it is also kept as ArchivioLast, saved with the options.
+    ''' The archive in use; it is also kept as ArchivioLast, and the options are saved when that
+    ''' changes, so the next start opens it.
     ''' </summary>
     Public Property CurrentArchiveID As Integer
         Get
@@ -42,7 +43,9 @@ Partial Public Class ConfigurazioniSoftware
         End Get
         Set(value As Integer)
             _CurrentArchiveID = value
+            If CurrentOptions.ArchivioLast = value Then Return
             CurrentOptions.ArchivioLast = value
+            CurrentOptions.Save()
         End Set
     End Property
 

@@ -7,8 +7,27 @@ Imports System.Windows.Forms
 Public Class MyForm
     Inherits Form
 
+    ''' <summary>True from the start of a close that is not cancelled.</summary>
+    Private Chiusura As Boolean
+
     Public Sub New()
         KeyPreview = True
+    End Sub
+
+    Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
+        Chiusura = True
+        MyBase.OnFormClosing(e)
+        Chiusura = Not e.Cancel
+    End Sub
+
+    ''' <summary>
+    ''' Mono enables the forms behind a modal form again only when it is closed, so a modal form
+    ''' disposed without a close is closed first; its FormClosing handlers that dispose it do not
+    ''' close it again.
+    ''' </summary>
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing AndAlso Modal AndAlso Not Chiusura Then Close()
+        MyBase.Dispose(disposing)
     End Sub
 
     ''' <summary>

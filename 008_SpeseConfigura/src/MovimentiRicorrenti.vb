@@ -746,6 +746,10 @@ Public Class MovimentiRicorrenti
                 End If
 
                 cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                ' Categoria has no DataField and the archive restore empties it: copied by hand.
+                If txtCodice.Text.Length > 0 AndAlso RowArchivio.Item("Categoria") IsNot System.DBNull.Value Then
+                    cmbCategoria.Text = RowArchivio.Item("Categoria").ToString
+                End If
 
                 bModifica = False
                 Me.Cursor = Cursors.Default

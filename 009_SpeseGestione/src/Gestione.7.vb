@@ -112,6 +112,23 @@ Partial Public Class Gestione
         Next
         ' The totals panels are sized on their labels, which now hold the new figures.
         Form_Resize(Nothing, Nothing)
+        AdattaCaratteriTotali()
+    End Sub
+
+    ''' <summary>
+    ''' The total boxes keep the width Form_Resize gives them. The totals' font is drawn here by a
+    ''' wider face than the one that width was made for, so in these boxes it is made as much
+    ''' smaller as an amount up to 99,999.99 needs to be shown whole.
+    ''' </summary>
+    Private Sub AdattaCaratteriTotali()
+        Dim Campione As String = (99999.99).ToString(ConfigurazioniSoftware.GetFormatoNumeri())
+        Dim Caratteri As Font = lblEntrate.Font
+        While Caratteri.Size > 1 AndAlso TextRenderer.MeasureText(Campione, Caratteri).Width > txtTotaleEntrate.ClientSize.Width
+            Caratteri = New Font(Caratteri.FontFamily, Caratteri.Size - 0.5F, Caratteri.Style, Caratteri.Unit)
+        End While
+        For Each Casella As MyLabel In {txtTotaleEntrate, txtTotaleIncassato, txtTotaleMensile, txtTotalePagato, txtTotaleEntrateAnnuali, txtTotaleIncassatoAnnuale, txtTotaleSpeseAnnuali, txtTotalePagatoAnnuale}
+            Casella.Font = Caratteri
+        Next
     End Sub
 
     ''' <summary>
