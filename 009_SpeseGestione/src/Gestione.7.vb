@@ -116,9 +116,10 @@ Partial Public Class Gestione
     End Sub
 
     ''' <summary>
-    ''' The total boxes keep the width Form_Resize gives them. The totals' font is drawn here by a
-    ''' wider face than the one that width was made for, so in these boxes it is made as much
-    ''' smaller as an amount up to 99,999.99 needs to be shown whole.
+    ''' The total boxes keep the width Form_Resize gives them, which grows with the screen width
+    ''' while the totals' font grows with its height, and a wider face is drawn where Trebuchet MS
+    ''' is missing: in these boxes the font is made as much smaller as an amount up to 99,999.99
+    ''' needs to be shown whole.
     ''' </summary>
     Private Sub AdattaCaratteriTotali()
         Dim Campione As String = (99999.99).ToString(ConfigurazioniSoftware.GetFormatoNumeri())
