@@ -57,11 +57,13 @@ Public Class ArchiviTests
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Using d As New ChiudiDialoghi()
             Dim frm = Apri(cfg)
+            Dim Orologio As Timer = Campo(Of Timer)(Barra(frm), "Timer1")
             Crea(frm, "Casa")
             Crea(frm, "Lavoro")
             Assert.False(IO.File.Exists(cfg.PercorsoFilesXML & "Archivi.xml"))
             Premi(frm, 9)
             Assert.True(frm.IsDisposed)
+            Assert.False(Orologio.Enabled)
             Assert.Equal({cfg.DescrizioniInLingua(887), cfg.DescrizioniInLingua(887)}, d.Messaggi)
         End Using
         Assert.Equal("0=" & cfg.DescrizioniInLingua(752) & ",1=Casa,2=Lavoro", Salvati(cfg))

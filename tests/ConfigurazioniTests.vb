@@ -91,6 +91,53 @@ Public Class ConfigurazioniTests
     End Sub
 
     <Fact>
+    Public Sub EntrateSaveKeepsIdsUniqueInEachMonth()
+        Dim Gestore As New Entrate With {.ConfigurazioniSoftware = NuovaConfigurazione()}
+        Dim Nuova = Function(Mese As Integer, Descrizione As String) New EntrataClass With {.ID = -1, .Data = New Date(2024, Mese, 5), .DataOld = New Date(2024, Mese, 5), .Descrizione = Descrizione}
+        Gestore.Save({Nuova(6, "A"), Nuova(6, "B")}.ToList)
+        Gestore.Save({Nuova(6, "C"), Nuova(7, "D"), Nuova(6, "E")}.ToList)
+        Assert.Equal({1, 2, 3, 4}, Gestore.Load(6, 2024, 6, 2024).Select(Function(e) e.ID).OrderBy(Function(i) i))
+    End Sub
+
+    ''' <summary>Writes a file of an older release: one table with only the given columns and rows.</summary>
+    Private Shared Sub FileVecchio(Percorso As String, Colonne As String(), ParamArray Righe As Object()())
+        Dim Tabella As New DataTable("Vecchia")
+        For Each Colonna As String In Colonne
+            Tabella.Columns.Add(Colonna, If(Colonna = "Giorno", GetType(Integer), GetType(String)))
+        Next
+        For Each Riga As Object() In Righe
+            Tabella.Rows.Add(Riga)
+        Next
+        Dim Dati As New DataSet
+        Dati.Tables.Add(Tabella)
+        Dati.WriteXml(Percorso, XmlWriteMode.WriteSchema)
+    End Sub
+
+    <Fact>
+    Public Sub MonthFilesWithoutIdsGetThemOnLoad()
+        Dim Configurazione = NuovaConfigurazione()
+        IO.Directory.CreateDirectory(Configurazione.PercorsoFilesDB & "2024")
+        FileVecchio(Configurazione.PercorsoFilesDB & "2024\GestioneSpese 03.xml", {"Giorno", "Spesa"}, {1, "Pane"}, {2, "Latte"})
+        FileVecchio(Configurazione.PercorsoFilesDB & "2024\GestioneEntrate 03.xml", {"Giorno", "Entrata"}, {1, "Stipendio"}, {2, "Bonus"})
+        Assert.Equal({1, 2}, New Spese With {.ConfigurazioniSoftware = Configurazione}.Load(3, 2024, 3, 2024, True, False).Select(Function(s) s.ID).OrderBy(Function(i) i))
+        Assert.Equal({1, 2}, New Entrate With {.ConfigurazioniSoftware = Configurazione}.Load(3, 2024, 3, 2024).Select(Function(e) e.ID).OrderBy(Function(i) i))
+    End Sub
+
+    <Fact>
+    Public Sub OldUsedListsAreRebuiltFromTheMonths()
+        Dim Configurazione = NuovaConfigurazione()
+        Call New Spese With {.ConfigurazioniSoftware = Configurazione}.Save({Spesa(New Date(2024, 3, 1), "Pane", Categoria:="Cibo"), Spesa(New Date(2024, 4, 1), "Pane", Categoria:="Cibo")}.ToList)
+        Call New Entrate With {.ConfigurazioniSoftware = Configurazione}.Save({New EntrataClass With {.ID = -1, .Data = New Date(2024, 3, 5), .DataOld = New Date(2024, 3, 5), .Descrizione = "Stipendio", .Categoria = "Lavoro"}}.ToList)
+        FileVecchio(Configurazione.PercorsoFilesDB & "SpeseUtilizzate.xml", {"Spesa"}, {"Vecchia"})
+        FileVecchio(Configurazione.PercorsoFilesDB & "EntrateUtilizzate.xml", {"Entrata"}, {"Vecchia"})
+
+        Dim Pane = Assert.Single(New SpeseUtilizzate With {.ConfigurazioniSoftware = Configurazione}.Load())
+        Assert.Equal({"Pane", "Cibo", "2"}, {Pane.Descrizione, Pane.Categoria, Pane.Ricorrenze.ToString})
+        Dim Stipendio = Assert.Single(New EntrateUtilizzate With {.ConfigurazioniSoftware = Configurazione}.Load())
+        Assert.Equal({"Stipendio", "Lavoro", "1"}, {Stipendio.Descrizione, Stipendio.Categoria, Stipendio.Ricorrenze.ToString})
+    End Sub
+
+    <Fact>
     Public Sub EntrateFilterKeepsCashedAndPlannedIncome()
         Dim Configurazione = NuovaConfigurazione()
         Dim Gestore As New Entrate With {.ConfigurazioniSoftware = Configurazione}
@@ -127,6 +174,8 @@ Public Class ConfigurazioniTests
         Usate.LoadTable()
         Usate.AddRicorrenza({New EntrataClass With {.Descrizione = "Stipendio", .Codice = 3}, New EntrataClass With {.Descrizione = "Stipendio"}}.ToList)
         Assert.Equal(2, Assert.Single(Usate.Load()).Ricorrenze)
+        Usate.AddRicorrenza({New EntrataClass With {.Descrizione = " Bonus"}, New EntrataClass With {.Descrizione = " Bonus"}}.ToList)
+        Assert.Equal(2, Usate.Load().Count)
     End Sub
 
     <Fact>
@@ -283,6 +332,19 @@ Public Class ConfigurazioniTests
             Assert.Empty(Codici.Where(Function(n) Configurazione.DescrizioniInLingua(n).Length = 0))
             Assert.All({61, 62, 766, 767}, Sub(n) Assert.EndsWith("(€)", Configurazione.DescrizioniInLingua(n)))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub NewInstallationTakesTheLanguageOfTheCulture()
+        Dim Cultura As CultureInfo = CultureInfo.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("de")
+            Assert.Equal("ENGLISH", NuovaConfigurazione().CurrentOptions.LinguaUtente)
+            Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("it-IT")
+            Assert.Equal("ITALIANO", NuovaConfigurazione().CurrentOptions.LinguaUtente)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Cultura
+        End Try
     End Sub
 
     <Fact>

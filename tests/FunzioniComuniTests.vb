@@ -7,12 +7,12 @@ Public Class FunzioniComuniTests
     Public Sub PasswordRoundTrip()
         Dim Scrittura As New GestioneSicurezza
         Scrittura.DecryptFile()
-        Scrittura.dtArchivio.Rows(0).Item("Password") = "Segreta!1"
+        Scrittura.dtArchivio.Rows(0).Item("Password") = "Segretà!1"
         Scrittura.EncryptFile()
 
         Dim Lettura As New GestioneSicurezza
         Lettura.DecryptFile()
-        Assert.Equal("Segreta!1", Lettura.dtArchivio.Rows(0).Item("Password"))
+        Assert.Equal("Segretà!1", Lettura.dtArchivio.Rows(0).Item("Password"))
     End Sub
 
     <Fact>

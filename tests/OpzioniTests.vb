@@ -22,6 +22,7 @@ Public Class OpzioniTests
         Dim Altra As String = If(cfg.CurrentOptions.LinguaUtente = "ITALIANO", "ENGLISH", "ITALIANO")
         ArchiviTests.Campo(Of MyComboBox)(frm, "cmbLingua").SelectedValue = Altra
         ArchiviTests.Campo(Of MyTextBox)(frm, "txtValuta").Text = "USD"
+        ArchiviTests.Campo(Of MyTextBox)(frm, "txtDecimali").Text = ""
         ArchiviTests.Campo(Of MyButton)(frm, "btnOK").PerformClick()
 
         Assert.True(frm.IsDisposed)
@@ -30,6 +31,7 @@ Public Class OpzioniTests
         Riletti.Load()
         Assert.Equal(Altra, Riletti.LinguaUtente)
         Assert.Equal("USD", Riletti.Valuta)
+        Assert.Equal(0, Riletti.Decimali)
     End Sub
 
     <Fact>

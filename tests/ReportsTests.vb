@@ -163,6 +163,17 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
+    Public Sub PdfModeWritesTheReportToFileName()
+        Dim cfg = ConfigurazioniTests.NuovaConfigurazione()
+        Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString & ".pdf")
+        Using frm As New Reports.ReportConfig_New With {.ConfigurazioniSoftware = cfg, .ReportName = "Spese configurazione", .GestioneSpeseConfigura = Ricorrenti(cfg, 1),
+                                                        .TipoDiStampa = Reports.ReportConfig_New.valTipoDiStampa.Pdf, .FileName = File}
+            frm.ShowDialog()
+        End Using
+        Assert.Contains("|Affitto 1|", Assert.Single(Pagine(File)))
+    End Sub
+
+    <Fact>
     Public Sub DirectPrintWithoutPrinterEndsWithTheMessage()
         Dim cfg = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm As New SpeseGestione.ParametriStampa With {.ConfigurazioniSoftware = cfg, .OutputStampa = Reports.ReportConfig_New.valTipoDiStampa.Stampante, .MeseVisualizzato = 3, .AnnoVisualizzato = 2023}

@@ -353,7 +353,7 @@ Public Class Gestione
                         Exit Sub
                     End If
                 Else
-                    If ConfigurazioniSoftware.SalvataggioDati(Me, RowArchivio) Then bModifica = False
+                    If ConfigurazioniSoftware.SalvataggioDati(Me, RowArchivio) Then bModifica = False Else Me.Cursor = Cursors.Default : Exit Sub
                 End If
 
                 ' Salvataggio Files Archivi

@@ -236,7 +236,7 @@ Public Class Entrate
             Mese = CType(Year(e.Data), String) & "_" & CType(Month(e.Data), String)
             ' Month keys are "year_month" without padding, such as "2024_3". The final loop splits
             ' them back to build "2024\GestioneEntrate 03.xml".
-            MesePrima = CType(Year(e.DataOld), String) & "_" & CType(Month(e.DataOld), String)
+            MesePrima = If(e.DataOld = Nothing, Mese, CType(Year(e.DataOld), String) & "_" & CType(Month(e.DataOld), String))
 
             'Verifica se piazzarla dove corrisponde o spostarla
             Dim Ds As New DataSet
@@ -264,6 +264,8 @@ Public Class Entrate
             Else
                 Ds = dsMesi(Mese)
                 dtMese = dtMesi(Mese)
+                ' Recomputed from this month's table: another month may have been handled since.
+                IDFree = GetFreeCode(dtMese)
             End If
 
             ' New entries (ID -1), deletions and entries whose month changed all take this path.
@@ -445,7 +447,7 @@ Public Class Entrate
         If dtArchivio.Rows.Count > 0 Then
             'Cerca il codice più alto
             Dim dvArchivio As DataView = New DataView(dtArchivio, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
-            If dvArchivio.Count = 0 Then
+            If dvArchivio.Count = 0 OrElse dvArchivio.Item(0).Row("ID") Is DBNull.Value Then
                 GetFreeCode = 1
             Else
                 GetFreeCode = DirectCast(dvArchivio.Item(0).Row("ID"), Integer) + 1 'Incrementa per creare il nuovo codice
@@ -541,15 +543,16 @@ Public Class EntrateUtilizzate
             Ds.Tables.Clear()
             Ds.Dispose()
 
+            ' The Categoria column comes first, because the recount below writes it.
+            If Not dtArchivio.Columns.Contains("Categoria") Then
+                dtArchivio.Columns.Add("Categoria", GetType(String))
+            End If
+
             ' An archive without Ricorrenze triggers a full recount over all month files, which
             ' also writes the archive file.
             If Not dtArchivio.Columns.Contains("Ricorrenze") Then
                 dtArchivio.Columns.Add("Ricorrenze", GetType(Integer))
                 RiccorrenzeRecalculateAll()
-            End If
-
-            If Not dtArchivio.Columns.Contains("Categoria") Then
-                dtArchivio.Columns.Add("Categoria", GetType(String))
             End If
         Else
             If Not dtArchivio.Columns.Contains("Entrata") Then dtArchivio.Columns.Add("Entrata", GetType(String))
@@ -625,7 +628,7 @@ Public Class EntrateUtilizzate
                 Dim r As DataRow
                 If dv.Count = 0 Then
                     r = dtArchivio.Rows.Add()
-                    r("Entrata") = Entrata.Descrizione.Trim
+                    r("Entrata") = Entrata.Descrizione.TrimEnd
                     r("Ricorrenze") = 0
                 Else
                     r = dv(0).Row
@@ -653,8 +656,8 @@ Public Class EntrateUtilizzate
         Dim Directories As String() = IO.Directory.GetDirectories(Me.ConfigurazioniSoftware.PercorsoFilesDB)
         For Each AnnoProcesso As String In Directories
             ' Only folders whose name is numeric are read as years.
-            If IsNumeric(AnnoProcesso.Substring(InStrRev(AnnoProcesso, "\"))) Then
-                Dim Anno As Integer = CInt(AnnoProcesso.Substring(InStrRev(AnnoProcesso, "\")))
+            If IsNumeric(IO.Path.GetFileName(AnnoProcesso)) Then
+                Dim Anno As Integer = CInt(IO.Path.GetFileName(AnnoProcesso))
 
                 Dim Files As String() = IO.Directory.GetFiles(AnnoProcesso)
                 For Each FileStorico As String In Files

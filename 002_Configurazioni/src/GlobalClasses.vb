@@ -37,21 +37,16 @@ Public Class ImageClass
             Optional DimensioneImmagine As Integer = 0)
 
         ' Passing Nothing as FileName throws here. With no file name and no image, reading
-        ' Width throws, and the Finally throws again on Nothing.
+        ' Width throws.
         If FileName.Length > 0 Then
             _Image = Image.FromFile(FileName)
         Else
             _Image = ImageToResize
         End If
 
-        Try
-            dimWidth = _Image.Width
-            dimHeight = _Image.Height
-        Finally
-            ' Disposes the image in every case, including one passed in by the caller. Only
-            ' Width and Height stay usable afterwards.
-            _Image.Dispose()
-        End Try
+        ' The image stays open: it is the caller's, or the one that Image exposes.
+        dimWidth = _Image.Width
+        dimHeight = _Image.Height
 
         ' A square image takes the Else branch, and either way gets both edges equal to the
         ' target. A target of 0 yields 0 x 0.

@@ -311,15 +311,16 @@ Public Class SpeseUtilizzate
             dsTemp.Tables.Clear()
             dsTemp.Dispose()
 
+            ' The Categoria column comes first, because the rebuild below writes it.
+            If dtArchivio.Columns.Contains("Categoria") = False Then
+                dtArchivio.Columns.Add("Categoria", GetType(String))
+            End If
             ' A file without the Ricorrenze column gets the column added and the counts
             ' rebuilt from the monthly archives. The rebuild rewrites the file, so it runs
             ' only once.
             If dtArchivio.Columns.Contains("Ricorrenze") = False Then
                 dtArchivio.Columns.Add("Ricorrenze", GetType(Integer))
                 RiccorrenzeRecalculateAll()
-            End If
-            If dtArchivio.Columns.Contains("Categoria") = False Then
-                dtArchivio.Columns.Add("Categoria", GetType(String))
             End If
         Else
             ' With no file yet, the three columns are created on an empty table. The file is
@@ -438,11 +439,10 @@ Public Class SpeseUtilizzate
         Dim Elenco As New Dictionary(Of String, Configurazioni.SpesaUtilizzataClass)
 
         For Each TmpAnni As String In IO.Directory.GetDirectories(ConfigurazioniSoftware.PercorsoFilesDB)
-            ' A folder counts as a year only if the text after its last backslash is numeric.
-            ' InStrRev returns the 1-based position of that backslash, and using it as a
-            ' 0-based Substring start skips the backslash itself.
-            If IsNumeric(TmpAnni.Substring(InStrRev(TmpAnni, "\"))) = True Then
-                Dim IDAnno As Integer = Int32.Parse(TmpAnni.Substring(InStrRev(TmpAnni, "\")))
+            ' A folder counts as a year only if its own name is numeric (the path may end in
+            ' "\2024" or "/2024").
+            If IsNumeric(IO.Path.GetFileName(TmpAnni)) = True Then
+                Dim IDAnno As Integer = Int32.Parse(IO.Path.GetFileName(TmpAnni))
                 For Each TmpMesi As String In IO.Directory.GetFiles(TmpAnni)
                     ' Only month archives are read. The name must start with GESTIONESPESE in
                     ' any case and be at least 16 characters, because the month is taken from

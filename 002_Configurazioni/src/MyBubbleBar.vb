@@ -63,6 +63,7 @@ Public Class MyBubbleBar
             ' For example, a measured width of 300 with a factor of 1 gives 320.
             ToolTip.Width = Label.Width + (20 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo)
             .Controls.Remove(Label)
+            .Dispose()
         End With
         ' Starts empty; the first tick writes the date and time.
         ToolTip.Text = String.Empty
@@ -98,6 +99,12 @@ Public Class MyBubbleBar
             Timer1.Stop()
             Timer1.Dispose()
         End Try
+    End Sub
+
+    ''' <summary>The clock's timer ends with the bar.</summary>
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing Then Timer1.Dispose()
+        MyBase.Dispose(disposing)
     End Sub
 
     Public Sub CreateMovingButtons(ConfigurazioniSoftware As ConfigurazioniSoftware)

@@ -99,7 +99,9 @@ Public Class MyNumericBox
                     End If
                 End If
             Case Else
-                If AccettaChar = False Then
+                ' The character itself is checked too: Shift or the keyboard layout can make a
+                ' digit key give a symbol.
+                If AccettaChar = False OrElse Not (Char.IsDigit(e.KeyChar) OrElse e.KeyChar = vbBack) Then
                     e.KeyChar = String.Empty
                     Exit Sub
                 End If

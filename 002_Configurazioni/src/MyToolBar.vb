@@ -36,9 +36,16 @@ Public Class MyToolBar
             ' AutoSize is off.
             ToolTip.Width = Label.Width + (20 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo)
             .Controls.Remove(Label)
+            .Dispose()
         End With
         ToolTip.Text = String.Empty
         Controls.Add(ToolTip)
+    End Sub
+
+    ''' <summary>The clock's timer ends with the toolbar.</summary>
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing Then Timer1.Dispose()
+        MyBase.Dispose(disposing)
     End Sub
 
 

@@ -184,12 +184,12 @@ Public Class Opzioni
 
     Else
 
-      ' With no settings file, the language comes from the current culture. Only the first eight
-      ' characters of its native name are compared, so "Italiano (Italia)" gives ITALIANO and
-      ' every other culture gives ENGLISH.
+      ' With no settings file, the language comes from the current culture. A native name that
+      ' starts with "Italiano", such as "Italiano (Italia)", gives ITALIANO and every other
+      ' culture, however short its name, gives ENGLISH.
       LinguaUtente = CultureInfo.CurrentCulture.NativeName
 
-      If LinguaUtente.Substring(0, 8).ToUpper = "ITALIANO" Then LinguaUtente = "ITALIANO" Else LinguaUtente = "ENGLISH"
+      If LinguaUtente.ToUpper.StartsWith("ITALIANO") Then LinguaUtente = "ITALIANO" Else LinguaUtente = "ENGLISH"
 
       HasData = False
 

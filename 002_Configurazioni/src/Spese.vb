@@ -262,7 +262,7 @@ Public Class Spese
             nomeFileOriginale = Me.ConfigurazioniSoftware.PercorsoFilesDB & mov.DataOld.Year.ToString & "\GestioneSpese " & FunzioniStringhe.Stringa_Destra("0" & mov.DataOld.Month.ToString, 2) & ".xml"
 
             Dim chiaveMeseDestinazione As String = mov.Data.Year.ToString & "_" & mov.Data.Month.ToString
-            Dim chiaveMeseOriginale As String = mov.DataOld.Year.ToString & "_" & mov.DataOld.Month.ToString
+            Dim chiaveMeseOriginale As String = If(mov.DataOld = Date.MinValue, chiaveMeseDestinazione, mov.DataOld.Year.ToString & "_" & mov.DataOld.Month.ToString)
 
             Dim ds As New DataSet
             Dim dsOriginale As New DataSet
@@ -463,7 +463,7 @@ Public Class Spese
 
         If dtArchivio.Rows.Count > 0 Then
             Dim dv As New DataView(dtArchivio, String.Empty, "ID Desc", DataViewRowState.CurrentRows)
-            If dv.Count = 0 Then
+            If dv.Count = 0 OrElse dv.Item(0).Row("ID") Is DBNull.Value Then
                 GetFreeCode = 1
 
             Else

@@ -52,9 +52,9 @@ Public Class WEBhtml
             Dim WebUser As New System.Net.WebClient
             Dim Page As String = WebUser.DownloadString(Url)
             Html = Page
+            Time = CUInt(My.Computer.Clock.TickCount - startTime)
         Catch ex As System.Exception
             Err = ex
-            ' Time is set only on failure; after a successful download TimeTook stays 0.
             Time = CUInt(My.Computer.Clock.TickCount - startTime)
             Html = ""
         End Try

@@ -39,7 +39,7 @@ Public Class GestioneSicurezza
             IV = myRijndael.IV
 
             DecriptaChiavi(CType(dt.Rows(0)("A1B"), Byte()))
-            Dim myBytes As New ASCIIEncoding()
+            Dim myBytes As New UTF8Encoding()
             dtArchivio.Rows(0).Item("Password") = myBytes.GetString(DecriptaStringa(CType(dt.Rows(0)("A1A"), Byte())))
         End If
     End Sub
@@ -103,7 +103,7 @@ Public Class GestioneSicurezza
         key = myRijndael.Key
         IV = myRijndael.IV
 
-        Dim myBytes As New ASCIIEncoding()
+        Dim myBytes As New UTF8Encoding()
 
         Dim dt As New DataTable
         With dt.Columns

@@ -598,11 +598,10 @@ Public Class Parametri
                     .IsLinguaModificata = True
                 End If
                 .Valuta = txtValuta.Text.Trim
-                ' Integer.Parse throws FormatException if any of these boxes is empty or not an
-                ' integer. In that case nothing after this line is saved.
-                .Decimali = Integer.Parse(txtDecimali.Text)
-                .GiorniGiallo = Integer.Parse(txtGiorniGiallo.Text)
-                .GiorniRosso = Integer.Parse(txtGiorniRosso.Text)
+                ' An empty box counts as 0, as an empty number box does elsewhere.
+                .Decimali = CInt(Val(txtDecimali.Text))
+                .GiorniGiallo = CInt(Val(txtGiorniGiallo.Text))
+                .GiorniRosso = CInt(Val(txtGiorniRosso.Text))
                 .Excel_BordiColore = txtExcel_BordiColore.BackgroundStyle.BackColor.ToArgb.ToString.Trim
 
                 .EntrateIncassateAsDefault = chkEntrateDefaultIncassate.Checked

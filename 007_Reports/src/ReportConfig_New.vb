@@ -217,6 +217,8 @@ Public Class ReportConfig_New
                     rptViewer.Document = rpt.Document
                 End If
         End Select
+        ' Pdf mode writes the report built above to FileName.
+        If TipoDiStampa = valTipoDiStampa.Pdf Then Call New PdfExport().Export(rptViewer.Document, FileName)
         ' Under Mono a form hidden in Load is never activated, so the other modes end the dialog here.
         If TipoDiStampa <> valTipoDiStampa.Video Then Me.DialogResult = DialogResult.Cancel
         If TipoDiStampa = valTipoDiStampa.Video Then
