@@ -334,7 +334,9 @@ Public Class Gestione
                         RowArchivio = rwAppoggio
                         bModifica = False
 
-                        ' lancio il ricaricamento dell'elenco degli archivi
+                        ' lancio il ricaricamento dell'elenco degli archivi; la vista sostituita
+                        ' si chiude, se non è quella della lista
+                        If dvArchiviMuovi IsNot cmbArchiviMuovi.DataSource Then dvArchiviMuovi.Dispose()
                         dvArchiviMuovi = New DataView(GestioneArchivi.dtArchivio, String.Empty, "ID", DataViewRowState.CurrentRows)
 
                         If cmbArchiviMuovi.DataSource Is Nothing Then
