@@ -107,7 +107,7 @@ Public Class SpeseConfiguraTests
     End Sub
 
     <Fact>
-    Public Sub AbbandonaRestoresTheEntry()
+    Public Sub AbbandonaAndPrintRestoreTheEntry()
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
         Crea(frm, "Affitto", "500", "Casa")
@@ -117,7 +117,18 @@ Public Class SpeseConfiguraTests
         ArchiviTests.Premi(frm, 23)
         Assert.Equal("500", Testo(frm, "txtImporto").Text)
         Assert.Equal("Casa", Testo(frm, "cmbCategoria").Text)
+        ' la stampa, confermato l'abbandono delle modifiche, fa lo stesso
+        Testo(frm, "txtImporto").Focus()
+        Testo(frm, "txtImporto").Text = "2"
+        GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {New KeyPressEventArgs("2"c)})
+        Using d As New ChiudiDialoghi(DialogResult.Yes)
+            d.AltroDialogo = Sub(f) f.Close()
+            ArchiviTests.Premi(frm, 26)
+        End Using
+        Assert.Equal("500", Testo(frm, "txtImporto").Text)
+        Assert.Equal("Casa", Testo(frm, "cmbCategoria").Text)
         frm.Close()
+        Assert.Equal("0:1:Affitto:Casa,0:2:Luce:", Salvati(cfg))
     End Sub
 
     <Fact>
@@ -185,7 +196,6 @@ Public Class SpeseConfiguraTests
     Public Sub RefusedSaveLeavesNoBlankRow()
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim frm = Apri(cfg)
-        Crea(frm, "Affitto", "500")
         ' la categoria resa obbligatoria: SalvataggioDati rifiuta il nuovo movimento senza
         CType(Testo(frm, "cmbCategoria"), MyComboBox).IndiceMsg = 833
         Using d As New ChiudiDialoghi()
@@ -193,8 +203,11 @@ Public Class SpeseConfiguraTests
             Assert.Equal({cfg.DescrizioniInLingua(833)}, d.Messaggi)
         End Using
         Assert.Equal("", Testo(frm, "txtCodice").Text)
+        ' nulla da scrivere
+        Assert.False(ArchiviTests.Campo(Of Boolean)(frm, "bSalvataggioArchivio"))
+        Crea(frm, "Affitto", "500", "Casa")
         frm.Close()
-        Assert.Equal("0:1:Affitto:", Salvati(cfg))
+        Assert.Equal("0:1:Affitto:Casa", Salvati(cfg))
     End Sub
 
     <Fact>

@@ -715,15 +715,15 @@ Public Class MovimentiRicorrenti
                     End With
 
                     bModifica = False
+                    ' Marks dtArchivio for writing. Changes stay in memory until the form is
+                    ' disposed or a print needs the file.
+                    bSalvataggioArchivio = True
                 ElseIf rowArchivioCorrente IsNot RowArchivio Then
                     ' nuovo movimento rifiutato: tolgo la riga aggiunta
                     GestioneSpeseConfigura.dtArchivio.Rows.Remove(rowArchivioCorrente)
                     txtCodice.Text = String.Empty
                 End If
 
-                ' Marks dtArchivio for writing. Changes stay in memory until the form is disposed
-                ' or a print needs the file.
-                bSalvataggioArchivio = True
                 Me.Cursor = Cursors.Default
 
             Case ToolbarFunctionClass.ItemAbord
@@ -950,6 +950,10 @@ Public Class MovimentiRicorrenti
                             End If
 
                             cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
+                            ' Categoria is copied by hand, as in Abbandona.
+                            If txtCodice.Text.Length > 0 AndAlso RowArchivio.Item("Categoria") IsNot System.DBNull.Value Then
+                                cmbCategoria.Text = RowArchivio.Item("Categoria").ToString
+                            End If
 
                             bModifica = False
                         End If
