@@ -209,20 +209,32 @@ Public Class SpeseGestioneTests
     End Sub
 
     <Fact>
-    Public Sub BalancesListEachMonthAndTheFirstQuarter()
+    Public Sub BalancesListEachMonthAndTheFirstQuarterAndTheMonthAskedFor()
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Spesa(cfg, New Date(2025, 2, 3), "Gas", 40, True)
         Spesa(cfg, New Date(2025, 4, 3), "Luce", 60, True)
+        Spesa(cfg, New Date(2024, 4, 3), "Acqua", 25, True)
         Dim frm = Apri(cfg, 4, 2025)
         Dim Periodi As List(Of String) = Nothing
         Using d As New ChiudiDialoghi()
             d.AltroDialogo = Sub(f)
-                                 Periodi = Campo(Of DataTable)(f, "dtVisualizza").Rows.Cast(Of DataRow).Select(Function(r) r("PeriodoID").ToString & "=" & r("SpeseTotale").ToString).ToList
+                                 Try
+                                     ' un anno non numerico non aggiunge righe; poi lo stesso mese dell'anno prima
+                                     Campo(Of MyComboBox)(f, "cmbAnnoDal").Text = "abc"
+                                     Campo(Of MyButton)(f, "btnVisualizzaNew").PerformClick()
+                                     Campo(Of MyComboBox)(f, "cmbMeseDal").SelectedValue = 4
+                                     Campo(Of MyComboBox)(f, "cmbAnnoDal").Text = "2024"
+                                     Campo(Of MyComboBox)(f, "cmbAnnoAl").Text = "2024"
+                                     Campo(Of MyButton)(f, "btnVisualizzaNew").PerformClick()
+                                     Periodi = Campo(Of DataTable)(f, "dtVisualizza").Rows.Cast(Of DataRow).Select(Function(r) r("PeriodoID").ToString & "=" & r("SpeseTotale").ToString).ToList
+                                 Catch ex As Exception
+                                     Periodi = New List(Of String) From {ex.GetType().Name}
+                                 End Try
                                  f.Close()
                              End Sub
             Campo(Of MyButton)(frm, "btnAltriSaldi").PerformClick()
         End Using
-        Assert.Equal({"2025-01 / 2025-01=0", "2025-02 / 2025-02=40", "2025-03 / 2025-03=0", "2025-01 / 2025-03=40", "2025-04 / 2025-04=60", "2025-01 / 2025-04=100"}, Periodi)
+        Assert.Equal({"2025-01 / 2025-01=0", "2025-02 / 2025-02=40", "2025-03 / 2025-03=0", "2025-01 / 2025-03=40", "2025-04 / 2025-04=60", "2025-01 / 2025-04=100", "2024-04 / 2024-04=25"}, Periodi)
         frm.Close()
     End Sub
 
@@ -260,6 +272,37 @@ Public Class SpeseGestioneTests
         Dim Riga As DataRow = Righe(frm, "dtGestione").Single
         Assert.True(CBool(Riga("HasAllegati")))
         Assert.Equal("ricevuta:ricevuta.txt", CType(Riga("Allegati"), List(Of AllegatoMovimentoClass)).Select(Function(a) a.Descrizione & ":" & a.FileName).Single)
+        frm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MonthChangeAnsweredNoKeepsTheEdits()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
+        Dim frm = Apri(cfg, 8, 2025)
+        Digita(frm, "gridGestione", 0, "Giorno", "4")
+        Digita(frm, "gridGestione", 0, "Consuntivo", "15")
+        Using d As New ChiudiDialoghi(DialogResult.No)
+            Campo(Of MyComboBox)(frm, "cmbMese").SelectedValue = 9
+            Application.DoEvents()
+            Assert.Single(d.Messaggi)
+        End Using
+        Assert.Equal(8, Campo(Of MyComboBox)(frm, "cmbMese").SelectedValue)
+        Assert.Equal("15", Righe(frm, "dtGestione").Single()("Consuntivo").ToString)
+        ArchiviTests.Premi(frm, 22)
+        frm.Close()
+        Assert.Equal(15.0, SpeseSalvate(cfg, 8, 2025).Single.Consuntivo)
+    End Sub
+
+    <Fact>
+    Public Sub ClearedAmountsLeaveTheTotals()
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
+        Spesa(cfg, New Date(2025, 6, 2), "Luce", 80, True)
+        Call New Entrate With {.ConfigurazioniSoftware = cfg}.SaveOne(New EntrataClass With {.Data = New Date(2025, 6, 27), .Descrizione = "Stipendio", .Consuntivo = 1000, .IsIncassata = True})
+        Dim frm = Apri(cfg, 6, 2025)
+        Digita(frm, "gridGestione", 0, "Consuntivo", "")
+        Digita(frm, "gridEntrate", 0, "Consuntivo", "")
+        Assert.Equal(Enumerable.Repeat(Importo(cfg, 0), 4), {"txtTotaleMensile", "txtTotalePagato", "txtTotaleEntrate", "txtTotaleIncassato"}.Select(Function(n) Testo(frm, n)))
+        ArchiviTests.Premi(frm, 23)
         frm.Close()
     End Sub
 

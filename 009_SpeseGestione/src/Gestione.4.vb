@@ -98,12 +98,14 @@ Partial Public Class Gestione
 
     Private Sub cmbMese_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
 
-        ' On No, the previous month is restored and the data is not reloaded. On Yes, or when
-        ' there are no changes, the grids and totals are hidden before btnVisualizza_Click reloads
-        ' them.
+        ' On No, the previous month is restored without coming back here, and the data is not
+        ' reloaded. On Yes, or when there are no changes, the grids and totals are hidden before
+        ' btnVisualizza_Click reloads them.
         If bModifica AndAlso DirectCast(cmbMese.SelectedValue, Integer) <> MeseOld Then
             If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(121) + Environment.NewLine + ConfigurazioniSoftware.DescrizioniInLingua(122), ConfigurazioniSoftware.DescrizioniInLingua(123), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
+                RemoveHandler cmbMese.SelectedIndexChanged, AddressOf cmbMese_SelectedIndexChanged
                 cmbMese.SelectedValue = MeseOld
+                AddHandler cmbMese.SelectedIndexChanged, AddressOf cmbMese_SelectedIndexChanged
                 Return
             End If
             gridGestione.Visible = False
@@ -160,7 +162,7 @@ Partial Public Class Gestione
     ''' </summary>
     Private Sub gridEntrate_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
 
-        If Not DirectCast(gridEntrate_colLock.Value, Boolean) Then
+        If gridEntrate_colLock.Value Is DBNull.Value OrElse Not DirectCast(gridEntrate_colLock.Value, Boolean) Then
             bAccettaInput = True
         ElseIf CType(sender, MyDataGrid).Columns(CType(sender, MyDataGrid).Col) Is gridEntrate_colGiorno OrElse CType(sender, MyDataGrid).Columns(CType(sender, MyDataGrid).Col) Is gridEntrate_colEntrata Then
             bAccettaInput = False
@@ -170,7 +172,7 @@ Partial Public Class Gestione
 
     Private Sub gridGestione_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
 
-        If Not DirectCast(gridGestione_colLock.Value, Boolean) Then
+        If gridGestione_colLock.Value Is DBNull.Value OrElse Not DirectCast(gridGestione_colLock.Value, Boolean) Then
             bAccettaInput = True
         ElseIf CType(sender, MyDataGrid).Columns(CType(sender, MyDataGrid).Col) Is gridGestione_colGiorno OrElse CType(sender, MyDataGrid).Columns(CType(sender, MyDataGrid).Col) Is gridGestione_colSpesa Then
             bAccettaInput = False
@@ -208,11 +210,11 @@ Partial Public Class Gestione
                 AggiornaSituazione()
 
                 gridGestione_colElimina.Value = True
+                bModifica = True
 
             End If
             gridGestione.MarqueeStyle = m
             gridGestione.UpdateData()
-            bModifica = True
         End If
 
     End Sub
@@ -334,7 +336,7 @@ Partial Public Class Gestione
             If e.OldValue IsNot DBNull.Value AndAlso e.OldValue.ToString.Trim.Length > 0 Then
                 d1 -= CDbl(e.OldValue)
             End If
-            d1 += CDbl(gridEntrate_colConsuntivo.Value)
+            If gridEntrate_colConsuntivo.Value IsNot DBNull.Value Then d1 += CDbl(gridEntrate_colConsuntivo.Value)
             txtTotaleEntrate.Text = d1.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
             ' The collected total moves only when the row is marked as collected. A row that is
             ' not collected changes only the overall income total.
@@ -343,7 +345,7 @@ Partial Public Class Gestione
                 If e.OldValue IsNot DBNull.Value AndAlso e.OldValue.ToString.Length > 0 Then
                     d2 -= CDbl(e.OldValue)
                 End If
-                d2 += CDbl(gridEntrate_colConsuntivo.Value)
+                If gridEntrate_colConsuntivo.Value IsNot DBNull.Value Then d2 += CDbl(gridEntrate_colConsuntivo.Value)
                 txtTotaleIncassato.Text = d2.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
             End If
             AggiornaSituazione()
@@ -393,14 +395,14 @@ Partial Public Class Gestione
             If e.OldValue IsNot DBNull.Value AndAlso e.OldValue.ToString.Trim.Length <> 0 Then
                 d1 -= CDbl(e.OldValue)
             End If
-            d1 += CDbl(gridGestione_colConsuntivo.Value)
+            If gridGestione_colConsuntivo.Value IsNot DBNull.Value Then d1 += CDbl(gridGestione_colConsuntivo.Value)
             txtTotaleMensile.Text = d1.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
             If gridGestione_colPagato.Value IsNot DBNull.Value AndAlso DirectCast(gridGestione_colPagato.Value, Boolean) Then
                 Dim d2 As Double = Double.Parse(txtTotalePagato.Text)
                 If e.OldValue IsNot DBNull.Value AndAlso e.OldValue.ToString.Length > 0 Then
                     d2 -= CDbl(e.OldValue)
                 End If
-                d2 += CDbl(gridGestione_colConsuntivo.Value)
+                If gridGestione_colConsuntivo.Value IsNot DBNull.Value Then d2 += CDbl(gridGestione_colConsuntivo.Value)
                 txtTotalePagato.Text = d2.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
             End If
             AggiornaSituazione()

@@ -239,11 +239,11 @@ Partial Public Class Gestione
             ' The row is only flagged for removal, and its amounts have already been taken out of
             ' the totals above.
             gridEntrate_colElimina.Value = True
+            bModifica = True
         End If
 
         gridEntrate.MarqueeStyle = MarqueSTyle
         gridEntrate.UpdateData()
-        bModifica = True
 
     End Sub
     ''' <summary>

@@ -180,7 +180,7 @@ Public Class Saldi
         GestioneSpese.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         '*** TOOLBAR STANDARD ***
-        tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(3) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
+        tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(3)
         tlbBtnHelp.Image = ConfigurazioniSoftware.ToolbarImageList("HELP")
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHelp)
         AddHandler tlbBtnHelp.Click, AddressOf tlbBtnHelp_Click
@@ -337,9 +337,10 @@ Public Class Saldi
         Next
 
         ' The year-to-date row is added only from month 2 on, because at month 1 it would cover
-        ' the same period as the month row. It is built here from the annual and monthly
-        ' properties, not through GenerateRow, so nothing is queried for it.
-        If MeseVisualizzato > 1 Then
+        ' the same period as the month row, and not at month 3, where the quarter row covers it.
+        ' It is built here from the annual and monthly properties, not through GenerateRow, so
+        ' nothing is queried for it.
+        If MeseVisualizzato > 1 AndAlso MeseVisualizzato <> 3 Then
             Dim RowTmp As DataRow = dtVisualizza.Rows.Add()
             RowTmp("Archivio") = ""
             RowTmp("PeriodoID") = AnnoVisualizzato.ToString & "-01 / " & AnnoVisualizzato.ToString & "-" & MeseVisualizzato.ToString.PadLeft(2, "0"c)
@@ -569,14 +570,17 @@ Public Class Saldi
         FormExcel.ConfigurazioniSoftware = ConfigurazioniSoftware
         FormExcel.GridToExport = gridVisualizza
         FormExcel.ShowDialog()
+        FormExcel.Dispose()
         Visible = True
     End Sub
 
     Private Sub btnVisualizzaNew_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim MeseDal As Integer = DirectCast(cmbMeseDal.SelectedValue, Integer)
-        Dim AnnoDal As Integer = Integer.Parse(cmbAnnoDal.Text)
+        Dim AnnoDal As Integer
         Dim MeseAl As Integer = DirectCast(cmbMeseAl.SelectedValue, Integer)
-        Dim AnnoAl As Integer = Integer.Parse(cmbAnnoAl.Text)
+        Dim AnnoAl As Integer
+        ' Without a whole year in both boxes no row is added.
+        If Not Integer.TryParse(cmbAnnoDal.Text, AnnoDal) OrElse Not Integer.TryParse(cmbAnnoAl.Text, AnnoAl) Then Exit Sub
 
         With ConfigurazioniSoftware
             ' An end month after MeseVisualizzato in AnnoVisualizzato is refused first; after
@@ -604,10 +608,10 @@ Public Class Saldi
         Dim SpeseTotaleOld As Double = 0
         Dim SpeseRealeOld As Double = 0
 
-        ' A single month equal to MeseVisualizzato is never queried. Its row comes from the four
-        ' monthly properties, and its text is built from MeseVisualizzato and AnnoVisualizzato, so
-        ' DescrizionePeriodo is not used in this branch.
-        If AnnoIniziale = AnnoFinale AndAlso MeseIniziale = MeseFinale AndAlso MeseFinale = MeseVisualizzato Then
+        ' The single month MeseVisualizzato of AnnoVisualizzato is never queried. Its row comes from
+        ' the four monthly properties, and its text is built from MeseVisualizzato and
+        ' AnnoVisualizzato, so DescrizionePeriodo is not used in this branch.
+        If AnnoIniziale = AnnoFinale AndAlso MeseIniziale = MeseFinale AndAlso MeseFinale = MeseVisualizzato AndAlso AnnoFinale = AnnoVisualizzato Then
             Dim PeriodoID As String = AnnoIniziale.ToString & "-" & MeseIniziale.ToString.PadLeft(2, "0"c) & " / " & AnnoFinale.ToString & "-" & MeseFinale.ToString.PadLeft(2, "0"c)
 
             If PeriodiVisualizzatiList.Contains(PeriodoID) Then
