@@ -88,6 +88,33 @@ Public Class VisualizzazioneAvanzataTests
     End Sub
 
     <Fact>
+    Public Sub EmptyYearShowsAndPrintsNothing()
+        Dim Errore As Exception = Nothing
+        Dim Cursore As Cursor = Nothing
+        Using frm = Apri(Configurazione(), 3, 5), d As New ChiudiDialoghi()
+            ArchiviTests.Campo(Of MyComboBox)(frm, "panelLimiti_cmbSpesa").SelectedValue = "Luce"
+            ArchiviTests.Campo(Of MyComboBox)(frm, "panelLimiti_cmbAnnoDal").Text = ""
+            ArchiviTests.Campo(Of MyButton)(frm, "btnVisualizza").PerformClick()
+            Assert.False(ArchiviTests.Campo(Of MyDataGrid)(frm, "gridVisualizza").Visible)
+            Assert.Equal(Cursors.Default, frm.Cursor)
+            d.AltroDialogo = Sub(f)
+                                 ArchiviTests.Campo(Of MyComboBox)(f, "panelLimiti_cmbAnnoDal").Text = ""
+                                 Try
+                                     ArchiviTests.Campo(Of MyButton)(f, "_btnOK").PerformClick()
+                                 Catch ex As Exception
+                                     Errore = ex
+                                 End Try
+                                 Cursore = f.Cursor
+                                 f.Close()
+                             End Sub
+            ArchiviTests.Premi(frm, 26)
+        End Using
+
+        Assert.Null(Errore)
+        Assert.Equal(Cursors.Default, Cursore)
+    End Sub
+
+    <Fact>
     Public Sub StampaGetsTheChosenYearsAndPrintsIncomesByCategory()
         Dim Anni As String = Nothing
         Dim Dati As DataTable = Nothing

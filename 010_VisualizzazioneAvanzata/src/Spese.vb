@@ -646,6 +646,9 @@ Partial Public Class Spese
             Exit Sub
         End If
 
+        ' Without a whole year in both boxes nothing is shown.
+        Dim AnnoDal, AnnoAl As Integer
+        If Not Integer.TryParse(panelLimiti_cmbAnnoDal.Text, AnnoDal) OrElse Not Integer.TryParse(panelLimiti_cmbAnnoAl.Text, AnnoAl) Then Exit Sub
 
         Me.Cursor = Cursors.WaitCursor
         gridVisualizza.Visible = False
@@ -670,9 +673,8 @@ Partial Public Class Spese
         End With
 
         If CInt(panelLimiti_cmbTipo.SelectedValue) = 0 Then '===================================== SPESA =========================================================
-            ' Both year boxes must hold a whole number, since Integer.Parse throws otherwise.
             ' Months go in as the selected IDs.
-            Dim vColSpese As List(Of Configurazioni.SpesaClass) = GestioneSpese.Load(panelLimiti_cmbMeseDal.SelectedValue, Integer.Parse(panelLimiti_cmbAnnoDal.Text), panelLimiti_cmbMeseAl.SelectedValue, Integer.Parse(panelLimiti_cmbAnnoAl.Text), True, False, True)
+            Dim vColSpese As List(Of Configurazioni.SpesaClass) = GestioneSpese.Load(panelLimiti_cmbMeseDal.SelectedValue, AnnoDal, panelLimiti_cmbMeseAl.SelectedValue, AnnoAl, True, False, True)
 
             Dim Progressivo As Double = 0
             For Each Value As Configurazioni.SpesaClass In vColSpese
@@ -716,7 +718,7 @@ Partial Public Class Spese
         Else '================================================= ENTRATA ========================================================================================================
             ' For incomes the unpaid checkbox goes straight into Load, so the loop below has no
             ' paid filter of its own.
-            Dim vColEntrate As List(Of Configurazioni.EntrataClass) = GestioneEntrate.Load(panelLimiti_cmbMeseDal.SelectedValue, Integer.Parse(panelLimiti_cmbAnnoDal.Text), panelLimiti_cmbMeseAl.SelectedValue, Integer.Parse(panelLimiti_cmbAnnoAl.Text), panelLimiti_chkSpeseNonPagate.Checked, True)
+            Dim vColEntrate As List(Of Configurazioni.EntrataClass) = GestioneEntrate.Load(panelLimiti_cmbMeseDal.SelectedValue, AnnoDal, panelLimiti_cmbMeseAl.SelectedValue, AnnoAl, panelLimiti_chkSpeseNonPagate.Checked, True)
 
             Dim Progressivo As Double = 0
             For Each Value As Configurazioni.EntrataClass In vColEntrate
@@ -817,6 +819,7 @@ Partial Public Class Spese
                 frm.cmbSpeseToShow = panelLimiti_cmbSpesa
                 frm.cmbEntrateToShow = panelLimiti_cmbEntata
                 frm.ShowDialog()
+                frm.Dispose()
                 frm = Nothing
                 Me.Cursor = Cursors.Default
             Case Configurazioni.ToolbarFunctionClass.Excel

@@ -375,6 +375,9 @@ Public Class Stampa
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
+        ' Without a whole year in both boxes no report is made.
+        Dim AnnoIniziale, AnnoFinale As Integer
+        If Not Integer.TryParse(panelLimiti_cmbAnnoDal.Text, AnnoIniziale) OrElse Not Integer.TryParse(panelLimiti_cmbAnnoAl.Text, AnnoFinale) Then Exit Sub
         Cursor = Cursors.WaitCursor
         Dim dt As New DataTable
         With dt.Columns
@@ -391,7 +394,7 @@ Public Class Stampa
         If DirectCast(panelLimiti_cmbTipo.SelectedValue, Integer) = 0 Then
             Dim Lista As List(Of SpesaClass) = New Configurazioni.Spese() With {
             .ConfigurazioniSoftware = ConfigurazioniSoftware
-            }.Load(DirectCast(panelLimiti_cmbMeseDal.SelectedValue, Integer), Integer.Parse(panelLimiti_cmbAnnoDal.Text), DirectCast(panelLimiti_cmbMeseAl.SelectedValue, Integer), Integer.Parse(panelLimiti_cmbAnnoAl.Text), True, False, True)
+            }.Load(DirectCast(panelLimiti_cmbMeseDal.SelectedValue, Integer), AnnoIniziale, DirectCast(panelLimiti_cmbMeseAl.SelectedValue, Integer), AnnoFinale, True, False, True)
             For Each Spesa As SpesaClass In Lista
                 ' A spesa is kept when its name or its category matches, compared in upper case;
                 ' if both combos are empty no row is added. Trim is used only to test for
@@ -413,7 +416,7 @@ Public Class Stampa
         Else
             Dim Lista As List(Of EntrataClass) = New Entrate() With {
                 .ConfigurazioniSoftware = ConfigurazioniSoftware
-                }.Load(DirectCast(panelLimiti_cmbMeseDal.SelectedValue, Integer), Integer.Parse(panelLimiti_cmbAnnoDal.Text), DirectCast(panelLimiti_cmbMeseAl.SelectedValue, Integer), Integer.Parse(panelLimiti_cmbAnnoAl.Text), panelLimiti_chkSpeseNonPagate.Checked, True)
+                }.Load(DirectCast(panelLimiti_cmbMeseDal.SelectedValue, Integer), AnnoIniziale, DirectCast(panelLimiti_cmbMeseAl.SelectedValue, Integer), AnnoFinale, panelLimiti_chkSpeseNonPagate.Checked, True)
             For Each Entrata As EntrataClass In Lista
                 If (panelLimiti_cmbEntata.Text.Trim.Length > 0 AndAlso Entrata.Descrizione.ToUpper = panelLimiti_cmbEntata.Text.ToUpper) OrElse
                     (panelLimiti_cmbCategoria.Text.Trim.Length > 0 AndAlso Entrata.Categoria.ToUpper = panelLimiti_cmbCategoria.Text.ToUpper) Then
