@@ -276,17 +276,24 @@ Public Class SpeseGestioneTests
     End Sub
 
     <Fact>
-    Public Sub MonthChangeAnsweredNoKeepsTheEdits()
+    Public Sub MonthOrArchiveChangeAnsweredNoKeepsTheEdits()
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
+        Dim Archivi As New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}
+        Archivi.dtArchivio.Rows.Add(1, "Lavoro")
+        Archivi.SaveTable()
         Dim frm = Apri(cfg, 8, 2025)
         Digita(frm, "gridGestione", 0, "Giorno", "4")
         Digita(frm, "gridGestione", 0, "Consuntivo", "15")
-        Using d As New ChiudiDialoghi(DialogResult.No)
+        Using d As New ChiudiDialoghi(DialogResult.No, DialogResult.No)
             Campo(Of MyComboBox)(frm, "cmbMese").SelectedValue = 9
             Application.DoEvents()
             Assert.Single(d.Messaggi)
+            Campo(Of MyComboBox)(frm, "cmbArchivioCorrente").SelectedValue = 1
+            Application.DoEvents()
+            Assert.Equal(2, d.Messaggi.Count)
         End Using
         Assert.Equal(8, Campo(Of MyComboBox)(frm, "cmbMese").SelectedValue)
+        Assert.Equal({0, 0}, {Campo(Of MyComboBox)(frm, "cmbArchivioCorrente").SelectedValue, cfg.CurrentArchiveID})
         Assert.Equal("15", Righe(frm, "dtGestione").Single()("Consuntivo").ToString)
         ArchiviTests.Premi(frm, 22)
         frm.Close()

@@ -368,6 +368,17 @@ Partial Public Class Gestione
     Private Sub cmbArchivioCorrente_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.Visible Then
             If Not cmbArchivioCorrente.SelectedValue Is Nothing Then
+                ' Unsaved edits are confirmed before the archive changes. On No the archive shown
+                ' is put back without coming back here, and nothing is reloaded.
+                If bModifica Then
+                    If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(121) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(122), ConfigurazioniSoftware.DescrizioniInLingua(123), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
+                        RemoveHandler cmbArchivioCorrente.SelectedValueChanged, AddressOf cmbArchivioCorrente_SelectedValueChanged
+                        cmbArchivioCorrente.SelectedValue = ConfigurazioniSoftware.CurrentArchiveID
+                        AddHandler cmbArchivioCorrente.SelectedValueChanged, AddressOf cmbArchivioCorrente_SelectedValueChanged
+                        Return
+                    End If
+                    bModifica = False
+                End If
                 ' DirectCast needs SelectedValue to be a boxed Integer; any other type throws.
                 ConfigurazioniSoftware.CurrentArchiveID = DirectCast(cmbArchivioCorrente.SelectedValue, Integer)
                 ' Both folders for the newly chosen archive are created before its month is

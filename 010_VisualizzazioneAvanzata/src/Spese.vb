@@ -830,6 +830,7 @@ Partial Public Class Spese
                 frm.ConfigurazioniSoftware = ConfigurazioniSoftware
                 frm.GridToExport = gridVisualizza
                 frm.ShowDialog()
+                frm.Dispose()
                 Me.Visible = True
         End Select
 
