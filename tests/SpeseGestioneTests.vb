@@ -199,12 +199,27 @@ Public Class SpeseGestioneTests
             Campo(Of MyNumericBox)(frm, "txtImporto").Text = "25"
             ArchiviTests.Premi(frm, 22)
         Next
+        ' un'entrata in doppio movimento con un allegato scelto nella sua finestra
+        Campo(Of MyComboBox)(frm, "cmbTipo").SelectedValue = 1
+        Campo(Of MyComboBox)(frm, "cmbMovimentoTipo").SelectedValue = 1
+        Campo(Of MyDateBox)(frm, "txtData").Value = New Date(2025, 6, 10)
+        Campo(Of MyComboBox)(frm, "cmbDescrizione").Text = "Rimborso"
+        Campo(Of MyNumericBox)(frm, "txtImporto").Text = "30"
+        Using d As New ChiudiDialoghi()
+            d.AltroDialogo = Sub(f)
+                                 Campo(Of DataTable)(f, "dtAllegati").Rows.Add("Ricevuta", "r.pdf")
+                                 Campo(Of MyButton)(f, "btnOK").PerformClick()
+                             End Sub
+            ArchiviTests.Premi(frm, 838)
+        End Using
+        ArchiviTests.Premi(frm, 22)
         frm.Close()
 
         Assert.Equal({"Pizza", "Giroconto"}, SpeseSalvate(cfg, 6, 2025).Select(Function(s) s.Descrizione))
+        Assert.Equal("r.pdf", New Entrate With {.ConfigurazioniSoftware = cfg}.Load(6, 2025, 6, 2025).Single.Allegati.Single.FileName)
         cfg.CurrentArchiveID = 1
         Assert.Equal("Giroconto", New Entrate With {.ConfigurazioniSoftware = cfg}.Load(6, 2025, 6, 2025).Single.Descrizione)
-        Assert.Empty(SpeseSalvate(cfg, 6, 2025))
+        Assert.Equal("Rimborso r.pdf", SpeseSalvate(cfg, 6, 2025).Select(Function(s) s.Descrizione & " " & s.Allegati.Single.FileName).Single)
         cfg.CurrentArchiveID = 0
     End Sub
 
