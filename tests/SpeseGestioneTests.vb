@@ -21,6 +21,15 @@ Public Class SpeseGestioneTests
         Return frm
     End Function
 
+    ''' <summary>Una nuova installazione con un secondo archivio, 1 "Lavoro".</summary>
+    Private Shared Function ConArchivioLavoro() As ConfigurazioniSoftware
+        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
+        Dim Archivi As New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}
+        Archivi.dtArchivio.Rows.Add(1, "Lavoro")
+        Archivi.SaveTable()
+        Return cfg
+    End Function
+
     Private Shared Function Griglia(frm As Form, Nome As String) As MyDataGrid
         Return Campo(Of MyDataGrid)(frm, Nome)
     End Function
@@ -158,10 +167,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub ArchiveChosenIsOpenedAtTheNextStart()
-        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
-        Dim Archivi As New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}
-        Archivi.dtArchivio.Rows.Add(1, "Lavoro")
-        Archivi.SaveTable()
+        Dim cfg As ConfigurazioniSoftware = ConArchivioLavoro()
         Dim frm = Apri(cfg, 3, 2025)
         Campo(Of MyComboBox)(frm, "cmbArchivioCorrente").SelectedValue = 1
         frm.Close()
@@ -184,10 +190,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub QuickEntryStoresSingleAndDoubleMovement()
-        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
-        Dim Archivi As New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}
-        Archivi.dtArchivio.Rows.Add(1, "Lavoro")
-        Archivi.SaveTable()
+        Dim cfg As ConfigurazioniSoftware = ConArchivioLavoro()
 
         Dim frm As New SpeseGestione.InserimentoRapido With {.ConfigurazioniSoftware = cfg}
         frm.Show()
@@ -292,10 +295,7 @@ Public Class SpeseGestioneTests
 
     <Fact>
     Public Sub MonthOrArchiveChangeAnsweredNoKeepsTheEdits()
-        Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
-        Dim Archivi As New Configurazioni.Archivi With {.ConfigurazioniSoftware = cfg}
-        Archivi.dtArchivio.Rows.Add(1, "Lavoro")
-        Archivi.SaveTable()
+        Dim cfg As ConfigurazioniSoftware = ConArchivioLavoro()
         Dim frm = Apri(cfg, 8, 2025)
         Digita(frm, "gridGestione", 0, "Giorno", "4")
         Digita(frm, "gridGestione", 0, "Consuntivo", "15")
