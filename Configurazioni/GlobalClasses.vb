@@ -1,8 +1,6 @@
 Imports System.Drawing.Image
 Imports System.Drawing.Drawing2D
 Imports System.Runtime.InteropServices.Marshal
-Imports CDI = FunzioniComuni.CDataManipulation
-Imports CF = FunzioniComuni.CFunzioni
 
 ''' <summary>
 ''' Reads an image's size and scales it so the longer edge equals DimensioneImmagine, keeping

@@ -2,7 +2,6 @@ Imports DevComponents.DotNetBar
 
 Imports Configurazioni
 Imports FunzioniComuni
-Imports FunzioniComuni.FunzioniStringhe
 Imports FunzioniComuni.GestioneWeb
 
 ''' <summary>

@@ -1,18 +1,6 @@
 #Region " Imports "
 
-
-Imports Configurazioni.ConfigurazioniSoftware.Constants
-Imports Configurazioni.Funzioni
-Imports Configurazioni.FunzioniWinForm
-Imports Configurazioni.SqlDB1
-
-Imports Scanner
-
-
-Imports SpreadsheetGear
-
 Imports DevComponents.DotNetBar
-Imports DevComponents.Editors
 
 #End Region
 

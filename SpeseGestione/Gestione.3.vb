@@ -1,4 +1,3 @@
-Imports ConfigurazioniSoftware
 Imports Configurazioni
 Imports C1.Win.C1TrueDBGrid
 Imports FunzioniComuni

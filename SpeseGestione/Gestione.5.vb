@@ -2,9 +2,6 @@ Imports System.Windows.Forms.ComboBox
 Imports Configurazioni
 Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.Controls
-Imports DevComponents.Editors
-Imports DevComponents.Editors.DateTimeAdv
-Imports DevComponents.Tree
 
 
 Partial Public Class Gestione

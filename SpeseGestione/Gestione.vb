@@ -1,14 +1,9 @@
 Imports FunzioniComuni.FormattaStringhe
-Imports FunzioniComuni.GestioneErrori
-Imports FunzioniComuni.GestioneDate
-Imports FunzioniComuni.GestioneDataGrid
 Imports FunzioniComuni.GestioneFiles
 
 Imports System.Resources
 
 Imports C1.Win.C1TrueDBGrid
-Imports SpeseGestione.VariabiliGlobali
-Imports SpeseGestione.GestioneCodici
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class Gestione

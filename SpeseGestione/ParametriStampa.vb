@@ -2,7 +2,6 @@ Imports System.Windows.Forms
 Imports System.Drawing
 
 Imports Configurazioni
-Imports Configurazioni.MultiDivise
 Imports FunzioniComuni
 Imports Reports
 
