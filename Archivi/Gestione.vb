@@ -55,7 +55,7 @@ Public Class Gestione
         ' CONFIGURO GLI OGGETTI
         ConfigurazioniSoftware.DefinizioneObjStd(Me, "")
 
-        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(758) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(758) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
         ' definizione dei bottoni di toolbar
         tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Help) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
         tlbBtnHelp.Image = ConfigurazioniSoftware.ToolbarImageList("HELP")
@@ -132,7 +132,7 @@ Public Class Gestione
         End With
         Controls.Add(cmbArchiviMuovi)
 
-        btnAnnulla.IndiceDescrizione = 9
+        btnAnnulla.IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
         Controls.Add(btnAnnulla)
 
         ' This must follow the Controls.Add calls, because the layout reads the position and size

@@ -42,7 +42,7 @@ Public Class Avvio
     End Sub
 
     Private Sub ImpostaTitolo()
-        Text = ConfigurazioniSoftware.Constants.Application.NomeSoftware & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+        Text = ConfigurazioniSoftware.Constants.Application.NomeSoftware & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
     End Sub
 
     Private Sub Aggiungi(Codice As Integer, Chiave As String, SolaLettura As Boolean, NuovoForm As Func(Of Form))

@@ -17,10 +17,10 @@ Public Class ExportGrid
     Private Sub ExportGrid_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         With ConfigurazioniSoftware
             .DefinizioneObjStd(Me, "")
-            Text = .DescrizioniInLingua(.Constants.StandardDescriptions.ExportExcelForm) & " (" & .DescrizioniInLingua(1) & " " & .Constants.Application.Versione & ")"
+            Text = .DescrizioniInLingua(.Constants.StandardDescriptions.ExportExcelForm) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
             btnEsporta.IndiceDescrizione = 97
             btnEsporta.Image = .ToolbarImageList("EXCEL")
-            btnAnnulla.IndiceDescrizione = 9
+            btnAnnulla.IndiceDescrizione = .Constants.StandardDescriptions.Annulla
             btnAnnulla.Image = .imlMenu.Images("ESCI")
             For Each Pulsante As MyButton In {btnEsporta, btnAnnulla}
                 Pulsante.ImageAlign = ContentAlignment.TopCenter

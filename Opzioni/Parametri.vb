@@ -35,11 +35,11 @@ Public Class Parametri
         'impostazione controlli
         With ConfigurazioniSoftware
             .DefinizioneObjStd(Me, "")
-            Me.Text = .DescrizioniInLingua.Item(17) & " (" & .DescrizioniInLingua.Item(1) & " " & .Constants.Application.Versione & ")"
+            Me.Text = .DescrizioniInLingua.Item(17) & " (" & .DescrizioniInLingua.Item(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
         End With
 
         'Help
-        tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(3) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
+        tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(ConfigurazioniSoftware.Constants.StandardDescriptions.Help) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
         tlbBtnHelp.Image = ConfigurazioniSoftware.ToolbarImageList("HELP")
 
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHelp)
@@ -336,13 +336,13 @@ Public Class Parametri
         panelPassword.Controls.Add(txtPasswordConferma)
 
         With btnAnnulla
-            .IndiceDescrizione = 9
+            .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
             .PosizioneRiga = panelPassword.PosizioneRiga + 1
         End With
         Me.Controls.Add(btnAnnulla)
 
         With btnOK
-            .IndiceDescrizione = 19
+            .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.OK
             .PosizioneRiga = btnAnnulla.PosizioneRiga
         End With
         Me.Controls.Add(btnOK)

@@ -149,10 +149,10 @@ Public Class Registrazione
             .DefinizioneObjStd(Me, "")
 
             ' The title is built as description 63 followed by "(description 1 version)".
-            Me.Text = .DescrizioniInLingua(63) & " (" & .DescrizioniInLingua(1) & " " & .Constants.Application.Versione & ")"
+            Me.Text = .DescrizioniInLingua(63) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
 
             'Aggiunge la toolbar standard
-            Me.tlbBtnHelp.TooltipText = .DescrizioniInLingua(3) & " (" & Me.ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
+            Me.tlbBtnHelp.TooltipText = .DescrizioniInLingua(.Constants.StandardDescriptions.Help) & " (" & Me.ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
             Me.tlbBtnHelp.Image = .ToolbarImageList("HELP")
             Me.tlbStandard.MenuBarTab.Buttons.Add(Me.tlbBtnHelp)
             AddHandler Me.tlbBtnHelp.Click, AddressOf tlbBtnHelp_Click
@@ -538,7 +538,7 @@ Public Class Registrazione
             'btnAnnullaRegistrazione
             '
             With Me.btnAnnulla
-                .IndiceDescrizione = 9
+                .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
                 .Image = Me.ConfigurazioniSoftware.imlMenu.Images("ESCI")
                 .ImageAlign = ContentAlignment.TopCenter
                 .TextAlign = ContentAlignment.BottomCenter

@@ -152,7 +152,7 @@ Public Class ReportConfig_New
         ' name builds nothing, and in Video mode the form then opens with an empty viewer.
         Select Case ReportName.ToUpper
             Case "SPESE CONFIGURAZIONE"
-                Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(701) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+                Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(701) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
                 Dim rpt As New SpeseConfigurazione_New
                 ' The report reads these values when it runs, so every property and the data
                 ' source must be set before Run.
@@ -169,7 +169,7 @@ Public Class ReportConfig_New
                     rptViewer.Document = rpt.Document
                 End If
             Case "SPESE GRAFICO"
-                Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(89) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+                Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(89) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
                 Dim rpt As New SpeseVisualizza_New
                 rpt.ConfigurazioniSoftware = ConfigurazioniSoftware
                 rpt.MeseConsiderato = MeseConsiderato
@@ -188,7 +188,7 @@ Public Class ReportConfig_New
                     rptViewer.Document = rpt.Document
                 End If
             Case "STAMPA AVANZATA SPESE/ENTRATE"
-                Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(768) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+                Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(768) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
                 Dim rpt As New SpeseStampaAvanzata_New
                 rpt.ConfigurazioniSoftware = ConfigurazioniSoftware
                 rpt.DataSource = dtDetails
@@ -202,7 +202,7 @@ Public Class ReportConfig_New
                     rptViewer.Document = rpt.Document
                 End If
             Case "STAMPA MENSILE"
-                Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(794) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+                Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(794) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
                 Dim rpt As New SpeseStampaMensile
                 rpt.ConfigurazioniSoftware = ConfigurazioniSoftware
                 rpt.DataSource = dvDetails

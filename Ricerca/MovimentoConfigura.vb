@@ -91,9 +91,9 @@ Public Class MovimentoConfigura
         End With
         Controls.Add(gridMovimenti)
 
-        btnOK.IndiceDescrizione = 19
+        btnOK.IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.OK
         Controls.Add(btnOK)
-        btnAnnulla.IndiceDescrizione = 9
+        btnAnnulla.IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
         Controls.Add(btnAnnulla)
         AcceptButton = btnOK
         CancelButton = btnAnnulla

@@ -107,9 +107,9 @@ Public Class MovimentiRicorrenti
             ' 0 selects the expense title and category list; any other value selects the income
             ' ones.
             If TipoMovimento = 0 Then
-                Me.Text = .DescrizioniInLingua(20) & " (" & .DescrizioniInLingua(1) & " " & .Constants.Application.Versione & ")"
+                Me.Text = .DescrizioniInLingua(20) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
             Else
-                Me.Text = .DescrizioniInLingua(98) & " (" & .DescrizioniInLingua(1) & " " & .Constants.Application.Versione & ")"
+                Me.Text = .DescrizioniInLingua(98) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
             End If
         End With
 
@@ -422,7 +422,7 @@ Public Class MovimentiRicorrenti
 
         'BtnAnnulla
         With btnAnnulla
-            .IndiceDescrizione = 9
+            .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
             .PosizioneRiga = panelDettagliRow3.PosizioneRiga + 1
         End With
         Me.Controls.Add(btnAnnulla)

@@ -43,24 +43,24 @@ Public Class Controlla
 		' end of Load.
 		Visible = False
 		ConfigurazioniSoftware.DefinizioneObjStd(Me, "")
-		Text = ConfigurazioniSoftware.DescrizioniInLingua(83) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+		Text = ConfigurazioniSoftware.DescrizioniInLingua(83) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
 		With tlbBtnHelp
-			.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(3) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
+			.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Help) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
 			.Image = ConfigurazioniSoftware.ToolbarImageList("HELP")
 		End With
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHelp)
 		AddHandler tlbBtnHelp.Click, AddressOf tlbBtnHelp_Click
 
 		With tlbBtnSalva
-			.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(22) & " (" & ConfigurazioniSoftware.Constants.Key.Salva.ToString & ")"
+			.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Salva) & " (" & ConfigurazioniSoftware.Constants.Key.Salva.ToString & ")"
 			.Image = ConfigurazioniSoftware.ToolbarImageList("SALVA")
 		End With
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnSalva)
 		AddHandler tlbBtnSalva.Click, AddressOf tlbBtnSalva_Click
 
 		With tlbBtnAbbandona
-			.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(23) & " (" & ConfigurazioniSoftware.Constants.Key.Abbandona.ToString & ")"
+			.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Abbandona) & " (" & ConfigurazioniSoftware.Constants.Key.Abbandona.ToString & ")"
 			.Image = ConfigurazioniSoftware.ToolbarImageList("ABBANDONA")
 		End With
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnAbbandona)
@@ -74,7 +74,7 @@ Public Class Controlla
 		AddHandler tlbBtnExcel.Click, AddressOf tlbBtnExcel_Click
 
 		With tlbBtnHome
-			.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(9)
+			.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla)
 			.Image = ConfigurazioniSoftware.ToolbarImageList("HOME")
 		End With
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHome)

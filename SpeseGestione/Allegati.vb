@@ -45,7 +45,7 @@ Public Class Allegati
 
         With ConfigurazioniSoftware
             .DefinizioneObjStd(Me, "")
-            Text = .DescrizioniInLingua(838) & " (" & .DescrizioniInLingua(1) & " " & .Constants.Application.Versione & ")"
+            Text = .DescrizioniInLingua(838) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
         End With
 
         With txtMovimento

@@ -48,7 +48,7 @@ Partial Public Class Gestione
 
 		ConfigurazioniSoftware.DefinizioneObjStd(Me)
 
-		Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(56) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+		Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(56) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
 		' Assigned before any of these helpers is called below. GestioneArchivi.Load feeds the
 		' archive combo.
@@ -89,28 +89,28 @@ Partial Public Class Gestione
 
 		' toolbar
 
-		tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(3) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
+		tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Help) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
 		tlbBtnHelp.Image = ConfigurazioniSoftware.ToolbarImageList("HELP")
 		' Buttons appear in the order they are added here.
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHelp)
 		AddHandler tlbBtnHelp.Click, AddressOf tlbBtnHelp_Click
 
-		tlbBtnSalva.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(22) & " (" & ConfigurazioniSoftware.Constants.Key.Salva.ToString & ")"
+		tlbBtnSalva.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Salva) & " (" & ConfigurazioniSoftware.Constants.Key.Salva.ToString & ")"
 		tlbBtnSalva.Image = ConfigurazioniSoftware.ToolbarImageList("SALVA")
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnSalva)
 		AddHandler tlbBtnSalva.Click, AddressOf tlbBtnSalva_Click
 
-		tlbBtnAbbandona.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(23) & " (" & ConfigurazioniSoftware.Constants.Key.Abbandona.ToString & ")"
+		tlbBtnAbbandona.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Abbandona) & " (" & ConfigurazioniSoftware.Constants.Key.Abbandona.ToString & ")"
 		tlbBtnAbbandona.Image = ConfigurazioniSoftware.ToolbarImageList("ABBANDONA")
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnAbbandona)
 		AddHandler tlbBtnAbbandona.Click, AddressOf tlbBtnAbbandona_Click
 
-		tlbBtnVideo.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(26)
+		tlbBtnVideo.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Video)
 		tlbBtnVideo.Image = ConfigurazioniSoftware.ToolbarImageList("VIDEO")
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnVideo)
 		AddHandler tlbBtnVideo.Click, AddressOf tlbBtnVideo_Click
 
-		tlbBtnStampa.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(27)
+		tlbBtnStampa.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Stampa)
 		tlbBtnStampa.Image = ConfigurazioniSoftware.ToolbarImageList("STAMPA")
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnStampa)
 		AddHandler tlbBtnStampa.Click, AddressOf tlbBtnStampa_Click
@@ -125,7 +125,7 @@ Partial Public Class Gestione
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnOpzioni)
 		AddHandler tlbBtnOpzioni.Click, AddressOf tlbBtnOpzioni_Click
 
-		tlbBtnHome.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(9)
+		tlbBtnHome.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla)
 		tlbBtnHome.Image = ConfigurazioniSoftware.ToolbarImageList("HOME")
 		tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHome)
 		' Home has no handler of its own. It runs btnAnnulla_Click, so both do exactly the same
@@ -655,7 +655,7 @@ Partial Public Class Gestione
 		Me.Controls.Add(btnAltriSaldi)
 
 		With btnAnnulla
-			.IndiceDescrizione = 9
+			.IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
 		End With
 		Me.Controls.Add(btnAnnulla)
 

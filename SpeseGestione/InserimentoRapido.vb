@@ -52,7 +52,7 @@ Public Class InserimentoRapido
         With ConfigurazioniSoftware
             .DefinizioneObjStd(Me, "")
 
-            Text = .DescrizioniInLingua(782) & " (" & .DescrizioniInLingua(1) & " " & .Constants.Application.Versione & ")"
+            Text = .DescrizioniInLingua(782) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
         End With
 
         GestioneArchivi.ConfigurazioniSoftware = ConfigurazioniSoftware
@@ -70,14 +70,14 @@ Public Class InserimentoRapido
 
 
         With ConfigurazioniSoftware
-            tlbBtnHelp.TooltipText = .DescrizioniInLingua(3) & " (" & .Constants.Key.Help.ToString & ")"
+            tlbBtnHelp.TooltipText = .DescrizioniInLingua(.Constants.StandardDescriptions.Help) & " (" & .Constants.Key.Help.ToString & ")"
             tlbBtnHelp.Image = .ToolbarImageList("HELP")
             tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHelp)
         End With
         AddHandler tlbBtnHelp.Click, AddressOf tlbBtnHelp_Click
 
         With ConfigurazioniSoftware
-            tlbBtnSalva.TooltipText = .DescrizioniInLingua(22) & " (" & .Constants.Key.Salva.ToString & ")"
+            tlbBtnSalva.TooltipText = .DescrizioniInLingua(.Constants.StandardDescriptions.Salva) & " (" & .Constants.Key.Salva.ToString & ")"
             tlbBtnSalva.Image = .ToolbarImageList("SALVA")
             tlbStandard.MenuBarTab.Buttons.Add(tlbBtnSalva)
         End With
@@ -91,7 +91,7 @@ Public Class InserimentoRapido
         AddHandler tlbBtnAllegati.Click, AddressOf tlbBtnAllegati_Click
 
         With ConfigurazioniSoftware
-            tlbBtnHome.TooltipText = .DescrizioniInLingua(9)
+            tlbBtnHome.TooltipText = .DescrizioniInLingua(.Constants.StandardDescriptions.Annulla)
             tlbBtnHome.Image = .ToolbarImageList("HOME")
             tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHome)
         End With
@@ -331,7 +331,7 @@ Public Class InserimentoRapido
         End With
 
         With btnAnnulla
-            .IndiceDescrizione = 9
+            .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
             .PosizioneRiga = panelGestione.PosizioneRiga + 1
             Me.Controls.Add(btnAnnulla)
         End With

@@ -85,9 +85,9 @@ Public Class ParametriStampa
     Me.Visible = False
 
     ConfigurazioniSoftware.DefinizioneObjStd(Me, "")
-    Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(791) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+    Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(791) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
-    tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(3) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
+    tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Help) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
     tlbBtnHelp.Image = ConfigurazioniSoftware.ToolbarImageList("HELP")
     tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHelp)
     AddHandler tlbBtnHelp.Click, AddressOf Me.tlbBtnHelp_Click
@@ -261,12 +261,12 @@ Public Class ParametriStampa
     End With
 
     With btnOK
-      .IndiceDescrizione = 19
+      .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.OK
       .PosizioneRiga = panelParametri.PosizioneRiga + 1
       Me.Controls.Add(btnOK)
     End With
     With btnAnnulla
-      .IndiceDescrizione = 9
+      .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
       .PosizioneRiga = btnOK.PosizioneRiga
       Me.Controls.Add(btnAnnulla)
     End With

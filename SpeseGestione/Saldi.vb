@@ -173,14 +173,14 @@ Public Class Saldi
         'Definizione oggetti standard form
         ConfigurazioniSoftware.DefinizioneObjStd(Me, "")
 
-        Text = ConfigurazioniSoftware.DescrizioniInLingua(873) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+        Text = ConfigurazioniSoftware.DescrizioniInLingua(873) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
         ' The two loaders need the configuration before GenerateRow calls them below.
         GestioneEntrate.ConfigurazioniSoftware = ConfigurazioniSoftware
         GestioneSpese.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         '*** TOOLBAR STANDARD ***
-        tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(3)
+        tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Help)
         tlbBtnHelp.Image = ConfigurazioniSoftware.ToolbarImageList("HELP")
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHelp)
         AddHandler tlbBtnHelp.Click, AddressOf tlbBtnHelp_Click
@@ -190,7 +190,7 @@ Public Class Saldi
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnExcel)
         AddHandler tlbBtnExcel.Click, AddressOf tlbBtnExcel_Click
 
-        tlbBtnHome.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(9)
+        tlbBtnHome.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla)
         tlbBtnHome.Image = ConfigurazioniSoftware.ToolbarImageList("HOME")
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHome)
         ' The Home button closes the window.

@@ -80,7 +80,7 @@ Partial Public Class Spese
         Me.Visible = False
 
         ConfigurazioniSoftware.DefinizioneObjStd(Me, "")
-        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua.Item(763) & " (" & ConfigurazioniSoftware.DescrizioniInLingua.Item(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua.Item(763) & " (" & ConfigurazioniSoftware.DescrizioniInLingua.Item(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
         ' The services receive the configuration here, not in the constructor, because the
         ' property is only set after construction.
@@ -95,17 +95,17 @@ Partial Public Class Spese
         '-----------------------------------------------------------------------------------------------
         ' creo la toolbar e la aggiungo alla form attivandone la procedura di gestione direttamente
         '-----------------------------------------------------------------------------------------------
-        tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(3) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
+        tlbBtnHelp.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(ConfigurazioniSoftware.Constants.StandardDescriptions.Help) & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
         tlbBtnHelp.Image = ConfigurazioniSoftware.ToolbarImageList.Item("HELP")
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHelp)
         AddHandler tlbBtnHelp.Click, AddressOf tlbBtnHelp_Click
 
-        tlbBtnVideo.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(26)
+        tlbBtnVideo.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(ConfigurazioniSoftware.Constants.StandardDescriptions.Video)
         tlbBtnVideo.Image = ConfigurazioniSoftware.ToolbarImageList.Item("VIDEO")
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnVideo)
         AddHandler tlbBtnVideo.Click, AddressOf tlbBtnVideo_Click
 
-        tlbBtnStampa.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(27)
+        tlbBtnStampa.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(ConfigurazioniSoftware.Constants.StandardDescriptions.Stampa)
         tlbBtnStampa.Image = ConfigurazioniSoftware.ToolbarImageList.Item("STAMPA")
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnStampa)
         AddHandler tlbBtnStampa.Click, AddressOf tlbBtnStampa_Click
@@ -115,7 +115,7 @@ Partial Public Class Spese
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnExcel)
         AddHandler tlbBtnExcel.Click, AddressOf tlbBtnExcel_Click
 
-        tlbBtnHome.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(9)
+        tlbBtnHome.TooltipText = ConfigurazioniSoftware.DescrizioniInLingua.Item(ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla)
         tlbBtnHome.Image = ConfigurazioniSoftware.ToolbarImageList.Item("HOME")
         tlbStandard.MenuBarTab.Buttons.Add(tlbBtnHome)
         ' Home closes the form through the same handler as the cancel button.
@@ -389,7 +389,7 @@ Partial Public Class Spese
 
         '--- pulsante annulla
         With btnAnnulla
-            .IndiceDescrizione = 9
+            .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
             .PosizioneRiga = gridVisualizza.PosizioneRiga + 1
             Me.Controls.Add(btnAnnulla)
         End With

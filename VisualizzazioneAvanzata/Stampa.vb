@@ -60,7 +60,7 @@ Public Class Stampa
         ' Hidden while the controls are built and laid out. It is shown again at the end of Load.
         Visible = False
         ConfigurazioniSoftware.DefinizioneObjStd(Me, "")
-        Text = ConfigurazioniSoftware.DescrizioniInLingua(768) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+        Text = ConfigurazioniSoftware.DescrizioniInLingua(768) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
         'titolo
         panelLimiti.PosizioneRiga = 1
@@ -261,9 +261,9 @@ Public Class Stampa
         End With
 
         ' pulsanti
-        btnOK.IndiceDescrizione = 19
+        btnOK.IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.OK
         Controls.Add(btnOK)
-        btnAnnulla.IndiceDescrizione = 9
+        btnAnnulla.IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
         Controls.Add(btnAnnulla)
 
         ConfiguraOggetti()
