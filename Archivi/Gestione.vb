@@ -117,7 +117,7 @@ Public Class Gestione
             .PosizioneColonna = 2
             .DataField = "Descrizione"
             ' Descriptions are limited to 50 characters.
-            .Definisci_MaxLenght(50)
+            .Definisci_MaxLength(50)
         End With
         Controls.Add(txtDescrizione)
 

@@ -63,12 +63,12 @@ Public Class MyComboBox
         End Set
     End Property
 
-    Public Sub Definisci_MaxLenght(Optional ByVal MaxLenght As Integer = 0)
-        If MaxLenght > 0 Then
-            Me.MaxLength = MaxLenght
+    Public Sub Definisci_MaxLength(Optional ByVal MaxLength As Integer = 0)
+        If MaxLength > 0 Then
+            Me.MaxLength = MaxLength
             ' Not scaled by Resizing. At factor 1, 20 characters give 160; 5 give 40, raised to
             ' 90; 50 give 400, capped at 350.
-            Width = MaxLenght * 8 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo
+            Width = MaxLength * 8 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo
             If Width < 90 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo Then
                 Width = 90 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo
             ElseIf Width > 350 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo Then

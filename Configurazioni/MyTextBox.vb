@@ -23,7 +23,7 @@ Public Class MyTextBox
         AutoSize = False
         Font = New Font(MyObjDefinition.FontStd.TextBox.Name, CInt(MyObjDefinition.FontStd.TextBox.Size * Resizing), FontStyle.Regular, GraphicsUnit.Point)
         OriginalFont = Font
-        ' Kept for Definisci_MaxLenght, which scales widths by it.
+        ' Kept for Definisci_MaxLength, which scales widths by it.
         Me.Resizing = Resizing
         Height = MyObjDefinition.HeightStd.TextBox
         BackColor = Color.White
@@ -34,10 +34,10 @@ Public Class MyTextBox
     ''' Zero or negative leaves MaxLength and Width as they are. At Resizing 1 and factor 1, 50
     ''' characters give 400; 2 give 16, raised to 30; 100 give 800, capped at 750.
     ''' </summary>
-    Public Sub Definisci_MaxLenght(Optional ByVal MaxLenght As Integer = 0)
-        If MaxLenght > 0 Then
-            Me.MaxLength = MaxLenght
-            Width = MaxLenght * 8 * Resizing * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo
+    Public Sub Definisci_MaxLength(Optional ByVal MaxLength As Integer = 0)
+        If MaxLength > 0 Then
+            Me.MaxLength = MaxLength
+            Width = MaxLength * 8 * Resizing * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo
             If Width < 30 * Resizing * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo Then
                 Width = 30 * Resizing * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo
             ElseIf Width > 750 * Resizing * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo Then

@@ -57,7 +57,7 @@ Public Class Parametri
         With cmbLingua
             .PosizioneRiga = lblLingua.PosizioneRiga
             .PosizioneColonna = 2
-            .Definisci_MaxLenght(50)
+            .Definisci_MaxLength(50)
 
             .DropDownStyle = ComboBoxStyle.DropDownList
 
@@ -89,7 +89,7 @@ Public Class Parametri
         With txtValuta
             .PosizioneRiga = lblValuta.PosizioneRiga
             .PosizioneColonna = lblValuta.PosizioneColonna + 1
-            .Definisci_MaxLenght(5)
+            .Definisci_MaxLength(5)
         End With
         panelValuta.Controls.Add(txtValuta)
 
@@ -313,7 +313,7 @@ Public Class Parametri
         With txtPassword
             .PosizioneRiga = lblPassword.PosizioneRiga
             .PasswordChar = "*"c
-            .Definisci_MaxLenght(20)
+            .Definisci_MaxLength(20)
             .PosizioneColonna = lblPassword.PosizioneColonna + 1
             .Enabled = False
         End With
@@ -329,7 +329,7 @@ Public Class Parametri
         With txtPasswordConferma
             .PosizioneRiga = lblPasswordConferma.PosizioneRiga
             .PasswordChar = txtPassword.PasswordChar
-            .Definisci_MaxLenght(20)
+            .Definisci_MaxLength(20)
             .PosizioneColonna = txtPassword.PosizioneColonna
             .Enabled = False
         End With

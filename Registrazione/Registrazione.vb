@@ -182,7 +182,7 @@ Public Class Registrazione
                 .PosizioneRiga = Me.lblCognome.PosizioneRiga
                 .PosizioneColonna = Me.lblCognome.PosizioneColonna + 1
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.Cognome
-                .Definisci_MaxLenght(100)
+                .Definisci_MaxLength(100)
                 Me.panelPersonaFisica.Controls.Add(Me.txtCognome)
             End With
 
@@ -204,7 +204,7 @@ Public Class Registrazione
                 .PosizioneRiga = Me.lblNome.PosizioneRiga
                 .PosizioneColonna = Me.txtCognome.PosizioneColonna
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.Nome
-                .Definisci_MaxLenght(100)
+                .Definisci_MaxLength(100)
                 Me.panelPersonaFisica.Controls.Add(Me.txtNome)
             End With
 
@@ -225,7 +225,7 @@ Public Class Registrazione
                 .PosizioneRiga = Me.lblCodiceFiscale.PosizioneRiga
                 .PosizioneColonna = txtCognome.PosizioneColonna
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.CodiceFiscale
-                .Definisci_MaxLenght(50)
+                .Definisci_MaxLength(50)
                 Me.panelPersonaFisica.Controls.Add(Me.txtCodiceFiscale)
             End With
 
@@ -252,7 +252,7 @@ Public Class Registrazione
                 .PosizioneRiga = Me.lblRagioneSociale.PosizioneRiga
                 .PosizioneColonna = Me.lblRagioneSociale.PosizioneColonna + 1
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.RagioneSociale
-                .Definisci_MaxLenght(100)
+                .Definisci_MaxLength(100)
                 Me.panelPersonaGiuridica.Controls.Add(Me.txtRagioneSociale)
             End With
 
@@ -273,7 +273,7 @@ Public Class Registrazione
                 .PosizioneRiga = Me.lblPartitaIva.PosizioneRiga
                 .PosizioneColonna = txtRagioneSociale.PosizioneColonna
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.PartitaIva
-                .Definisci_MaxLenght(30)
+                .Definisci_MaxLength(30)
                 Me.panelPersonaGiuridica.Controls.Add(Me.txtPartitaIva)
             End With
 
@@ -296,7 +296,7 @@ Public Class Registrazione
             With Me.txtCodiceFiscaleAzienda
                 .PosizioneRiga = Me.lblPartitaIva.PosizioneRiga
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.CodiceFiscaleAzienda
-                .Definisci_MaxLenght(30)
+                .Definisci_MaxLength(30)
                 Me.panelPersonaGiuridica.Controls.Add(Me.txtCodiceFiscaleAzienda)
             End With
 
@@ -317,7 +317,7 @@ Public Class Registrazione
             With Me.txtCodiceDestinatario
                 .PosizioneRiga = Me.lblPartitaIva.PosizioneRiga
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.CodiceDestinatario
-                .Definisci_MaxLenght(20)
+                .Definisci_MaxLength(20)
                 Me.panelPersonaGiuridica.Controls.Add(Me.txtCodiceDestinatario)
             End With
 
@@ -342,7 +342,7 @@ Public Class Registrazione
                 .PosizioneRiga = Me.lblIndirizzo.PosizioneRiga
                 .PosizioneColonna = 2
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.Indirizzo
-                .Definisci_MaxLenght(100)
+                .Definisci_MaxLength(100)
                 ' A nonzero IndiceMsg makes the field mandatory. btnInvia_Click shows the
                 ' description with this index when the field is empty. Fields without IndiceMsg
                 ' are optional.
@@ -367,7 +367,7 @@ Public Class Registrazione
                 .PosizioneRiga = Me.lblCap.PosizioneRiga
                 .PosizioneColonna = Me.txtIndirizzo.PosizioneColonna
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.CAP
-                .Definisci_MaxLenght(8)
+                .Definisci_MaxLength(8)
                 .IndiceMsg = 165
                 Me.Controls.Add(Me.txtCap)
             End With
@@ -390,7 +390,7 @@ Public Class Registrazione
             With Me.txtCitta
                 .PosizioneRiga = Me.lblCitta.PosizioneRiga
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.Citta
-                .Definisci_MaxLenght(65)
+                .Definisci_MaxLength(65)
                 .IndiceMsg = 166
                 Me.Controls.Add(Me.txtCitta)
             End With
@@ -411,7 +411,7 @@ Public Class Registrazione
             With Me.txtProvincia
                 .PosizioneRiga = Me.lblProvincia.PosizioneRiga
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.Provincia
-                .Definisci_MaxLenght(5)
+                .Definisci_MaxLength(5)
                 Me.Controls.Add(Me.txtProvincia)
             End With
 
@@ -433,7 +433,7 @@ Public Class Registrazione
                 .PosizioneColonna = Me.txtIndirizzo.PosizioneColonna
                 .IndiceMsg = 105
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.Nazione
-                .Definisci_MaxLenght(50)
+                .Definisci_MaxLength(50)
                 Me.Controls.Add(Me.txtNazione)
             End With
 
@@ -455,7 +455,7 @@ Public Class Registrazione
                 .PosizioneColonna = Me.txtIndirizzo.PosizioneColonna
                 .IndiceMsg = 104
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.Mail
-                .Definisci_MaxLenght(50)
+                .Definisci_MaxLength(50)
                 Me.Controls.Add(Me.txtMail)
             End With
 
@@ -479,7 +479,7 @@ Public Class Registrazione
                 ' as it appears here, with at most 10 characters.
                 .CharacterCasing = CharacterCasing.Upper
                 .Text = Me.ConfigurazioniSoftware.CurrentUser.License.RegistrationKey
-                .Definisci_MaxLenght(10)
+                .Definisci_MaxLength(10)
                 Me.Controls.Add(Me.txtRegistrazione)
             End With
 

@@ -227,7 +227,7 @@ Public Class MovimentiRicorrenti
             .PosizioneRiga = lblDescrizione.PosizioneRiga
             .PosizioneColonna = 2
             .DataField = "Descrizione"
-            .Definisci_MaxLenght(200)
+            .Definisci_MaxLength(200)
             ' 30% of the screen width, for example 576 px on a 1920 px screen.
             .Width = My.Computer.Screen.Bounds.Width * 0.3
             .IndiceMsg = 127
@@ -267,7 +267,7 @@ Public Class MovimentiRicorrenti
         With cmbCategoria
             .PosizioneRiga = lblCategoria.PosizioneRiga
             .PosizioneColonna = lblCategoria.PosizioneColonna + 1
-            .Definisci_MaxLenght(200)
+            .Definisci_MaxLength(200)
             ' 25% of the screen width, for example 480 px on a 1920 px screen.
             .Width = My.Computer.Screen.Bounds.Width * 0.25
         End With
@@ -334,7 +334,7 @@ Public Class MovimentiRicorrenti
             .PosizioneColonna = lblDataFine.PosizioneColonna + 1
             .DataField = "DataFineSeleziona"
             .DropDownStyle = ComboBoxStyle.DropDownList
-            .Definisci_MaxLenght(20)
+            .Definisci_MaxLength(20)
         End With
         panelDettagliRow2.Controls.Add(cmbDataFine)
 
@@ -403,7 +403,7 @@ Public Class MovimentiRicorrenti
             .PosizioneColonna = txtRipetiOgni.PosizioneColonna + 1
             .DataField = "RipetiOgniTipo"
             .DropDownStyle = ComboBoxStyle.DropDownList
-            .Definisci_MaxLenght(10)
+            .Definisci_MaxLength(10)
         End With
         panelDettagliRow3.Controls.Add(cmbRipetiOgni)
 

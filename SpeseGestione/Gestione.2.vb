@@ -214,7 +214,7 @@ Partial Public Class Gestione
 		With cmbAnno
 			.PosizioneRiga = lblAnno.PosizioneRiga
 			.PosizioneColonna = lblAnno.PosizioneColonna + 1
-			.Definisci_MaxLenght(4)
+			.Definisci_MaxLength(4)
 			' 5% of the screen width, e.g. 96 px on a 1920 px screen, sized for the 4-digit limit
 			' above.
 			.Width = My.Computer.Screen.Bounds.Width * 0.05

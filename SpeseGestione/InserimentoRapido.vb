@@ -119,7 +119,7 @@ Public Class InserimentoRapido
                 .PosizioneRiga = lblMovimentoTipo.PosizioneRiga
                 .PosizioneColonna = 2
                 .DropDownStyle = ComboBoxStyle.DropDownList
-                .Definisci_MaxLenght(20)
+                .Definisci_MaxLength(20)
                 Me.panelMovimentoTipo.Controls.Add(cmbMovimentoTipo)
 
                 ' ID 0 records one movement; ID 1 also records the opposite movement in
@@ -181,7 +181,7 @@ Public Class InserimentoRapido
                 .PosizioneRiga = lblTipo.PosizioneRiga
                 .PosizioneColonna = 2
                 .DropDownStyle = ComboBoxStyle.DropDownList
-                .Definisci_MaxLenght(10)
+                .Definisci_MaxLength(10)
                 Me.panelGestione.Controls.Add(cmbTipo)
 
                 Dim ListaMovimenti As New List(Of GenericListClass)
@@ -238,7 +238,7 @@ Public Class InserimentoRapido
             With cmbDescrizione
                 .PosizioneRiga = lblDescrizione.PosizioneRiga
                 .PosizioneColonna = lblDescrizione.PosizioneColonna + 1
-                .Definisci_MaxLenght(200)
+                .Definisci_MaxLength(200)
                 Me.panelGestione.Controls.Add(cmbDescrizione)
             End With
         End With
@@ -252,7 +252,7 @@ Public Class InserimentoRapido
             With cmbCategoria
                 .PosizioneRiga = lblCategoria.PosizioneRiga
                 .PosizioneColonna = lblCategoria.PosizioneColonna + 1
-                .Definisci_MaxLenght(200)
+                .Definisci_MaxLength(200)
                 Me.panelGestione.Controls.Add(cmbCategoria)
             End With
         End With

@@ -416,7 +416,7 @@ Public Class Saldi
         With cmbAnnoDal
             .PosizioneRiga = lblAnnoDal.PosizioneRiga
             .PosizioneColonna = 4
-            .Definisci_MaxLenght(4)
+            .Definisci_MaxLength(4)
             .Width = CInt(My.Computer.Screen.Bounds.Width * 0.05)
             ' AnnoVisualizzato is preselected when it is among the defined years. Otherwise the
             ' last listed year is selected, and nothing is selected when the list is empty.
@@ -462,7 +462,7 @@ Public Class Saldi
         With cmbAnnoAl
             .PosizioneRiga = lblAnnoAl.PosizioneRiga
             .PosizioneColonna = lblAnnoAl.PosizioneColonna + 1
-            .Definisci_MaxLenght(4)
+            .Definisci_MaxLength(4)
             .Width = CInt(My.Computer.Screen.Bounds.Width * 0.05)
             Dim iSelectedIndex As Integer = -1
             For Each an As Integer In ConfigurazioniSoftware.GetAnniDefiniti()

@@ -175,7 +175,7 @@ Partial Public Class Spese
         With panelLimiti_cmbAnnoDal
             .PosizioneRiga = panelLimiti_lblAnnoDal.PosizioneRiga
             .PosizioneColonna = 4
-            .Definisci_MaxLenght(4)
+            .Definisci_MaxLength(4)
             .Width = 40 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
             Dim Idx As Integer = -1
             ' Selects the current year if it is in the list, otherwise the last year. An empty
@@ -229,7 +229,7 @@ Partial Public Class Spese
         With panelLimiti_cmbAnnoAl
             .PosizioneRiga = panelLimiti_lblAnnoAl.PosizioneRiga
             .PosizioneColonna = 8
-            .Definisci_MaxLenght(4)
+            .Definisci_MaxLength(4)
             .Width = panelLimiti_cmbAnnoDal.Width
             Dim Idx As Integer = -1
             For Each Anno As Integer In vColAnni
@@ -261,7 +261,7 @@ Partial Public Class Spese
             .PosizioneRiga = panelLimiti_lblTipo.PosizioneRiga
             .PosizioneColonna = 2
             .DropDownStyle = ComboBoxStyle.DropDownList
-            .Definisci_MaxLenght(10)
+            .Definisci_MaxLength(10)
             panelLimiti.Controls.Add(panelLimiti_cmbTipo)
 
             Dim vTipo As New List(Of Configurazioni.GenericListClass)

@@ -102,7 +102,7 @@ Public Class Stampa
             .PosizioneColonna = 4
             ' This combo is not a DropDownList, so its text can be typed. btnOK_Click reads it
             ' with Integer.Parse, so it must hold digits.
-            .Definisci_MaxLenght(4) 'Anno in formato YYYY
+            .Definisci_MaxLength(4) 'Anno in formato YYYY
             ' Widths are multiplied by the screen factor so the layout scales with the display.
             .Width = 40 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
             Dim AnnoIndex As Integer = -1
@@ -154,7 +154,7 @@ Public Class Stampa
         With panelLimiti_cmbAnnoAl
             .PosizioneRiga = panelLimiti_lblAnnoAl.PosizioneRiga
             .PosizioneColonna = 8
-            .Definisci_MaxLenght(4) 'Anno in formato YYYY
+            .Definisci_MaxLength(4) 'Anno in formato YYYY
             .Width = panelLimiti_cmbAnnoDal.Width
             Dim AnnoIndex As Integer = -1
             For Each anno As Integer In lista
@@ -183,7 +183,7 @@ Public Class Stampa
             .PosizioneRiga = panelLimiti_lblTipo.PosizioneRiga
             .PosizioneColonna = 2
             .DropDownStyle = ComboBoxStyle.DropDownList
-            .Definisci_MaxLenght(10) 'SPESA O ENTRATA
+            .Definisci_MaxLength(10) 'SPESA O ENTRATA
             panelLimiti.Controls.Add(panelLimiti_cmbTipo)
             Dim listaTipi As New List(Of GenericListClass)
             Dim item As GenericListClass
