@@ -19,7 +19,7 @@ Public Class MyBubbleBar
     Public ReadOnly tlbBtnUltimo As New MyBubbleBarButton
     Public ReadOnly tlbBtnTrova As New MyBubbleBarButton
     Public ReadOnly ToolTip As New MyLabel(1)
-    Private ReadOnly Timer1 As New System.Windows.Forms.Timer
+    Private ReadOnly tmrOrologio As New System.Windows.Forms.Timer
     Public OriginalWidth As Integer
     Public OriginalHeight As Integer
 
@@ -36,11 +36,11 @@ Public Class MyBubbleBar
         Dock = DockStyle.Top
         TooltipOutlineColor = Color.Gray
         TooltipTextColor = Color.White
-        AddHandler Timer1.Tick, AddressOf Timer1_Tick
-        Timer1.Tag = ToolTip
+        AddHandler tmrOrologio.Tick, AddressOf tmrOrologio_Tick
+        tmrOrologio.Tag = ToolTip
         ' The timer keeps its default 100 ms interval and ticks on the UI thread, so the handler
         ' can update the label directly.
-        Timer1.Start()
+        tmrOrologio.Start()
 
         With ToolTip
             .Font = New Font("Trebuchet MS", 12, FontStyle.Bold, GraphicsUnit.Point)
@@ -77,7 +77,7 @@ Public Class MyBubbleBar
     ''' Rebuilds the text as prefix, three spaces, a dash, three spaces, date and time, keeping
     ''' whatever precedes the first three-spaces-dash.
     ''' </summary>
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs)
+    Private Sub tmrOrologio_Tick(sender As Object, e As EventArgs)
         Try
             With CType(CType(sender, Timer).Tag, MyLabel)
                 Dim Idx As Integer = .Text.IndexOf(Space(3) & "-")
@@ -96,14 +96,14 @@ Public Class MyBubbleBar
             End With
         Catch ex As Exception
             ' Any failure stops the clock for good; it is never restarted.
-            Timer1.Stop()
-            Timer1.Dispose()
+            tmrOrologio.Stop()
+            tmrOrologio.Dispose()
         End Try
     End Sub
 
     ''' <summary>The clock's timer ends with the bar.</summary>
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If disposing Then Timer1.Dispose()
+        If disposing Then tmrOrologio.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 

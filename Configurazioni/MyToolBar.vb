@@ -8,7 +8,7 @@ Public Class MyToolBar
     Inherits ToolBar
 
     Public ReadOnly ToolTip As New MyLabel(1)
-    Private ReadOnly Timer1 As New System.Windows.Forms.Timer
+    Private ReadOnly tmrOrologio As New System.Windows.Forms.Timer
 
 
     Public Sub New()
@@ -16,9 +16,9 @@ Public Class MyToolBar
         Font = MyObjDefinition.FontStd.Menu
         Cursor = Cursors.Hand
         BackColor = Color.GhostWhite
-        AddHandler Timer1.Tick, AddressOf Timer1_Tick
-        Timer1.Tag = ToolTip
-        Timer1.Start()
+        AddHandler tmrOrologio.Tick, AddressOf tmrOrologio_Tick
+        tmrOrologio.Tag = ToolTip
+        tmrOrologio.Start()
 
         With ToolTip
             .Font = New Font("Trebuchet MS", 12, FontStyle.Bold, GraphicsUnit.Point)
@@ -44,7 +44,7 @@ Public Class MyToolBar
 
     ''' <summary>The clock's timer ends with the toolbar.</summary>
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If disposing Then Timer1.Dispose()
+        If disposing Then tmrOrologio.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 
@@ -53,7 +53,7 @@ Public Class MyToolBar
     ''' Keeps the prefix before the first three-spaces-dash and refreshes the date and time; any
     ''' exception stops and disposes the timer.
     ''' </summary>
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs)
+    Private Sub tmrOrologio_Tick(sender As Object, e As EventArgs)
         Try
             With CType(CType(sender, Timer).Tag, MyLabel)
                 Dim Idx As Integer = .Text.IndexOf(String.Format("{0}-", Space(3)))
@@ -67,8 +67,8 @@ Public Class MyToolBar
                 End If
             End With
         Catch ex As Exception
-            Timer1.Stop()
-            Timer1.Dispose()
+            tmrOrologio.Stop()
+            tmrOrologio.Dispose()
         End Try
     End Sub
 End Class

@@ -57,7 +57,7 @@ Public Class ArchiviTests
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Using d As New ChiudiDialoghi()
             Dim frm = Apri(cfg)
-            Dim Orologio As Timer = Campo(Of Timer)(Barra(frm), "Timer1")
+            Dim Orologio As Timer = Campo(Of Timer)(Barra(frm), "tmrOrologio")
             Crea(frm, "Casa")
             Crea(frm, "Lavoro")
             Assert.False(IO.File.Exists(cfg.PercorsoFilesXML & "Archivi.xml"))
