@@ -105,15 +105,9 @@ Partial Public Class ConfigurazioniSoftware
     End Property
 
     ''' <summary>
-    ''' A new list at each read, so two combos bound to GlobalMesi and GlobalMesi2 keep their own
-    ''' position.
+    ''' A new list at each read, so two combos bound to it keep their own position.
     ''' </summary>
     Public ReadOnly Property GlobalMesi As List(Of GenericListClass)
-        Get
-            Return New GlobalCollections With {.ConfigurazioniSoftware = Me}.LoadMesi
-        End Get
-    End Property
-    Public ReadOnly Property GlobalMesi2 As List(Of GenericListClass)
         Get
             Return New GlobalCollections With {.ConfigurazioniSoftware = Me}.LoadMesi
         End Get

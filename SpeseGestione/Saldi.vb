@@ -448,7 +448,7 @@ Public Class Saldi
 
             .ValueMember = "ID"
             .DisplayMember = "Descrizione"
-            .DataSource = ConfigurazioniSoftware.GlobalMesi2
+            .DataSource = ConfigurazioniSoftware.GlobalMesi
             .SelectedValue = MeseVisualizzato
         End With
 

@@ -214,7 +214,7 @@ Partial Public Class Spese
         With panelLimiti_cmbMeseAl
             .ValueMember = "ID"
             .DisplayMember = "Descrizione"
-            .DataSource = ConfigurazioniSoftware.GlobalMesi2
+            .DataSource = ConfigurazioniSoftware.GlobalMesi
             .SelectedValue = Date.Now.Month
         End With
 

@@ -138,7 +138,7 @@ Public Class Stampa
             With panelLimiti_cmbMeseAl
                 .ValueMember = "ID"
                 .DisplayMember = "Descrizione"
-                .DataSource = ConfigurazioniSoftware.GlobalMesi2
+                .DataSource = ConfigurazioniSoftware.GlobalMesi
                 ' MeseAl is likewise a position in the second month list.
                 .SelectedIndex = MeseAl
             End With
