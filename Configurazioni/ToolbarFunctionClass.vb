@@ -23,7 +23,7 @@ Public Enum ToolbarFunctionClass
     Salva = Save
     ItemSave = Save
     Abbandona = Cancel
-    ItemAbord = Cancel
+    ItemAbort = Cancel
     Elimina = Delete
     ItemDelete = Delete
     Primo = First

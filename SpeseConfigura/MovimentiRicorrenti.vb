@@ -480,7 +480,7 @@ Public Class MovimentiRicorrenti
         ElseIf e.KeyCode = ConfigurazioniSoftware.Constants.Key.Salva Then
             FunzioniToolbar(ToolbarFunctionClass.ItemSave)
         ElseIf e.KeyCode = ConfigurazioniSoftware.Constants.Key.Abbandona Then
-            FunzioniToolbar(ToolbarFunctionClass.ItemAbord)
+            FunzioniToolbar(ToolbarFunctionClass.ItemAbort)
         ElseIf e.KeyCode = ConfigurazioniSoftware.Constants.Key.Elimina Then
             FunzioniToolbar(ToolbarFunctionClass.ItemDelete)
         ElseIf e.KeyCode = ConfigurazioniSoftware.Constants.Key.Ricerca Then
@@ -571,7 +571,7 @@ Public Class MovimentiRicorrenti
     End Sub
 
     Private Sub tlbBtnAbbandona_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        FunzioniToolbar(ToolbarFunctionClass.ItemAbord)
+        FunzioniToolbar(ToolbarFunctionClass.ItemAbort)
     End Sub
 
     Private Sub tlbBtnVideo_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -726,7 +726,7 @@ Public Class MovimentiRicorrenti
 
                 Me.Cursor = Cursors.Default
 
-            Case ToolbarFunctionClass.ItemAbord
+            Case ToolbarFunctionClass.ItemAbort
                 'Abbandona
                 Me.Cursor = Cursors.WaitCursor
 
