@@ -80,7 +80,7 @@ Public Class MyNumericBox
     End Sub
 
     Private Sub MyNumericBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles Me.KeyPress
-        Dim TextBox As String = Text.ToString
+        Dim TextBox As String = Text
         Select Case e.KeyChar
             ' Separators bypass the flag. Only one is allowed, and it is turned into the culture's
             ' currency decimal separator.
