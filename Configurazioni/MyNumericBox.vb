@@ -80,14 +80,14 @@ Public Class MyNumericBox
     End Sub
 
     Private Sub MyNumericBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles Me.KeyPress
-        Dim TextBox As String = Text
+        Dim Testo As String = Text
         Select Case e.KeyChar
             ' Separators bypass the flag. Only one is allowed, and it is turned into the culture's
             ' currency decimal separator.
             Case ",", "."
                 If DecimalPlaces = 0 Then
                     e.KeyChar = String.Empty
-                ElseIf TextBox.Contains(",") Or TextBox.Contains(".") Then
+                ElseIf Testo.Contains(",") Or Testo.Contains(".") Then
                     e.KeyChar = String.Empty
                 ElseIf CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator = "," Then
                     If e.KeyChar = "." Then
