@@ -1,7 +1,7 @@
 ''' <summary>
 ''' MovimentoConfiguratoClass.RipetiOgniTipo: the step of a recurring movement.
 ''' </summary>
-Public Enum RipetizioneMovimentoCalss
+Public Enum RipetizioneMovimentoClass
     Giorni = 0
     Mesi = 1
     Anni = 2

@@ -195,11 +195,11 @@ Public Class Spese
                         ' The step is RipetiOgni days, months or years, depending on the
                         ' repeat type.
                         Select Case movconfigura.RipetiOgniTipo
-                            Case RipetizioneMovimentoCalss.Giorni
+                            Case RipetizioneMovimentoClass.Giorni
                                 tmpData = DateAdd(DateInterval.Day, movconfigura.RipetiOgni, tmpData)
-                            Case RipetizioneMovimentoCalss.Mesi
+                            Case RipetizioneMovimentoClass.Mesi
                                 tmpData = DateAdd(DateInterval.Month, movconfigura.RipetiOgni, tmpData)
-                            Case RipetizioneMovimentoCalss.Anni
+                            Case RipetizioneMovimentoClass.Anni
                                 tmpData = DateAdd(DateInterval.Year, movconfigura.RipetiOgni, tmpData)
                         End Select
 
@@ -207,7 +207,7 @@ Public Class Spese
                         ' month has it, otherwise the last day is used. For example, from 31
                         ' Jan 2024 one month gives 29 Feb, and the next gives 31 Mar rather
                         ' than 29 Mar.
-                        If movconfigura.RipetiOgniTipo <> RipetizioneMovimentoCalss.Giorni Then
+                        If movconfigura.RipetiOgniTipo <> RipetizioneMovimentoClass.Giorni Then
                             If GiornoOriginale <> tmpData.Day Then
                                 If GiornoOriginale <= Date.DaysInMonth(tmpData.Year, tmpData.Month) Then
                                     tmpData = New Date(tmpData.Year, tmpData.Month, GiornoOriginale, New System.Globalization.GregorianCalendar)

@@ -20,7 +20,7 @@ Public Class ConfigurazioniTests
         Return New SpesaClass With {.ID = -1, .Data = Data, .DataOld = Data, .Descrizione = Descrizione, .Consuntivo = Importo, .Codice = Codice, .Categoria = Categoria}
     End Function
 
-    Private Shared Sub Ricorrente(Configurazione As ConfigurazioniSoftware, Tipo As TipoMovimentoClass, Codice As Integer, Inizio As Date, Ogni As Integer, OgniTipo As RipetizioneMovimentoCalss, Optional Fine As Date = Nothing)
+    Private Shared Sub Ricorrente(Configurazione As ConfigurazioniSoftware, Tipo As TipoMovimentoClass, Codice As Integer, Inizio As Date, Ogni As Integer, OgniTipo As RipetizioneMovimentoClass, Optional Fine As Date = Nothing)
         Dim Movimenti As New MovimentiConfigura With {.ConfigurazioniSoftware = Configurazione}
         Movimenti.LoadTable()
         Movimenti.dtArchivio.Rows.Add(CInt(Tipo), Codice, "Ricorrente " & Codice, 100.0, "Casa", Inizio, CInt(OgniTipo), Ogni,
@@ -48,7 +48,7 @@ Public Class ConfigurazioniTests
     <Fact>
     Public Sub RecurringExpenseExpandsIntoLockedPlannedRows()
         Dim Configurazione = NuovaConfigurazione()
-        Ricorrente(Configurazione, TipoMovimentoClass.Spesa, 7, New Date(2024, 1, 31), 1, RipetizioneMovimentoCalss.Mesi)
+        Ricorrente(Configurazione, TipoMovimentoClass.Spesa, 7, New Date(2024, 1, 31), 1, RipetizioneMovimentoClass.Mesi)
         Dim Gestore As New Spese With {.ConfigurazioniSoftware = Configurazione}
         Gestore.Save({Spesa(New Date(2024, 2, 29), "Affitto pagato", 95, 7)}.ToList)
 
@@ -62,8 +62,8 @@ Public Class ConfigurazioniTests
     <Fact>
     Public Sub YearAndDayStepsStopAtEndDate()
         Dim Configurazione = NuovaConfigurazione()
-        Ricorrente(Configurazione, TipoMovimentoClass.Spesa, 1, New Date(2024, 2, 29), 1, RipetizioneMovimentoCalss.Anni, New Date(2025, 3, 1))
-        Ricorrente(Configurazione, TipoMovimentoClass.Spesa, 2, New Date(2025, 12, 25), 10, RipetizioneMovimentoCalss.Giorni)
+        Ricorrente(Configurazione, TipoMovimentoClass.Spesa, 1, New Date(2024, 2, 29), 1, RipetizioneMovimentoClass.Anni, New Date(2025, 3, 1))
+        Ricorrente(Configurazione, TipoMovimentoClass.Spesa, 2, New Date(2025, 12, 25), 10, RipetizioneMovimentoClass.Giorni)
 
         Dim Lista = New Spese With {.ConfigurazioniSoftware = Configurazione}.Load(1, 2024, 2, 2026, True, True)
         Assert.Equal({New Date(2024, 2, 29), New Date(2025, 2, 28)}, Lista.Where(Function(s) s.Codice = 1).Select(Function(s) s.Data).OrderBy(Function(d) d))
@@ -144,7 +144,7 @@ Public Class ConfigurazioniTests
         Dim Stipendio As New EntrataClass With {.ID = -1, .Data = New Date(2024, 6, 5), .DataOld = New Date(2024, 6, 5), .Descrizione = "Stipendio", .Consuntivo = 1500}
         Dim Rimborso As New EntrataClass With {.ID = -1, .Data = New Date(2024, 6, 8), .DataOld = New Date(2024, 6, 8), .Descrizione = "Rimborso", .Consuntivo = 40, .IsIncassata = False}
         Gestore.Save({Stipendio, Rimborso}.ToList)
-        Ricorrente(Configurazione, TipoMovimentoClass.Entrata, 3, New Date(2024, 6, 20), 1, RipetizioneMovimentoCalss.Mesi)
+        Ricorrente(Configurazione, TipoMovimentoClass.Entrata, 3, New Date(2024, 6, 20), 1, RipetizioneMovimentoClass.Mesi)
 
         Dim Lista = Gestore.Load(6, 2024, 6, 2024, False, True)
         Assert.Equal({"Stipendio", "Ricorrente 3"}, Lista.Select(Function(e) e.Descrizione))

@@ -37,9 +37,9 @@ Public Class ReportsTests
         Dim Movimenti As New MovimentiConfigura With {.ConfigurazioniSoftware = cfg}
         Movimenti.LoadTable()
         For i As Integer = 1 To Quanti
-            Movimenti.dtArchivio.Rows.Add(CInt(TipoMovimentoClass.Spesa), i, "Affitto " & i, 500.0 + i, "Casa", New Date(2023, 1, 5), CInt(RipetizioneMovimentoCalss.Mesi), 1, CInt(DataFineOpzioneClass.Nessuna), DBNull.Value)
+            Movimenti.dtArchivio.Rows.Add(CInt(TipoMovimentoClass.Spesa), i, "Affitto " & i, 500.0 + i, "Casa", New Date(2023, 1, 5), CInt(RipetizioneMovimentoClass.Mesi), 1, CInt(DataFineOpzioneClass.Nessuna), DBNull.Value)
         Next
-        Movimenti.dtArchivio.Rows.Add(CInt(TipoMovimentoClass.Entrata), Quanti + 1, "Stipendio", 1500.0, "Lavoro", New Date(2023, 1, 27), CInt(RipetizioneMovimentoCalss.Anni), 2, CInt(DataFineOpzioneClass.Data), New Date(2030, 12, 31))
+        Movimenti.dtArchivio.Rows.Add(CInt(TipoMovimentoClass.Entrata), Quanti + 1, "Stipendio", 1500.0, "Lavoro", New Date(2023, 1, 27), CInt(RipetizioneMovimentoClass.Anni), 2, CInt(DataFineOpzioneClass.Data), New Date(2030, 12, 31))
         Movimenti.SaveTable()
         Return Movimenti
     End Function

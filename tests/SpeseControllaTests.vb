@@ -22,7 +22,7 @@ Public Class SpeseControllaTests
         Call New Configurazioni.Spese With {.ConfigurazioniSoftware = cfg}.Save({Luce, Spesa(Today.AddDays(20), "Gas", 30, "Casa")}.ToList)
         Dim Movimenti As New MovimentiConfigura With {.ConfigurazioniSoftware = cfg}
         Movimenti.LoadTable()
-        Movimenti.dtArchivio.Rows.Add(CInt(TipoMovimentoClass.Spesa), 1, "Affitto", 500.0, "Casa", Today.AddDays(5), CInt(RipetizioneMovimentoCalss.Mesi), 1, CInt(DataFineOpzioneClass.Nessuna), DBNull.Value)
+        Movimenti.dtArchivio.Rows.Add(CInt(TipoMovimentoClass.Spesa), 1, "Affitto", 500.0, "Casa", Today.AddDays(5), CInt(RipetizioneMovimentoClass.Mesi), 1, CInt(DataFineOpzioneClass.Nessuna), DBNull.Value)
         Movimenti.SaveTable()
 
         Using frm As New SpeseControlla.Controlla With {.ConfigurazioniSoftware = cfg}

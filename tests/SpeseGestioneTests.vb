@@ -74,7 +74,7 @@ Public Class SpeseGestioneTests
         Dim cfg As ConfigurazioniSoftware = ConfigurazioniTests.NuovaConfigurazione()
         Dim Configura As New MovimentiConfigura With {.ConfigurazioniSoftware = cfg}
         Configura.LoadTable()
-        Configura.dtArchivio.Rows.Add(TipoMovimentoClass.Spesa, 1, "Affitto", 500.0, "Casa", New Date(2025, 1, 5), RipetizioneMovimentoCalss.Mesi, 1, DataFineOpzioneClass.Nessuna, Nothing)
+        Configura.dtArchivio.Rows.Add(TipoMovimentoClass.Spesa, 1, "Affitto", 500.0, "Casa", New Date(2025, 1, 5), RipetizioneMovimentoClass.Mesi, 1, DataFineOpzioneClass.Nessuna, Nothing)
         Configura.SaveTable()
 
         Dim frm = Apri(cfg, 3, 2025)
