@@ -552,7 +552,7 @@ Public Class EntrateUtilizzate
             ' also writes the archive file.
             If Not dtArchivio.Columns.Contains("Ricorrenze") Then
                 dtArchivio.Columns.Add("Ricorrenze", GetType(Integer))
-                RiccorrenzeRecalculateAll()
+                RicorrenzeRecalculateAll()
             End If
         Else
             If Not dtArchivio.Columns.Contains("Entrata") Then dtArchivio.Columns.Add("Entrata", GetType(String))
@@ -647,7 +647,7 @@ Public Class EntrateUtilizzate
     ''' alike. Keys are trimmed and lower-cased, so case variants merge; the first spelling is
     ''' stored and the last category seen wins.
     ''' </summary>
-    Public Sub RiccorrenzeRecalculateAll()
+    Public Sub RicorrenzeRecalculateAll()
         Dim SourceClass As New Entrate With {.ConfigurazioniSoftware = Me.ConfigurazioniSoftware}
         dtArchivio.Rows.Clear()
 

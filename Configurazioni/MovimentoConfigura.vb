@@ -320,7 +320,7 @@ Public Class SpeseUtilizzate
             ' only once.
             If dtArchivio.Columns.Contains("Ricorrenze") = False Then
                 dtArchivio.Columns.Add("Ricorrenze", GetType(Integer))
-                RiccorrenzeRecalculateAll()
+                RicorrenzeRecalculateAll()
             End If
         Else
             ' With no file yet, the three columns are created on an empty table. The file is
@@ -429,7 +429,7 @@ Public Class SpeseUtilizzate
         Next
     End Sub
 
-    Public Overloads Sub RiccorrenzeRecalculateAll()
+    Public Overloads Sub RicorrenzeRecalculateAll()
         Dim MangerSpese As New Configurazioni.Spese
         MangerSpese.ConfigurazioniSoftware = ConfigurazioniSoftware
 
