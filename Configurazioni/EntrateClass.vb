@@ -119,8 +119,8 @@ Public Class Entrate
 
         'Vervifica se è stato richiesto di visualizzare anche quelle pianificate nel periodo
         If VisualizzaDaConfigurazione Then
-            Dim Confignames As MovimentiConfigura = New MovimentiConfigura With {.ConfigurazioniSoftware = Me.ConfigurazioniSoftware}
-            Dim ListaConfigure As List(Of MovimentoConfiguratoClass) = Confignames.Load(TipoMovimentoClass.Entrata, "")
+            Dim GestioneMovimentiConfigura As MovimentiConfigura = New MovimentiConfigura With {.ConfigurazioniSoftware = Me.ConfigurazioniSoftware}
+            Dim ListaConfigure As List(Of MovimentoConfiguratoClass) = GestioneMovimentiConfigura.Load(TipoMovimentoClass.Entrata, "")
 
             If ListaConfigure.Count > 0 Then
                 Dim DataDaEval As DateTime
@@ -648,10 +648,10 @@ Public Class EntrateUtilizzate
     ''' stored and the last category seen wins.
     ''' </summary>
     Public Sub RicorrenzeRecalculateAll()
-        Dim SourceClass As New Entrate With {.ConfigurazioniSoftware = Me.ConfigurazioniSoftware}
+        Dim GestioneEntrate As New Entrate With {.ConfigurazioniSoftware = Me.ConfigurazioniSoftware}
         dtArchivio.Rows.Clear()
 
-        Dim dz As New Dictionary(Of String, EntrataUtilizzataClass)
+        Dim Elenco As New Dictionary(Of String, EntrataUtilizzataClass)
 
         Dim Directories As String() = IO.Directory.GetDirectories(Me.ConfigurazioniSoftware.PercorsoFilesDB)
         For Each AnnoProcesso As String In Directories
@@ -668,10 +668,10 @@ Public Class EntrateUtilizzate
                         ' throw.
                         Dim MeseStorico As Integer = CInt(IO.Path.GetFileName(FileStorico).Substring(16, 2))
 
-                        Dim ListaEntrate As List(Of EntrataClass) = SourceClass.Load(MeseStorico, Anno, MeseStorico, Anno, True, True)
+                        Dim ListaEntrate As List(Of EntrataClass) = GestioneEntrate.Load(MeseStorico, Anno, MeseStorico, Anno, True, True)
                         For Each Entrata As EntrataClass In ListaEntrate
-                            If dz.ContainsKey(Entrata.Descrizione.Trim.ToLower) Then
-                                Dim ModificaEntrata As EntrataUtilizzataClass = dz(Entrata.Descrizione.Trim.ToLower)
+                            If Elenco.ContainsKey(Entrata.Descrizione.Trim.ToLower) Then
+                                Dim ModificaEntrata As EntrataUtilizzataClass = Elenco(Entrata.Descrizione.Trim.ToLower)
                                 ModificaEntrata.Categoria = Entrata.Categoria
                                 ModificaEntrata.Ricorrenze += 1
                             Else
@@ -679,7 +679,7 @@ Public Class EntrateUtilizzate
                                 ModificaEntrata.Descrizione = Entrata.Descrizione
                                 ModificaEntrata.Categoria = Entrata.Categoria
                                 ModificaEntrata.Ricorrenze = 1
-                                dz.Add(Entrata.Descrizione.Trim.ToLower, ModificaEntrata)
+                                Elenco.Add(Entrata.Descrizione.Trim.ToLower, ModificaEntrata)
                             End If
                         Next
                     End If
@@ -687,7 +687,7 @@ Public Class EntrateUtilizzate
             End If
         Next
 
-        For Each NuovaEntrata As EntrataUtilizzataClass In dz.Values
+        For Each NuovaEntrata As EntrataUtilizzataClass In Elenco.Values
             Dim newRow As DataRow = dtArchivio.Rows.Add()
             newRow("Entrata") = NuovaEntrata.Descrizione
             newRow("Categoria") = NuovaEntrata.Categoria

@@ -430,31 +430,31 @@ Public Class SpeseUtilizzate
     End Sub
 
     Public Overloads Sub RicorrenzeRecalculateAll()
-        Dim MangerSpese As New Configurazioni.Spese
-        MangerSpese.ConfigurazioniSoftware = ConfigurazioniSoftware
+        Dim GestioneSpese As New Configurazioni.Spese
+        GestioneSpese.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         ' Counts are rebuilt from scratch and the result is saved at the end. Every existing
         ' row is dropped, so a description no longer found in any archive disappears.
         dtArchivio.Rows.Clear()
         Dim Elenco As New Dictionary(Of String, Configurazioni.SpesaUtilizzataClass)
 
-        For Each TmpAnni As String In IO.Directory.GetDirectories(ConfigurazioniSoftware.PercorsoFilesDB)
+        For Each CartellaAnno As String In IO.Directory.GetDirectories(ConfigurazioniSoftware.PercorsoFilesDB)
             ' A folder counts as a year only if its own name is numeric (the path may end in
             ' "\2024" or "/2024").
-            If IsNumeric(IO.Path.GetFileName(TmpAnni)) = True Then
-                Dim IDAnno As Integer = Int32.Parse(IO.Path.GetFileName(TmpAnni))
-                For Each TmpMesi As String In IO.Directory.GetFiles(TmpAnni)
+            If IsNumeric(IO.Path.GetFileName(CartellaAnno)) = True Then
+                Dim IDAnno As Integer = Int32.Parse(IO.Path.GetFileName(CartellaAnno))
+                For Each FileMese As String In IO.Directory.GetFiles(CartellaAnno)
                     ' Only month archives are read. The name must start with GESTIONESPESE in
                     ' any case and be at least 16 characters, because the month is taken from
                     ' the characters at index 14 and 15. The character at index 13 is a
                     ' separator that is not checked.
-                    If IO.Path.GetFileName(TmpMesi).Length >= 16 AndAlso IO.Path.GetFileName(TmpMesi).Substring(0, 13).ToUpper = "GESTIONESPESE" Then
+                    If IO.Path.GetFileName(FileMese).Length >= 16 AndAlso IO.Path.GetFileName(FileMese).Substring(0, 13).ToUpper = "GESTIONESPESE" Then
                         ' The two characters are converted implicitly, so a name such as
                         ' GestioneSpese_07.xml gives 7. A non-numeric pair throws.
-                        Dim IDMese As Integer = IO.Path.GetFileName(TmpMesi).Substring(14, 2)
+                        Dim IDMese As Integer = IO.Path.GetFileName(FileMese).Substring(14, 2)
 
-                        Dim Elenco2 As List(Of SpesaClass) = MangerSpese.Load(IDMese, IDAnno, IDMese, IDAnno, True, False, True)
-                        For Each Spesa As SpesaClass In Elenco2
+                        Dim ListaSpese As List(Of SpesaClass) = GestioneSpese.Load(IDMese, IDAnno, IDMese, IDAnno, True, False, True)
+                        For Each Spesa As SpesaClass In ListaSpese
                             ' Only movements with Codice 0 are counted, the same rule
                             ' AddRicorrenza and RemoveRicorrenza use.
                             If Spesa.Codice = 0 Then

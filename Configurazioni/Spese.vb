@@ -85,15 +85,15 @@ Public Class Spese
                 ' SaveOne build the same name.
                 Dim percorsoFileSpese As String = Me.ConfigurazioniSoftware.PercorsoFilesDB & FileAnno & "\GestioneSpese " & FunzioniStringhe.Stringa_Destra("0" & FileMese, 2) & ".xml"
                 Dim datiFileSpese As DataTable = LoadTable(percorsoFileSpese)
-                Dim tmpVisualizzaQuota As String = String.Empty
+                Dim Filtro As String = String.Empty
 
                 ' The filter "Pagato" keeps only paid rows, and the empty filter keeps all of
                 ' them.
                 If Not VisualizzaNonPagate Then
-                    tmpVisualizzaQuota = "Pagato"
+                    Filtro = "Pagato"
                 End If
 
-                Dim dvMovimenti As New DataView(datiFileSpese, tmpVisualizzaQuota, "Giorno", DataViewRowState.CurrentRows)
+                Dim dvMovimenti As New DataView(datiFileSpese, Filtro, "Giorno", DataViewRowState.CurrentRows)
                 For Each riga As DataRowView In dvMovimenti
                     Dim NewSpesa As New SpesaClass
                     With NewSpesa
@@ -132,32 +132,32 @@ Public Class Spese
 
         If VisualizzaDaConfigurazione Then
             Dim movimentiDaConfigurazione As List(Of MovimentoConfiguratoClass)
-            Dim myMovConfings As New MovimentiConfigura
-            myMovConfings.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
-            movimentiDaConfigurazione = myMovConfings.Load(TipoMovimentoClass.Spesa, String.Empty)
+            Dim GestioneMovimentiConfigura As New MovimentiConfigura
+            GestioneMovimentiConfigura.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
+            movimentiDaConfigurazione = GestioneMovimentiConfigura.Load(TipoMovimentoClass.Spesa, String.Empty)
 
             If movimentiDaConfigurazione.Count > 0 Then
-                Dim tmpData As Date
+                Dim DataScadenza As Date
                 ' The window runs from day 1 of the start month to the last day of the end
                 ' month.
                 Dim dataDa As New Date(AnnoDa, MeseDa, 1, New System.Globalization.GregorianCalendar)
                 Dim dataA As New Date(AnnoA, MeseA, Date.DaysInMonth(AnnoA, MeseA), New System.Globalization.GregorianCalendar)
-                Dim tmpGiorno As Integer
+                Dim GiornoScadenza As Integer
                 Dim GiornoOriginale As Integer
 
                 For Each movconfigura As MovimentoConfiguratoClass In movimentiDaConfigurazione
-                    tmpData = movconfigura.DataInizio
-                    GiornoOriginale = tmpData.Day
+                    DataScadenza = movconfigura.DataInizio
+                    GiornoOriginale = DataScadenza.Day
                     ' This walks each configured item from DataInizio until it passes dataA.
                     ' Only occurrences on or after dataDa produce rows.
-                    Do Until tmpData > dataA
-                        If tmpData >= dataDa Then
-                            tmpGiorno = tmpData.Day
+                    Do Until DataScadenza > dataA
+                        If DataScadenza >= dataDa Then
+                            GiornoScadenza = DataScadenza.Day
 
-                            If tmpData.Year = dataDa.Year AndAlso tmpData.Month = dataDa.Month AndAlso tmpData.Day > Date.DaysInMonth(dataDa.Year, dataDa.Month) Then
-                                tmpGiorno = Date.DaysInMonth(dataDa.Year, dataDa.Month)
-                            ElseIf tmpData.Year = dataA.Year AndAlso tmpData.Month = dataA.Month AndAlso tmpData.Day > Date.DaysInMonth(dataA.Year, dataA.Month) Then
-                                tmpGiorno = Date.DaysInMonth(dataA.Year, dataA.Month)
+                            If DataScadenza.Year = dataDa.Year AndAlso DataScadenza.Month = dataDa.Month AndAlso DataScadenza.Day > Date.DaysInMonth(dataDa.Year, dataDa.Month) Then
+                                GiornoScadenza = Date.DaysInMonth(dataDa.Year, dataDa.Month)
+                            ElseIf DataScadenza.Year = dataA.Year AndAlso DataScadenza.Month = dataA.Month AndAlso DataScadenza.Day > Date.DaysInMonth(dataA.Year, dataA.Month) Then
+                                GiornoScadenza = Date.DaysInMonth(dataA.Year, dataA.Month)
                             End If
                             Dim trovato As Boolean = False
                             For Each movimentoSpesa As Configurazioni.SpesaClass In ListaMovimenti
@@ -166,7 +166,7 @@ Public Class Spese
                                 ' the planned amount, is locked, and takes the configured
                                 ' category only if it has none.
                                 If movimentoSpesa.Codice = movconfigura.Codice AndAlso
-                                        movimentoSpesa.Data = New Date(tmpData.Year, tmpData.Month, tmpGiorno, New System.Globalization.GregorianCalendar) Then
+                                        movimentoSpesa.Data = New Date(DataScadenza.Year, DataScadenza.Month, GiornoScadenza, New System.Globalization.GregorianCalendar) Then
                                     If movimentoSpesa.Categoria.Length = 0 Then movimentoSpesa.Categoria = movconfigura.Categoria
                                     movimentoSpesa.Preventivo = movconfigura.Importo
                                     movimentoSpesa.Locked = True
@@ -180,7 +180,7 @@ Public Class Spese
                                 Dim NewSpesa As New SpesaClass
                                 NewSpesa.Locked = True
                                 NewSpesa.ID = -1
-                                NewSpesa.Data = New Date(tmpData.Year, tmpData.Month, tmpGiorno, New System.Globalization.GregorianCalendar)
+                                NewSpesa.Data = New Date(DataScadenza.Year, DataScadenza.Month, GiornoScadenza, New System.Globalization.GregorianCalendar)
                                 NewSpesa.Categoria = movconfigura.Categoria
                                 NewSpesa.Codice = movconfigura.Codice
                                 NewSpesa.Descrizione = movconfigura.Descrizione
@@ -196,11 +196,11 @@ Public Class Spese
                         ' repeat type.
                         Select Case movconfigura.RipetiOgniTipo
                             Case RipetizioneMovimentoClass.Giorni
-                                tmpData = DateAdd(DateInterval.Day, movconfigura.RipetiOgni, tmpData)
+                                DataScadenza = DateAdd(DateInterval.Day, movconfigura.RipetiOgni, DataScadenza)
                             Case RipetizioneMovimentoClass.Mesi
-                                tmpData = DateAdd(DateInterval.Month, movconfigura.RipetiOgni, tmpData)
+                                DataScadenza = DateAdd(DateInterval.Month, movconfigura.RipetiOgni, DataScadenza)
                             Case RipetizioneMovimentoClass.Anni
-                                tmpData = DateAdd(DateInterval.Year, movconfigura.RipetiOgni, tmpData)
+                                DataScadenza = DateAdd(DateInterval.Year, movconfigura.RipetiOgni, DataScadenza)
                         End Select
 
                         ' For month and year steps, the starting day is restored when the
@@ -208,11 +208,11 @@ Public Class Spese
                         ' Jan 2024 one month gives 29 Feb, and the next gives 31 Mar rather
                         ' than 29 Mar.
                         If movconfigura.RipetiOgniTipo <> RipetizioneMovimentoClass.Giorni Then
-                            If GiornoOriginale <> tmpData.Day Then
-                                If GiornoOriginale <= Date.DaysInMonth(tmpData.Year, tmpData.Month) Then
-                                    tmpData = New Date(tmpData.Year, tmpData.Month, GiornoOriginale, New System.Globalization.GregorianCalendar)
+                            If GiornoOriginale <> DataScadenza.Day Then
+                                If GiornoOriginale <= Date.DaysInMonth(DataScadenza.Year, DataScadenza.Month) Then
+                                    DataScadenza = New Date(DataScadenza.Year, DataScadenza.Month, GiornoOriginale, New System.Globalization.GregorianCalendar)
                                 Else
-                                    tmpData = New Date(tmpData.Year, tmpData.Month, Date.DaysInMonth(tmpData.Year, tmpData.Month), New System.Globalization.GregorianCalendar)
+                                    DataScadenza = New Date(DataScadenza.Year, DataScadenza.Month, Date.DaysInMonth(DataScadenza.Year, DataScadenza.Month), New System.Globalization.GregorianCalendar)
                                 End If
                             End If
                         End If
@@ -220,7 +220,7 @@ Public Class Spese
                         ' The end date applies only when DataFineSeleziona is Data. An
                         ' occurrence exactly on DataFine is still included.
                         If movconfigura.DataFineSeleziona = DataFineOpzioneClass.Data AndAlso
-                                tmpData > movconfigura.DataFine Then Exit Do
+                                DataScadenza > movconfigura.DataFine Then Exit Do
 
                     Loop
                 Next
@@ -407,7 +407,7 @@ Public Class Spese
 
         For Each strAnnoMese As String In arrayAnniMesi
 
-            Dim datable As DataSet = arrayDataSet(strAnnoMese)
+            Dim dsMese As DataSet = arrayDataSet(strAnnoMese)
 
             ' The file name is rebuilt from the key by splitting on "_" and padding the month,
             ' matching the name used by Load.
@@ -417,7 +417,7 @@ Public Class Spese
             FunzioniFiles.Directory.Create(Me.ConfigurazioniSoftware.PercorsoFilesDB & strAnnoMese.Split(New Char() {"_"c})(0).ToString)
 
             ' WriteSchema stores the column definitions alongside the rows.
-            datable.WriteXml(nomeFileDestinazione, XmlWriteMode.WriteSchema)
+            dsMese.WriteXml(nomeFileDestinazione, XmlWriteMode.WriteSchema)
         Next
     End Sub
 
@@ -447,12 +447,12 @@ Public Class Spese
             .Item("Pagato") = Spesa.Pagato
         End With
 
-        Dim datab As New DataSet
-        datab.Tables.Add(dt)
+        Dim ds As New DataSet
+        ds.Tables.Add(dt)
         FunzioniFiles.Directory.Create(Me.ConfigurazioniSoftware.PercorsoFilesDB & Spesa.Data.Year)
-        datab.WriteXml(nomeFileDestinazione, XmlWriteMode.WriteSchema)
-        datab.Tables.Clear()
-        datab.Dispose()
+        ds.WriteXml(nomeFileDestinazione, XmlWriteMode.WriteSchema)
+        ds.Tables.Clear()
+        ds.Dispose()
     End Sub
 
     ''' <summary>
