@@ -180,17 +180,17 @@ Public Class Entrate
                         End If
 
                         Select Case Configura.RipetiOgniTipo
-                            Case 0
+                            Case RipetizioneMovimentoClass.Giorni
                                 DataDaEval = DateAdd(DateInterval.Day, Configura.RipetiOgni, DataDaEval)
-                            Case 1
+                            Case RipetizioneMovimentoClass.Mesi
                                 DataDaEval = DateAdd(DateInterval.Month, Configura.RipetiOgni, DataDaEval)
-                            Case 2
+                            Case RipetizioneMovimentoClass.Anni
                                 DataDaEval = DateAdd(DateInterval.Year, Configura.RipetiOgni, DataDaEval)
                         End Select
                         ' Day steps (type 0) are left as they are. For month and year steps the
                         ' original day is restored, or the last day of the month when that month
                         ' is shorter.
-                        If Configura.RipetiOgniTipo <> 0 AndAlso GiornoFiltro <> DataDaEval.Day Then
+                        If Configura.RipetiOgniTipo <> RipetizioneMovimentoClass.Giorni AndAlso GiornoFiltro <> DataDaEval.Day Then
                             If GiornoFiltro <= DateTime.DaysInMonth(DataDaEval.Year, DataDaEval.Month) Then
                                 DataDaEval = New DateTime(DataDaEval.Year, DataDaEval.Month, GiornoFiltro, New Globalization.GregorianCalendar)
                             Else
@@ -200,7 +200,7 @@ Public Class Entrate
 
                         ' The end date is checked after stepping, so the occurrence at DataInizio
                         ' is always evaluated whatever DataFine holds.
-                        If Configura.DataFineSeleziona = 1 AndAlso DataDaEval > Configura.DataFine Then Exit Do
+                        If Configura.DataFineSeleziona = DataFineOpzioneClass.Data AndAlso DataDaEval > Configura.DataFine Then Exit Do
                     Loop
                 Next
             End If
