@@ -411,10 +411,10 @@ Public Class Spese
 
             ' The file name is rebuilt from the key by splitting on "_" and padding the month,
             ' matching the name used by Load.
-            nomeFileDestinazione = Me.ConfigurazioniSoftware.PercorsoFilesDB & strAnnoMese.Split(New Char() {"_"c})(0).ToString & "\GestioneSpese " & FunzioniStringhe.Stringa_Destra("0" & strAnnoMese.Split(New Char() {"_"c})(1).ToString, 2) & ".xml"
+            nomeFileDestinazione = Me.ConfigurazioniSoftware.PercorsoFilesDB & strAnnoMese.Split(New Char() {"_"c})(0) & "\GestioneSpese " & FunzioniStringhe.Stringa_Destra("0" & strAnnoMese.Split(New Char() {"_"c})(1), 2) & ".xml"
             ' The year folder may not exist yet for a new year, so it is created before
             ' writing.
-            FunzioniFiles.Directory.Create(Me.ConfigurazioniSoftware.PercorsoFilesDB & strAnnoMese.Split(New Char() {"_"c})(0).ToString)
+            FunzioniFiles.Directory.Create(Me.ConfigurazioniSoftware.PercorsoFilesDB & strAnnoMese.Split(New Char() {"_"c})(0))
 
             ' WriteSchema stores the column definitions alongside the rows.
             dsMese.WriteXml(nomeFileDestinazione, XmlWriteMode.WriteSchema)
