@@ -119,8 +119,8 @@ Public Class Entrate
 
         'Vervifica se è stato richiesto di visualizzare anche quelle pianificate nel periodo
         If VisualizzaDaConfigurazione Then
-            Dim Confignames As MovimentiConfigura = New MovimentiConfigura With {.ConfigurazioniSoftware = Me.ConfigurazioniSoftware}
-            Dim ListaConfigure As List(Of MovimentoConfiguratoClass) = Confignames.Load(TipoMovimentoClass.Entrata, "")
+            Dim GestioneMovimentiConfigura As MovimentiConfigura = New MovimentiConfigura With {.ConfigurazioniSoftware = Me.ConfigurazioniSoftware}
+            Dim ListaConfigure As List(Of MovimentoConfiguratoClass) = GestioneMovimentiConfigura.Load(TipoMovimentoClass.Entrata, "")
 
             If ListaConfigure.Count > 0 Then
                 Dim DataDaEval As DateTime
@@ -180,17 +180,17 @@ Public Class Entrate
                         End If
 
                         Select Case Configura.RipetiOgniTipo
-                            Case 0
+                            Case RipetizioneMovimentoClass.Giorni
                                 DataDaEval = DateAdd(DateInterval.Day, Configura.RipetiOgni, DataDaEval)
-                            Case 1
+                            Case RipetizioneMovimentoClass.Mesi
                                 DataDaEval = DateAdd(DateInterval.Month, Configura.RipetiOgni, DataDaEval)
-                            Case 2
+                            Case RipetizioneMovimentoClass.Anni
                                 DataDaEval = DateAdd(DateInterval.Year, Configura.RipetiOgni, DataDaEval)
                         End Select
                         ' Day steps (type 0) are left as they are. For month and year steps the
                         ' original day is restored, or the last day of the month when that month
                         ' is shorter.
-                        If Configura.RipetiOgniTipo <> 0 AndAlso GiornoFiltro <> DataDaEval.Day Then
+                        If Configura.RipetiOgniTipo <> RipetizioneMovimentoClass.Giorni AndAlso GiornoFiltro <> DataDaEval.Day Then
                             If GiornoFiltro <= DateTime.DaysInMonth(DataDaEval.Year, DataDaEval.Month) Then
                                 DataDaEval = New DateTime(DataDaEval.Year, DataDaEval.Month, GiornoFiltro, New Globalization.GregorianCalendar)
                             Else
@@ -200,7 +200,7 @@ Public Class Entrate
 
                         ' The end date is checked after stepping, so the occurrence at DataInizio
                         ' is always evaluated whatever DataFine holds.
-                        If Configura.DataFineSeleziona = 1 AndAlso DataDaEval > Configura.DataFine Then Exit Do
+                        If Configura.DataFineSeleziona = DataFineOpzioneClass.Data AndAlso DataDaEval > Configura.DataFine Then Exit Do
                     Loop
                 Next
             End If
@@ -392,9 +392,9 @@ Public Class Entrate
             'DataSet
             Dim TmpDs As DataSet = dsMesi(m)
             'Percorso
-            FileMese = Me.ConfigurazioniSoftware.PercorsoFilesDB & m.Split("_"c)(0).ToString & "\GestioneEntrate " & FunzioniStringhe.Stringa_Destra("0" & m.Split("_"c)(1).ToString, 2) & ".xml"
+            FileMese = Me.ConfigurazioniSoftware.PercorsoFilesDB & m.Split("_"c)(0) & "\GestioneEntrate " & FunzioniStringhe.Stringa_Destra("0" & m.Split("_"c)(1), 2) & ".xml"
             'Scrive i files XML fisicamente nel PC
-            FunzioniFiles.Directory.Create(Me.ConfigurazioniSoftware.PercorsoFilesDB & m.Split("_"c)(0).ToString)
+            FunzioniFiles.Directory.Create(Me.ConfigurazioniSoftware.PercorsoFilesDB & m.Split("_"c)(0))
             ' The schema is written with the data so the column types are kept in the file.
             TmpDs.WriteXml(FileMese, XmlWriteMode.WriteSchema)
         Next
@@ -552,7 +552,7 @@ Public Class EntrateUtilizzate
             ' also writes the archive file.
             If Not dtArchivio.Columns.Contains("Ricorrenze") Then
                 dtArchivio.Columns.Add("Ricorrenze", GetType(Integer))
-                RiccorrenzeRecalculateAll()
+                RicorrenzeRecalculateAll()
             End If
         Else
             If Not dtArchivio.Columns.Contains("Entrata") Then dtArchivio.Columns.Add("Entrata", GetType(String))
@@ -647,11 +647,11 @@ Public Class EntrateUtilizzate
     ''' alike. Keys are trimmed and lower-cased, so case variants merge; the first spelling is
     ''' stored and the last category seen wins.
     ''' </summary>
-    Public Sub RiccorrenzeRecalculateAll()
-        Dim SourceClass As New Entrate With {.ConfigurazioniSoftware = Me.ConfigurazioniSoftware}
+    Public Sub RicorrenzeRecalculateAll()
+        Dim GestioneEntrate As New Entrate With {.ConfigurazioniSoftware = Me.ConfigurazioniSoftware}
         dtArchivio.Rows.Clear()
 
-        Dim dz As New Dictionary(Of String, EntrataUtilizzataClass)
+        Dim Elenco As New Dictionary(Of String, EntrataUtilizzataClass)
 
         Dim Directories As String() = IO.Directory.GetDirectories(Me.ConfigurazioniSoftware.PercorsoFilesDB)
         For Each AnnoProcesso As String In Directories
@@ -668,10 +668,10 @@ Public Class EntrateUtilizzate
                         ' throw.
                         Dim MeseStorico As Integer = CInt(IO.Path.GetFileName(FileStorico).Substring(16, 2))
 
-                        Dim ListaEntrate As List(Of EntrataClass) = SourceClass.Load(MeseStorico, Anno, MeseStorico, Anno, True, True)
+                        Dim ListaEntrate As List(Of EntrataClass) = GestioneEntrate.Load(MeseStorico, Anno, MeseStorico, Anno, True, True)
                         For Each Entrata As EntrataClass In ListaEntrate
-                            If dz.ContainsKey(Entrata.Descrizione.Trim.ToLower) Then
-                                Dim ModificaEntrata As EntrataUtilizzataClass = dz(Entrata.Descrizione.Trim.ToLower)
+                            If Elenco.ContainsKey(Entrata.Descrizione.Trim.ToLower) Then
+                                Dim ModificaEntrata As EntrataUtilizzataClass = Elenco(Entrata.Descrizione.Trim.ToLower)
                                 ModificaEntrata.Categoria = Entrata.Categoria
                                 ModificaEntrata.Ricorrenze += 1
                             Else
@@ -679,7 +679,7 @@ Public Class EntrateUtilizzate
                                 ModificaEntrata.Descrizione = Entrata.Descrizione
                                 ModificaEntrata.Categoria = Entrata.Categoria
                                 ModificaEntrata.Ricorrenze = 1
-                                dz.Add(Entrata.Descrizione.Trim.ToLower, ModificaEntrata)
+                                Elenco.Add(Entrata.Descrizione.Trim.ToLower, ModificaEntrata)
                             End If
                         Next
                     End If
@@ -687,7 +687,7 @@ Public Class EntrateUtilizzate
             End If
         Next
 
-        For Each NuovaEntrata As EntrataUtilizzataClass In dz.Values
+        For Each NuovaEntrata As EntrataUtilizzataClass In Elenco.Values
             Dim newRow As DataRow = dtArchivio.Rows.Add()
             newRow("Entrata") = NuovaEntrata.Descrizione
             newRow("Categoria") = NuovaEntrata.Categoria
