@@ -33,7 +33,7 @@ Public Class WEBhtml
     ''' </summary>
     Sub New(ByVal Url As String)
         Me.Url = Url
-        thrd = New System.Threading.Thread(AddressOf WEB_POST)
+        thrd = New System.Threading.Thread(AddressOf ScaricaPagina)
         initialize()
         thrd.Start()
     End Sub
@@ -46,11 +46,11 @@ Public Class WEBhtml
         End If
     End Sub
 
-    Private Sub WEB_POST()
+    Private Sub ScaricaPagina()
         Dim startTime As Integer = My.Computer.Clock.TickCount
         Try
-            Dim WebUser As New System.Net.WebClient
-            Dim Page As String = WebUser.DownloadString(Url)
+            Dim Client As New System.Net.WebClient
+            Dim Page As String = Client.DownloadString(Url)
             Html = Page
             Time = CUInt(My.Computer.Clock.TickCount - startTime)
         Catch ex As System.Exception
