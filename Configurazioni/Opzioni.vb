@@ -122,8 +122,7 @@ Public Class Opzioni
               ' The parts are read as Gregorian whatever calendar the current culture uses, so a
               ' date saved under one culture comes back as the same day.
               Dim calen As Calendar = New GregorianCalendar()
-              Dim d As New Date(Integer.Parse(valText.Substring(6)), Integer.Parse(valText.Substring(3, 2)), Integer.Parse(valText.Substring(0, 2)), calen)
-              DataUltimoBackup = d
+              DataUltimoBackup = New Date(Integer.Parse(valText.Substring(6)), Integer.Parse(valText.Substring(3, 2)), Integer.Parse(valText.Substring(0, 2)), calen)
             Catch ex As Exception
               ' If the text is too short or not numeric, this row is skipped and the old value
               ' stays. Exit Select leaves only this Select, so the loop goes on with the next
@@ -155,8 +154,7 @@ Public Class Opzioni
               Dim valText = dataRow("Valore").ToString
 
               Dim calen As Calendar = New GregorianCalendar()
-              Dim d As New Date(Integer.Parse(valText.Substring(6)), Integer.Parse(valText.Substring(3, 2)), Integer.Parse(valText.Substring(0, 2)), calen)
-              DataTestAggiornamenti = d
+              DataTestAggiornamenti = New Date(Integer.Parse(valText.Substring(6)), Integer.Parse(valText.Substring(3, 2)), Integer.Parse(valText.Substring(0, 2)), calen)
             Catch ex As Exception
               Exit Select
             End Try
@@ -166,8 +164,7 @@ Public Class Opzioni
               Dim valText = dataRow("Valore").ToString
 
               Dim calen As Calendar = New GregorianCalendar()
-              Dim d As New Date(Integer.Parse(valText.Substring(6)), Integer.Parse(valText.Substring(3, 2)), Integer.Parse(valText.Substring(0, 2)), calen)
-              DataTestPromozioni = d
+              DataTestPromozioni = New Date(Integer.Parse(valText.Substring(6)), Integer.Parse(valText.Substring(3, 2)), Integer.Parse(valText.Substring(0, 2)), calen)
             Catch ex As Exception
               Exit Select
             End Try

@@ -50,8 +50,7 @@ Public Class WEBhtml
         Dim startTime As Integer = My.Computer.Clock.TickCount
         Try
             Dim Client As New System.Net.WebClient
-            Dim Page As String = Client.DownloadString(Url)
-            Html = Page
+            Html = Client.DownloadString(Url)
             Time = CUInt(My.Computer.Clock.TickCount - startTime)
         Catch ex As System.Exception
             Err = ex
