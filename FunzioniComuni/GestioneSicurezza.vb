@@ -17,10 +17,10 @@ Public Class GestioneSicurezza
     Public Property dtArchivio As New DataTable
 
     Private Function DecriptaStringa(EncryptArray As Byte()) As Byte()
-        Dim Trasform As ICryptoTransform = myRijndael.CreateDecryptor(key, IV)
+        Dim Trasformazione As ICryptoTransform = myRijndael.CreateDecryptor(key, IV)
         Dim Array As Byte() = New Byte(EncryptArray.Length) {}
         Array = EncryptArray
-        Return Trasform.TransformFinalBlock(Array, 0, Array.Length)
+        Return Trasformazione.TransformFinalBlock(Array, 0, Array.Length)
     End Function
 
     Public Sub DecryptFile()
@@ -39,8 +39,8 @@ Public Class GestioneSicurezza
             IV = myRijndael.IV
 
             DecriptaChiavi(CType(dt.Rows(0)("A1B"), Byte()))
-            Dim myBytes As New UTF8Encoding()
-            dtArchivio.Rows(0).Item("Password") = myBytes.GetString(DecriptaStringa(CType(dt.Rows(0)("A1A"), Byte())))
+            Dim Codifica As New UTF8Encoding()
+            dtArchivio.Rows(0).Item("Password") = Codifica.GetString(DecriptaStringa(CType(dt.Rows(0)("A1A"), Byte())))
         End If
     End Sub
 
@@ -103,7 +103,7 @@ Public Class GestioneSicurezza
         key = myRijndael.Key
         IV = myRijndael.IV
 
-        Dim myBytes As New UTF8Encoding()
+        Dim Codifica As New UTF8Encoding()
 
         Dim dt As New DataTable
         With dt.Columns
@@ -113,7 +113,7 @@ Public Class GestioneSicurezza
 
         dt.Rows.Add()
         With dt.Rows(0)
-            .Item("A1A") = CriptaStringa(myBytes.GetBytes(dtArchivio.Rows(0).Item("Password").ToString()))
+            .Item("A1A") = CriptaStringa(Codifica.GetBytes(dtArchivio.Rows(0).Item("Password").ToString()))
             .Item("A1B") = CriptaChiavi(key, IV)
         End With
 
@@ -125,10 +125,10 @@ Public Class GestioneSicurezza
 
     End Sub
     Private Function CriptaStringa(sourceBytes As Byte()) As Byte()
-        Dim Trasform As ICryptoTransform = myRijndael.CreateEncryptor(key, IV)
+        Dim Trasformazione As ICryptoTransform = myRijndael.CreateEncryptor(key, IV)
         Dim Array As Byte() = New Byte(sourceBytes.Length) {}
         Array = sourceBytes
-        Return Trasform.TransformFinalBlock(Array, 0, Array.Length)
+        Return Trasformazione.TransformFinalBlock(Array, 0, Array.Length)
     End Function
     Private Function CriptaChiavi(Key As Array, IV As Array) As Array
         Dim Dato As Byte() = New Byte((Key.Length + IV.Length) - 1) {}
