@@ -2,7 +2,7 @@ Imports System.Net
 
 Public Class GestioneWeb
 
-    ' Lo stesso sito di Configurazioni.SiteClass.WebUrl (005 non può riferire 002).
+    ' Lo stesso sito di Configurazioni.SiteClass.WebUrl (FunzioniComuni non può riferire Configurazioni).
     Private Const WebUrl As String = "www.vendor.example"
 
     Public Function WebSiteIsAvailable() As Boolean
