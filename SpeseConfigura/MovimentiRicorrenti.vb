@@ -730,7 +730,7 @@ Public Class MovimentiRicorrenti
                 'Abbandona
                 Me.Cursor = Cursors.WaitCursor
 
-                Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                 ' A Codice means an existing row, so the form is refilled from RowArchivio.
                 ' Without one, the blank-entry defaults return.
@@ -745,7 +745,7 @@ Public Class MovimentiRicorrenti
                     cmbRipetiOgni.SelectedIndex = 1
                 End If
 
-                cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
                 ' Categoria has no DataField and the archive restore empties it: copied by hand.
                 If txtCodice.Text.Length > 0 AndAlso RowArchivio.Item("Categoria") IsNot System.DBNull.Value Then
                     cmbCategoria.Text = RowArchivio.Item("Categoria").ToString
@@ -773,11 +773,11 @@ Public Class MovimentiRicorrenti
                     .DataSource = GestioneSpeseConfigura.Load(TipoMovimento, "Descrizione")
                 End With
 
-                Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                 ConfigurazioniSoftware.AzzeraForm(Me)
 
-                cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                 txtCodice.Text = String.Empty
                 cmbDataFine.SelectedIndex = 0
@@ -797,13 +797,13 @@ Public Class MovimentiRicorrenti
                         Exit Sub
                     End If
                     Me.Cursor = Cursors.WaitCursor
-                    Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                    Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                     ConfigurazioniSoftware.AzzeraForm(Me)
 
                     cmbMove.SelectedIndex = 0
 
-                    cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                    cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                     RowArchivio = GestioneSpeseConfigura.GetConfigurazioneRow(cmbMove.SelectedValue)
                     ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
@@ -826,7 +826,7 @@ Public Class MovimentiRicorrenti
                     End If
                     Me.Cursor = Cursors.WaitCursor
 
-                    Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                    Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
                     Dim SelezioneCodice As Integer
                     ' The position is read before AzzeraForm, which is applied to the whole form
                     ' including cmbMove. The move is computed from this saved index.
@@ -836,7 +836,7 @@ Public Class MovimentiRicorrenti
                     cmbMove.SelectedIndex = 0
                     cmbMove.SelectedIndex = SelezioneCodice - 1
 
-                    cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                    cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                     RowArchivio = GestioneSpeseConfigura.GetConfigurazioneRow(cmbMove.SelectedValue)
                     ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
@@ -858,7 +858,7 @@ Public Class MovimentiRicorrenti
                     End If
                     Me.Cursor = Cursors.WaitCursor
 
-                    Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                    Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                     Dim SelezioneCodice As Integer
                     SelezioneCodice = cmbMove.SelectedIndex
@@ -867,7 +867,7 @@ Public Class MovimentiRicorrenti
                     cmbMove.SelectedIndex = 0
                     cmbMove.SelectedIndex = SelezioneCodice + 1
 
-                    cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                    cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                     RowArchivio = GestioneSpeseConfigura.GetConfigurazioneRow(cmbMove.SelectedValue)
                     ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
@@ -892,12 +892,12 @@ Public Class MovimentiRicorrenti
                 End If
                 Me.Cursor = Cursors.WaitCursor
 
-                Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                 ConfigurazioniSoftware.AzzeraForm(Me)
                 cmbMove.SelectedIndex = cmbMove.Items.Count - 1
 
-                cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                 RowArchivio = GestioneSpeseConfigura.GetConfigurazioneRow(cmbMove.SelectedValue)
                 ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
@@ -1063,11 +1063,11 @@ Public Class MovimentiRicorrenti
             If .bSeleziona Then
                 RowArchivio = .RowSpesa
 
-                Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                 ConfigurazioniSoftware.AzzeraForm(Me)
 
-                cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                 ' Defaults are set first. RiempiForm then overwrites them, including Codice, when
                 ' a row was returned.
