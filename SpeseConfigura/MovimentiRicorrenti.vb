@@ -380,23 +380,23 @@ Public Class MovimentiRicorrenti
         panelDettagliRow3.Controls.Add(txtRipetiOgni)
 
         'CmbRipetiOgni
-        Dim dtComboRiptiOgni As New List(Of GenericListClass)
+        Dim dtComboRipetiOgni As New List(Of GenericListClass)
         Dim valRipetiOgni As New GenericListClass
 
         valRipetiOgni = New GenericListClass
         valRipetiOgni.ID = 0
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(34) 'Giorni
-        dtComboRiptiOgni.Add(valRipetiOgni)
+        dtComboRipetiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
         valRipetiOgni.ID = 1
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(35) 'Mesi
-        dtComboRiptiOgni.Add(valRipetiOgni)
+        dtComboRipetiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
         valRipetiOgni.ID = 2
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(36) 'Anni
-        dtComboRiptiOgni.Add(valRipetiOgni)
+        dtComboRipetiOgni.Add(valRipetiOgni)
 
         With cmbRipetiOgni
             .PosizioneRiga = lblRipetiOgni.PosizioneRiga
@@ -410,7 +410,7 @@ Public Class MovimentiRicorrenti
         With cmbRipetiOgni
             .DisplayMember = "Descrizione"
             .ValueMember = "ID"
-            .DataSource = dtComboRiptiOgni
+            .DataSource = dtComboRipetiOgni
             .SelectedValue = 1 'Mesi
         End With
 
