@@ -79,7 +79,7 @@ Public Class MovimentiRicorrenti
     Private bModifica As Boolean = False
     ''' <summary>The archive whose movements dtArchivio holds.</summary>
     Private ArchivioMovimenti As Integer
-    Private _TipoMovimento As TipoMovimentoClass = 0
+    Private _TipoMovimento As TipoMovimentoClass = TipoMovimentoClass.Spesa
 #End Region
 
 
@@ -106,7 +106,7 @@ Public Class MovimentiRicorrenti
 
             ' 0 selects the expense title and category list; any other value selects the income
             ' ones.
-            If TipoMovimento = 0 Then
+            If TipoMovimento = TipoMovimentoClass.Spesa Then
                 Me.Text = .DescrizioniInLingua(20) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
             Else
                 Me.Text = .DescrizioniInLingua(98) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
@@ -276,7 +276,7 @@ Public Class MovimentiRicorrenti
         With cmbCategoria
             .ValueMember = "Descrizione"
             .DisplayMember = "Descrizione"
-            If TipoMovimento = 0 Then
+            If TipoMovimento = TipoMovimentoClass.Spesa Then
                 .DataSource = GestioneCategorieSpeseUtilizzate.Load(False, False)
             Else
                 .DataSource = GestioneCategorieEntrateUtilizzate.Load(False, False)
@@ -1001,7 +1001,7 @@ Public Class MovimentiRicorrenti
                 .ValueMember = "Descrizione"
                 .DisplayMember = "Descrizione"
 
-                If TipoMovimento = 0 Then
+                If TipoMovimento = TipoMovimentoClass.Spesa Then
                     .DataSource = GestioneCategorieSpeseUtilizzate.Load(False, True)
                 Else
                     .DataSource = GestioneCategorieEntrateUtilizzate.Load(False, True)
