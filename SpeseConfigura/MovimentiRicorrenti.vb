@@ -312,12 +312,12 @@ Public Class MovimentiRicorrenti
         Dim dtComboDataFine As New List(Of GenericListClass)
         Dim valDataFine As New GenericListClass
 
-        valDataFine.ID = 0
+        valDataFine.ID = DataFineOpzioneClass.Nessuna
         valDataFine.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(54) 'nessuna
         dtComboDataFine.Add(valDataFine)
 
         valDataFine = New GenericListClass
-        valDataFine.ID = 1
+        valDataFine.ID = DataFineOpzioneClass.Data
         valDataFine.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(55) 'Alla Data di Fine
         dtComboDataFine.Add(valDataFine)
 
@@ -384,17 +384,17 @@ Public Class MovimentiRicorrenti
         Dim valRipetiOgni As New GenericListClass
 
         valRipetiOgni = New GenericListClass
-        valRipetiOgni.ID = 0
+        valRipetiOgni.ID = RipetizioneMovimentoCalss.Giorni
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(34) 'Giorni
         dtComboRipetiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
-        valRipetiOgni.ID = 1
+        valRipetiOgni.ID = RipetizioneMovimentoCalss.Mesi
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(35) 'Mesi
         dtComboRipetiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
-        valRipetiOgni.ID = 2
+        valRipetiOgni.ID = RipetizioneMovimentoCalss.Anni
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(36) 'Anni
         dtComboRipetiOgni.Add(valRipetiOgni)
 
