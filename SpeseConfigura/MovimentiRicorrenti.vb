@@ -79,7 +79,7 @@ Public Class MovimentiRicorrenti
     Private bModifica As Boolean = False
     ''' <summary>The archive whose movements dtArchivio holds.</summary>
     Private ArchivioMovimenti As Integer
-    Private _TipoMovimento As TipoMovimentoClass = 0
+    Private _TipoMovimento As TipoMovimentoClass = TipoMovimentoClass.Spesa
 #End Region
 
 
@@ -106,7 +106,7 @@ Public Class MovimentiRicorrenti
 
             ' 0 selects the expense title and category list; any other value selects the income
             ' ones.
-            If TipoMovimento = 0 Then
+            If TipoMovimento = TipoMovimentoClass.Spesa Then
                 Me.Text = .DescrizioniInLingua(20) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
             Else
                 Me.Text = .DescrizioniInLingua(98) & " (" & .DescrizioniInLingua(.Constants.StandardDescriptions.Versione) & " " & .Constants.Application.Versione & ")"
@@ -276,7 +276,7 @@ Public Class MovimentiRicorrenti
         With cmbCategoria
             .ValueMember = "Descrizione"
             .DisplayMember = "Descrizione"
-            If TipoMovimento = 0 Then
+            If TipoMovimento = TipoMovimentoClass.Spesa Then
                 .DataSource = GestioneCategorieSpeseUtilizzate.Load(False, False)
             Else
                 .DataSource = GestioneCategorieEntrateUtilizzate.Load(False, False)
@@ -312,12 +312,12 @@ Public Class MovimentiRicorrenti
         Dim dtComboDataFine As New List(Of GenericListClass)
         Dim valDataFine As New GenericListClass
 
-        valDataFine.ID = 0
+        valDataFine.ID = DataFineOpzioneClass.Nessuna
         valDataFine.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(54) 'nessuna
         dtComboDataFine.Add(valDataFine)
 
         valDataFine = New GenericListClass
-        valDataFine.ID = 1
+        valDataFine.ID = DataFineOpzioneClass.Data
         valDataFine.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(55) 'Alla Data di Fine
         dtComboDataFine.Add(valDataFine)
 
@@ -380,23 +380,23 @@ Public Class MovimentiRicorrenti
         panelDettagliRow3.Controls.Add(txtRipetiOgni)
 
         'CmbRipetiOgni
-        Dim dtComboRiptiOgni As New List(Of GenericListClass)
+        Dim dtComboRipetiOgni As New List(Of GenericListClass)
         Dim valRipetiOgni As New GenericListClass
 
         valRipetiOgni = New GenericListClass
-        valRipetiOgni.ID = 0
+        valRipetiOgni.ID = RipetizioneMovimentoCalss.Giorni
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(34) 'Giorni
-        dtComboRiptiOgni.Add(valRipetiOgni)
+        dtComboRipetiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
-        valRipetiOgni.ID = 1
+        valRipetiOgni.ID = RipetizioneMovimentoCalss.Mesi
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(35) 'Mesi
-        dtComboRiptiOgni.Add(valRipetiOgni)
+        dtComboRipetiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
-        valRipetiOgni.ID = 2
+        valRipetiOgni.ID = RipetizioneMovimentoCalss.Anni
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(36) 'Anni
-        dtComboRiptiOgni.Add(valRipetiOgni)
+        dtComboRipetiOgni.Add(valRipetiOgni)
 
         With cmbRipetiOgni
             .PosizioneRiga = lblRipetiOgni.PosizioneRiga
@@ -410,7 +410,7 @@ Public Class MovimentiRicorrenti
         With cmbRipetiOgni
             .DisplayMember = "Descrizione"
             .ValueMember = "ID"
-            .DataSource = dtComboRiptiOgni
+            .DataSource = dtComboRipetiOgni
             .SelectedValue = 1 'Mesi
         End With
 
@@ -730,7 +730,7 @@ Public Class MovimentiRicorrenti
                 'Abbandona
                 Me.Cursor = Cursors.WaitCursor
 
-                Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                 ' A Codice means an existing row, so the form is refilled from RowArchivio.
                 ' Without one, the blank-entry defaults return.
@@ -745,7 +745,7 @@ Public Class MovimentiRicorrenti
                     cmbRipetiOgni.SelectedIndex = 1
                 End If
 
-                cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
                 ' Categoria has no DataField and the archive restore empties it: copied by hand.
                 If txtCodice.Text.Length > 0 AndAlso RowArchivio.Item("Categoria") IsNot System.DBNull.Value Then
                     cmbCategoria.Text = RowArchivio.Item("Categoria").ToString
@@ -773,11 +773,11 @@ Public Class MovimentiRicorrenti
                     .DataSource = GestioneSpeseConfigura.Load(TipoMovimento, "Descrizione")
                 End With
 
-                Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                 ConfigurazioniSoftware.AzzeraForm(Me)
 
-                cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                 txtCodice.Text = String.Empty
                 cmbDataFine.SelectedIndex = 0
@@ -797,13 +797,13 @@ Public Class MovimentiRicorrenti
                         Exit Sub
                     End If
                     Me.Cursor = Cursors.WaitCursor
-                    Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                    Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                     ConfigurazioniSoftware.AzzeraForm(Me)
 
                     cmbMove.SelectedIndex = 0
 
-                    cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                    cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                     RowArchivio = GestioneSpeseConfigura.GetConfigurazioneRow(cmbMove.SelectedValue)
                     ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
@@ -826,7 +826,7 @@ Public Class MovimentiRicorrenti
                     End If
                     Me.Cursor = Cursors.WaitCursor
 
-                    Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                    Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
                     Dim SelezioneCodice As Integer
                     ' The position is read before AzzeraForm, which is applied to the whole form
                     ' including cmbMove. The move is computed from this saved index.
@@ -836,7 +836,7 @@ Public Class MovimentiRicorrenti
                     cmbMove.SelectedIndex = 0
                     cmbMove.SelectedIndex = SelezioneCodice - 1
 
-                    cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                    cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                     RowArchivio = GestioneSpeseConfigura.GetConfigurazioneRow(cmbMove.SelectedValue)
                     ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
@@ -858,7 +858,7 @@ Public Class MovimentiRicorrenti
                     End If
                     Me.Cursor = Cursors.WaitCursor
 
-                    Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                    Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                     Dim SelezioneCodice As Integer
                     SelezioneCodice = cmbMove.SelectedIndex
@@ -867,7 +867,7 @@ Public Class MovimentiRicorrenti
                     cmbMove.SelectedIndex = 0
                     cmbMove.SelectedIndex = SelezioneCodice + 1
 
-                    cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                    cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                     RowArchivio = GestioneSpeseConfigura.GetConfigurazioneRow(cmbMove.SelectedValue)
                     ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
@@ -892,12 +892,12 @@ Public Class MovimentiRicorrenti
                 End If
                 Me.Cursor = Cursors.WaitCursor
 
-                Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                 ConfigurazioniSoftware.AzzeraForm(Me)
                 cmbMove.SelectedIndex = cmbMove.Items.Count - 1
 
-                cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                 RowArchivio = GestioneSpeseConfigura.GetConfigurazioneRow(cmbMove.SelectedValue)
                 ConfigurazioniSoftware.RiempiForm(Me, RowArchivio)
@@ -1001,7 +1001,7 @@ Public Class MovimentiRicorrenti
                 .ValueMember = "Descrizione"
                 .DisplayMember = "Descrizione"
 
-                If TipoMovimento = 0 Then
+                If TipoMovimento = TipoMovimentoClass.Spesa Then
                     .DataSource = GestioneCategorieSpeseUtilizzate.Load(False, True)
                 Else
                     .DataSource = GestioneCategorieEntrateUtilizzate.Load(False, True)
@@ -1063,11 +1063,11 @@ Public Class MovimentiRicorrenti
             If .bSeleziona Then
                 RowArchivio = .RowSpesa
 
-                Dim CodiceArchivoCorrente As Integer = cmbArchivioCorrente.SelectedValue
+                Dim CodiceArchivioCorrente As Integer = cmbArchivioCorrente.SelectedValue
 
                 ConfigurazioniSoftware.AzzeraForm(Me)
 
-                cmbArchivioCorrente.SelectedValue = CodiceArchivoCorrente
+                cmbArchivioCorrente.SelectedValue = CodiceArchivioCorrente
 
                 ' Defaults are set first. RiempiForm then overwrites them, including Codice, when
                 ' a row was returned.
