@@ -42,7 +42,7 @@ Partial Public Class Spese
     Private WithEvents panelLimiti_cmbTipo As MyComboBox
     Private ReadOnly panelLimiti_lblSpesaEntrata As MyLabel
     Private ReadOnly panelLimiti_cmbSpesa As MyComboBox
-    Private ReadOnly panelLimiti_cmbEntata As MyComboBox
+    Private ReadOnly panelLimiti_cmbEntrata As MyComboBox
     Private ReadOnly panelLimiti_lblCategoria As MyLabel
     Private ReadOnly panelLimiti_cmbCategoria As MyComboBox
     Private ReadOnly panelLimiti_lblSpeseNonPagate As MyLabel

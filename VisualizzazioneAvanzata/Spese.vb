@@ -34,7 +34,7 @@ Partial Public Class Spese
         panelLimiti_cmbTipo = New MyComboBox(1)
         panelLimiti_lblSpesaEntrata = New MyLabel(1)
         panelLimiti_cmbSpesa = New MyComboBox(1)
-        panelLimiti_cmbEntata = New MyComboBox(1)
+        panelLimiti_cmbEntrata = New MyComboBox(1)
         panelLimiti_lblCategoria = New MyLabel(1)
         panelLimiti_cmbCategoria = New MyComboBox(1)
         panelLimiti_lblSpeseNonPagate = New MyLabel(1)
@@ -329,20 +329,20 @@ Partial Public Class Spese
             panelLimiti_cmbSpesa.DataSource = view
         End With
 
-        With panelLimiti_cmbEntata
+        With panelLimiti_cmbEntrata
             .PosizioneRiga = panelLimiti_cmbSpesa.PosizioneRiga
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Visible = False
-            panelLimiti.Controls.Add(panelLimiti_cmbEntata)
+            panelLimiti.Controls.Add(panelLimiti_cmbEntrata)
 
             Dim vEntrata As New Configurazioni.EntrateUtilizzate
             vEntrata.ConfigurazioniSoftware = ConfigurazioniSoftware
 
-            panelLimiti_cmbEntata.DisplayMember = "Descrizione"
-            panelLimiti_cmbEntata.ValueMember = "Descrizione"
+            panelLimiti_cmbEntrata.DisplayMember = "Descrizione"
+            panelLimiti_cmbEntrata.ValueMember = "Descrizione"
             ' Bound directly to the loaded list, with no merging, de-duplication or sorting as
             ' done for expenses.
-            panelLimiti_cmbEntata.DataSource = vEntrata.Load(True)
+            panelLimiti_cmbEntrata.DataSource = vEntrata.Load(True)
         End With
 
 
@@ -440,8 +440,8 @@ Partial Public Class Spese
         ' The item combo stretches from the left edge of the month-from combo to the right edge of
         ' the year-to combo. The income and category combos copy its width.
         panelLimiti_cmbSpesa.Width = panelLimiti_cmbAnnoAl.Left + panelLimiti_cmbAnnoAl.Width - panelLimiti_cmbSpesa.Left
-        panelLimiti_cmbEntata.Left = panelLimiti_cmbSpesa.Left
-        panelLimiti_cmbEntata.Width = panelLimiti_cmbSpesa.Width
+        panelLimiti_cmbEntrata.Left = panelLimiti_cmbSpesa.Left
+        panelLimiti_cmbEntrata.Width = panelLimiti_cmbSpesa.Width
         panelLimiti_cmbCategoria.Width = panelLimiti_cmbSpesa.Width
         panelLimiti_lblSpeseNonPagate.Width = panelLimiti.Width - panelLimiti_lblSpeseNonPagate.Left
 
@@ -494,7 +494,7 @@ Partial Public Class Spese
         If panelLimiti_cmbTipo.SelectedValue Is Nothing Then Exit Sub
 
         If CInt(panelLimiti_cmbTipo.SelectedValue) = 0 Then
-            panelLimiti_cmbEntata.Visible = False
+            panelLimiti_cmbEntrata.Visible = False
             panelLimiti_cmbSpesa.Visible = True
             panelLimiti_lblSpesaEntrata.Text = ConfigurazioniSoftware.DescrizioniInLingua.Item(60)
             panelLimiti_lblSpeseNonPagate.Text = ConfigurazioniSoftware.DescrizioniInLingua.Item(764)
@@ -508,7 +508,7 @@ Partial Public Class Spese
 
         Else
             panelLimiti_cmbSpesa.Visible = False
-            panelLimiti_cmbEntata.Visible = True
+            panelLimiti_cmbEntrata.Visible = True
 
             panelLimiti_lblSpesaEntrata.Text = ConfigurazioniSoftware.DescrizioniInLingua.Item(819)
             panelLimiti_lblSpeseNonPagate.Text = ConfigurazioniSoftware.DescrizioniInLingua.Item(820)
@@ -638,10 +638,10 @@ Partial Public Class Spese
         ElseIf panelLimiti_cmbSpesa.Visible AndAlso panelLimiti_cmbSpesa.Text.Trim.Length = 0 AndAlso panelLimiti_cmbCategoria.Visible AndAlso panelLimiti_cmbCategoria.Text.Trim.Length = 0 Then
             MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(187), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
-        ElseIf panelLimiti_cmbEntata.Visible AndAlso panelLimiti_cmbEntata.Text.Trim.Length > 0 AndAlso panelLimiti_cmbCategoria.Visible AndAlso panelLimiti_cmbCategoria.Text.Trim.Length > 0 Then
+        ElseIf panelLimiti_cmbEntrata.Visible AndAlso panelLimiti_cmbEntrata.Text.Trim.Length > 0 AndAlso panelLimiti_cmbCategoria.Visible AndAlso panelLimiti_cmbCategoria.Text.Trim.Length > 0 Then
             MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(186), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
-        ElseIf panelLimiti_cmbEntata.Visible AndAlso panelLimiti_cmbEntata.Text.Trim.Length = 0 AndAlso panelLimiti_cmbCategoria.Visible AndAlso panelLimiti_cmbCategoria.Text.Trim.Length = 0 Then
+        ElseIf panelLimiti_cmbEntrata.Visible AndAlso panelLimiti_cmbEntrata.Text.Trim.Length = 0 AndAlso panelLimiti_cmbCategoria.Visible AndAlso panelLimiti_cmbCategoria.Text.Trim.Length = 0 Then
             MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(187), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
@@ -722,7 +722,7 @@ Partial Public Class Spese
 
             Dim Progressivo As Double = 0
             For Each Value As Configurazioni.EntrataClass In vColEntrate
-                If (panelLimiti_cmbEntata.Text.Trim.Length > 0 AndAlso Value.Descrizione.ToUpper = panelLimiti_cmbEntata.Text.ToUpper) OrElse (panelLimiti_cmbCategoria.Text.Trim.Length > 0 AndAlso Value.Categoria.ToUpper = panelLimiti_cmbCategoria.Text.ToUpper) Then
+                If (panelLimiti_cmbEntrata.Text.Trim.Length > 0 AndAlso Value.Descrizione.ToUpper = panelLimiti_cmbEntrata.Text.ToUpper) OrElse (panelLimiti_cmbCategoria.Text.Trim.Length > 0 AndAlso Value.Categoria.ToUpper = panelLimiti_cmbCategoria.Text.ToUpper) Then
                     Progressivo = Progressivo + Value.Consuntivo
                     With dtAppoggio.Rows.Add
                         .Item("Data") = Value.Data
@@ -745,7 +745,7 @@ Partial Public Class Spese
                 gridVisualizza_colMovimentoDescrizione.Visibile = True
                 gridVisualizza.Splits(gridVisualizza_colMovimentoDescrizione.Split).DisplayColumns(gridVisualizza_colMovimentoDescrizione).Visible = True
             Else
-                gridVisualizza.Caption = panelLimiti_cmbEntata.Text
+                gridVisualizza.Caption = panelLimiti_cmbEntrata.Text
                 gridVisualizza_colMovimentoDescrizione.Visibile = False
                 gridVisualizza.Splits(gridVisualizza_colMovimentoDescrizione.Split).DisplayColumns(gridVisualizza_colMovimentoDescrizione).Visible = False
             End If
@@ -811,13 +811,13 @@ Partial Public Class Spese
                 If panelLimiti_cmbSpesa.Visible Then
                     frm.SpesaEntrata = panelLimiti_cmbSpesa.SelectedValue.ToString
                 Else
-                    frm.SpesaEntrata = panelLimiti_cmbEntata.SelectedValue.ToString
+                    frm.SpesaEntrata = panelLimiti_cmbEntrata.SelectedValue.ToString
                 End If
                 frm.Categoria = panelLimiti_cmbCategoria.SelectedValue.ToString
                 frm.SpeseNonPagate = panelLimiti_chkSpeseNonPagate.Checked
                 ' The combo controls themselves are handed over, not just their values.
                 frm.cmbSpeseToShow = panelLimiti_cmbSpesa
-                frm.cmbEntrateToShow = panelLimiti_cmbEntata
+                frm.cmbEntrateToShow = panelLimiti_cmbEntrata
                 frm.ShowDialog()
                 frm.Dispose()
                 frm = Nothing

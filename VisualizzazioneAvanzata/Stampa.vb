@@ -45,7 +45,7 @@ Public Class Stampa
     Private WithEvents panelLimiti_cmbTipo As New MyComboBox(1)
     Private ReadOnly panelLimiti_lblSpesaEntrata As New MyLabel(1)
     Private ReadOnly panelLimiti_cmbSpesa As New MyComboBox(1)
-    Private ReadOnly panelLimiti_cmbEntata As New MyComboBox(1)
+    Private ReadOnly panelLimiti_cmbEntrata As New MyComboBox(1)
     Private ReadOnly panelLimiti_lblCategoria As New MyLabel(1)
     Private ReadOnly panelLimiti_cmbCategoria As New MyComboBox(1)
     Private ReadOnly panelLimiti_lblSpeseNonPagate As New MyLabel(1)
@@ -217,18 +217,18 @@ Public Class Stampa
                 panelLimiti_cmbSpesa.Text = SpesaEntrata
             End If
         End With
-        With panelLimiti_cmbEntata
+        With panelLimiti_cmbEntrata
             .PosizioneRiga = panelLimiti_cmbSpesa.PosizioneRiga
             .DropDownStyle = ComboBoxStyle.DropDownList
             ' Both item combos share the same cell. The type handler shows one and hides the
             ' other.
             .Visible = False
-            panelLimiti.Controls.Add(panelLimiti_cmbEntata)
-            panelLimiti_cmbEntata.DisplayMember = cmbEntrateToShow.DisplayMember
-            panelLimiti_cmbEntata.ValueMember = cmbEntrateToShow.ValueMember
-            panelLimiti_cmbEntata.DataSource = cmbEntrateToShow.DataSource
+            panelLimiti.Controls.Add(panelLimiti_cmbEntrata)
+            panelLimiti_cmbEntrata.DisplayMember = cmbEntrateToShow.DisplayMember
+            panelLimiti_cmbEntrata.ValueMember = cmbEntrateToShow.ValueMember
+            panelLimiti_cmbEntrata.DataSource = cmbEntrateToShow.DataSource
             If Tipo = 1 AndAlso SpesaEntrata.Length > 0 Then
-                panelLimiti_cmbEntata.Text = SpesaEntrata
+                panelLimiti_cmbEntrata.Text = SpesaEntrata
             End If
         End With
 
@@ -295,8 +295,8 @@ Public Class Stampa
         ' example, Left 100 and an end year at Left 500 with Width 40 give a width of 440.
         panelLimiti_cmbSpesa.Width = panelLimiti_cmbAnnoAl.Left + panelLimiti_cmbAnnoAl.Width - panelLimiti_cmbSpesa.Left
 
-        panelLimiti_cmbEntata.Left = panelLimiti_cmbSpesa.Left
-        panelLimiti_cmbEntata.Width = panelLimiti_cmbSpesa.Width
+        panelLimiti_cmbEntrata.Left = panelLimiti_cmbSpesa.Left
+        panelLimiti_cmbEntrata.Width = panelLimiti_cmbSpesa.Width
 
         panelLimiti_cmbCategoria.Width = panelLimiti_cmbSpesa.Width
 
@@ -327,7 +327,7 @@ Public Class Stampa
         ' DirectCast below needs a boxed Integer.
         If panelLimiti_cmbTipo.SelectedValue Is Nothing Then Exit Sub
         If DirectCast(panelLimiti_cmbTipo.SelectedValue, Integer) = 0 Then
-            panelLimiti_cmbEntata.Visible = False
+            panelLimiti_cmbEntrata.Visible = False
             panelLimiti_cmbSpesa.Visible = True
 
             panelLimiti_lblSpesaEntrata.Text = ConfigurazioniSoftware.DescrizioniInLingua(60)
@@ -353,7 +353,7 @@ Public Class Stampa
             End With
         Else
             panelLimiti_cmbSpesa.Visible = False
-            panelLimiti_cmbEntata.Visible = True
+            panelLimiti_cmbEntrata.Visible = True
 
             panelLimiti_lblSpesaEntrata.Text = ConfigurazioniSoftware.DescrizioniInLingua(819)
             panelLimiti_lblSpeseNonPagate.Text = ConfigurazioniSoftware.DescrizioniInLingua(820)
@@ -418,7 +418,7 @@ Public Class Stampa
                 .ConfigurazioniSoftware = ConfigurazioniSoftware
                 }.Load(DirectCast(panelLimiti_cmbMeseDal.SelectedValue, Integer), AnnoIniziale, DirectCast(panelLimiti_cmbMeseAl.SelectedValue, Integer), AnnoFinale, panelLimiti_chkSpeseNonPagate.Checked, True)
             For Each Entrata As EntrataClass In Lista
-                If (panelLimiti_cmbEntata.Text.Trim.Length > 0 AndAlso Entrata.Descrizione.ToUpper = panelLimiti_cmbEntata.Text.ToUpper) OrElse
+                If (panelLimiti_cmbEntrata.Text.Trim.Length > 0 AndAlso Entrata.Descrizione.ToUpper = panelLimiti_cmbEntrata.Text.ToUpper) OrElse
                     (panelLimiti_cmbCategoria.Text.Trim.Length > 0 AndAlso Entrata.Categoria.ToUpper = panelLimiti_cmbCategoria.Text.ToUpper) Then
                     With dt.Rows.Add
                         .Item("Data") = Entrata.Data
