@@ -656,10 +656,10 @@ Partial Public Class Spese
         gridVisualizza.DataSource = Nothing
 
         'creazione della struttura necessaria alla memorizzazione dei valori che devo visualizzare
-        Dim dtAppoggio As New DataTable
+        Dim dtMovimenti As New DataTable
         Dim vView As New DataView
 
-        With dtAppoggio.Columns
+        With dtMovimenti.Columns
             .Add("Data", GetType(Date))
             .Add("MovimentoDescrizione", GetType(String))
             ' Amounts and the running total are stored as Double.
@@ -683,7 +683,7 @@ Partial Public Class Spese
                     ' The condition reduces to Checked OrElse Pagato.
                     If panelLimiti_chkSpeseNonPagate.Checked OrElse (Not panelLimiti_chkSpeseNonPagate.Checked AndAlso Value.Pagato) Then
                         Progressivo = Progressivo + Value.Consuntivo
-                        With dtAppoggio.Rows.Add
+                        With dtMovimenti.Rows.Add
                             .Item("Data") = Value.Data
                             .Item("MovimentoDescrizione") = Value.Descrizione
                             .Item("Importo") = Value.Consuntivo
@@ -724,7 +724,7 @@ Partial Public Class Spese
             For Each Value As Configurazioni.EntrataClass In vColEntrate
                 If (panelLimiti_cmbEntrata.Text.Trim.Length > 0 AndAlso Value.Descrizione.ToUpper = panelLimiti_cmbEntrata.Text.ToUpper) OrElse (panelLimiti_cmbCategoria.Text.Trim.Length > 0 AndAlso Value.Categoria.ToUpper = panelLimiti_cmbCategoria.Text.ToUpper) Then
                     Progressivo = Progressivo + Value.Consuntivo
-                    With dtAppoggio.Rows.Add
+                    With dtMovimenti.Rows.Add
                         .Item("Data") = Value.Data
                         .Item("Importo") = Value.Consuntivo
                         .Item("MovimentoDescrizione") = Value.Descrizione
@@ -752,7 +752,7 @@ Partial Public Class Spese
         End If
 
         ' Rows are shown by date, whatever order Load returned.
-        vView = New DataView(dtAppoggio, String.Empty, "Data", DataViewRowState.CurrentRows)
+        vView = New DataView(dtMovimenti, String.Empty, "Data", DataViewRowState.CurrentRows)
 
         ' The last argument keeps the columns built in DefinizioneGrid instead of regenerating
         ' them from the table. Without it the value items, widths and hidden Allegati column would
