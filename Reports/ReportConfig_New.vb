@@ -281,8 +281,7 @@ Public Class ReportConfig_New
                     ' A cancelled dialog or an empty file name skips the export and the
                     ' confirmation message.
                     If .ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso .FileName.Length <> 0 Then
-                        Dim exp As New PdfExport
-                        exp.Export(rptViewer.Document, .FileName)
+                        Call New PdfExport().Export(rptViewer.Document, .FileName)
                         MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(170), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Information)
                     End If
                 End With

@@ -657,7 +657,6 @@ Partial Public Class Spese
 
         'creazione della struttura necessaria alla memorizzazione dei valori che devo visualizzare
         Dim dtMovimenti As New DataTable
-        Dim vView As New DataView
 
         With dtMovimenti.Columns
             .Add("Data", GetType(Date))
@@ -752,12 +751,10 @@ Partial Public Class Spese
         End If
 
         ' Rows are shown by date, whatever order Load returned.
-        vView = New DataView(dtMovimenti, String.Empty, "Data", DataViewRowState.CurrentRows)
-
         ' The last argument keeps the columns built in DefinizioneGrid instead of regenerating
         ' them from the table. Without it the value items, widths and hidden Allegati column would
         ' be lost.
-        gridVisualizza.SetDataBinding(vView, String.Empty, True)
+        gridVisualizza.SetDataBinding(New DataView(dtMovimenti, String.Empty, "Data", DataViewRowState.CurrentRows), String.Empty, True)
 
         gridVisualizza.Visible = True
 
