@@ -27,7 +27,7 @@ Public Class SpeseConfigurazione_New
                 For Each Movimento As MovimentoConfiguratoClass In Movimenti
                     PrintRow({Movimento.Descrizione, Movimento.Categoria, Movimento.Importo.ToString(.GetFormatoNumeri), Movimento.DataInizio.ToShortDateString,
                               Movimento.RipetiOgni & " " & .DescrizioniInLingua(34 + Movimento.RipetiOgniTipo),
-                              If(Movimento.DataFineSeleziona = 0, .DescrizioniInLingua(54), Movimento.DataFine.ToShortDateString)})
+                              If(Movimento.DataFineSeleziona = DataFineOpzioneClass.Nessuna, .DescrizioniInLingua(54), Movimento.DataFine.ToShortDateString)})
                 Next
             Next
         End With

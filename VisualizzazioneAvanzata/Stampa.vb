@@ -277,7 +277,7 @@ Public Class Stampa
     Private Sub Stampa_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         Select Case e.KeyChar
             ' Enter moves focus to the next control as Tab would.
-            Case ChrW(13)
+            Case ChrW(Keys.Return)
                 System.Windows.Forms.SendKeys.Send(vbTab)
         End Select
     End Sub
