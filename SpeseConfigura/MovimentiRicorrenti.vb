@@ -384,17 +384,17 @@ Public Class MovimentiRicorrenti
         Dim valRipetiOgni As New GenericListClass
 
         valRipetiOgni = New GenericListClass
-        valRipetiOgni.ID = RipetizioneMovimentoCalss.Giorni
+        valRipetiOgni.ID = RipetizioneMovimentoClass.Giorni
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(34) 'Giorni
         dtComboRipetiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
-        valRipetiOgni.ID = RipetizioneMovimentoCalss.Mesi
+        valRipetiOgni.ID = RipetizioneMovimentoClass.Mesi
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(35) 'Mesi
         dtComboRipetiOgni.Add(valRipetiOgni)
 
         valRipetiOgni = New GenericListClass
-        valRipetiOgni.ID = RipetizioneMovimentoCalss.Anni
+        valRipetiOgni.ID = RipetizioneMovimentoClass.Anni
         valRipetiOgni.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(36) 'Anni
         dtComboRipetiOgni.Add(valRipetiOgni)
 
