@@ -186,7 +186,7 @@ Partial Public Class Gestione
         If Not DirectCast(gridGestione_colLastRow.Value, Boolean) AndAlso Not DirectCast(gridGestione_colLock.Value, Boolean) AndAlso gridGestione.RowCount > 0 Then
             ' The whole row is highlighted while the question is open, so the user can see which
             ' row is affected. The previous style is restored afterwards.
-            Dim m As MarqueeEnum = gridGestione.MarqueeStyle
+            Dim MarqueeStyleOld As MarqueeEnum = gridGestione.MarqueeStyle
             gridGestione.MarqueeStyle = MarqueeEnum.HighlightRow
             ' The deletion only sets the Elimina flag on the row. Before that, the row's amount is
             ' taken out of the monthly total, and out of the paid total only when the row is paid.
@@ -213,7 +213,7 @@ Partial Public Class Gestione
                 bModifica = True
 
             End If
-            gridGestione.MarqueeStyle = m
+            gridGestione.MarqueeStyle = MarqueeStyleOld
             gridGestione.UpdateData()
         End If
 

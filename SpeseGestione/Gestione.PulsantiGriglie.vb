@@ -206,7 +206,7 @@ Partial Public Class Gestione
 
         ' The row is highlighted only while the question is shown. The previous marquee style is
         ' restored afterwards.
-        Dim MarqueSTyle As C1.Win.C1TrueDBGrid.MarqueeEnum = gridEntrate.MarqueeStyle
+        Dim MarqueeStyleOld As C1.Win.C1TrueDBGrid.MarqueeEnum = gridEntrate.MarqueeStyle
         gridEntrate.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.HighlightRow
 
         If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua.Item(ConfigurazioniSoftware.Constants.Messages.EliminaRigaGrid), String.Empty, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
@@ -239,7 +239,7 @@ Partial Public Class Gestione
             bModifica = True
         End If
 
-        gridEntrate.MarqueeStyle = MarqueSTyle
+        gridEntrate.MarqueeStyle = MarqueeStyleOld
         gridEntrate.UpdateData()
 
     End Sub
