@@ -45,10 +45,10 @@ Partial Public Class Gestione
 
         gridGestione_colSpesa.ValueItems.Values.Clear()
 
-        For Each temp As SpesaUtilizzataClass In GestioneSpeseUtilizzate.Load(False)
+        For Each SpesaUtilizzata As SpesaUtilizzataClass In GestioneSpeseUtilizzate.Load(False)
             Dim V As New ValueItem
-            V.Value = temp.Descrizione
-            V.DisplayValue = temp.Descrizione
+            V.Value = SpesaUtilizzata.Descrizione
+            V.DisplayValue = SpesaUtilizzata.Descrizione
             gridGestione_colSpesa.ValueItems.Values.Add(V)
         Next
 
@@ -56,10 +56,10 @@ Partial Public Class Gestione
 
         gridGestione_colCategoria.ValueItems.Values.Clear()
 
-        For Each temp As CategoriaSpesaUtilizzataClass In GestioneCategorieSpeseUtilizzate.Load(False, False)
+        For Each CategoriaUtilizzata As CategoriaSpesaUtilizzataClass In GestioneCategorieSpeseUtilizzate.Load(False, False)
             Dim V As New ValueItem
-            V.Value = temp.Descrizione
-            V.DisplayValue = temp.Descrizione
+            V.Value = CategoriaUtilizzata.Descrizione
+            V.DisplayValue = CategoriaUtilizzata.Descrizione
             gridGestione_colCategoria.ValueItems.Values.Add(V)
         Next
 
@@ -74,10 +74,10 @@ Partial Public Class Gestione
 
         gridEntrate_colEntrata.ValueItems.Values.Clear()
 
-        For Each temp As EntrataUtilizzataClass In GestioneEntrateUtilizzate.Load(False)
+        For Each EntrataUtilizzata As EntrataUtilizzataClass In GestioneEntrateUtilizzate.Load(False)
             Dim V As New ValueItem
-            V.Value = temp.Descrizione
-            V.DisplayValue = temp.Descrizione
+            V.Value = EntrataUtilizzata.Descrizione
+            V.DisplayValue = EntrataUtilizzata.Descrizione
             gridEntrate_colEntrata.ValueItems.Values.Add(V)
         Next
 
@@ -85,10 +85,10 @@ Partial Public Class Gestione
 
         gridEntrate_colCategoria.ValueItems.Values.Clear()
 
-        For Each temp As CategoriaEntrataUtilizzataClass In GestioneCategorieEntrateUtilizzate.Load(False, False)
+        For Each CategoriaUtilizzata As CategoriaEntrataUtilizzataClass In GestioneCategorieEntrateUtilizzate.Load(False, False)
             Dim V As New ValueItem
-            V.Value = temp.Descrizione
-            V.DisplayValue = temp.Descrizione
+            V.Value = CategoriaUtilizzata.Descrizione
+            V.DisplayValue = CategoriaUtilizzata.Descrizione
             gridEntrate_colCategoria.ValueItems.Values.Add(V)
         Next
 
@@ -193,19 +193,19 @@ Partial Public Class Gestione
             ' For example, a total of 1250 with a paid row of 200 leaves 1050 in both totals.
             If MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.EliminaRigaGrid), String.Empty, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
 
-                Dim d1 As Double = Double.Parse(txtTotaleMensile.Text)
+                Dim dTotaleMensile As Double = Double.Parse(txtTotaleMensile.Text)
 
-                Dim d2 As Double = Double.Parse(txtTotalePagato.Text)
+                Dim dTotalePagato As Double = Double.Parse(txtTotalePagato.Text)
 
                 If gridGestione_colConsuntivo.Value IsNot DBNull.Value AndAlso gridGestione_colConsuntivo.Value.ToString.Trim.Length > 0 Then
-                    d1 -= CDbl(gridGestione_colConsuntivo.Value)
+                    dTotaleMensile -= CDbl(gridGestione_colConsuntivo.Value)
                     If CBool(gridGestione_colPagato.Value) Then
-                        d2 -= CDbl(gridGestione_colConsuntivo.Value)
+                        dTotalePagato -= CDbl(gridGestione_colConsuntivo.Value)
                     End If
                 End If
 
-                txtTotaleMensile.Text = d1.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
-                txtTotalePagato.Text = d2.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
+                txtTotaleMensile.Text = dTotaleMensile.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
+                txtTotalePagato.Text = dTotalePagato.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
 
                 AggiornaSituazione()
 
@@ -303,10 +303,10 @@ Partial Public Class Gestione
             If ConfigurazioniSoftware.CurrentOptions.HasDescrizioniForCategoria AndAlso gridEntrate_colCategoria.Text.Length > 0 Then
                 gridEntrate_colEntrata.ValueItems.Values.Clear()
                 Dim Entrate As List(Of String) = GestioneEntrateUtilizzate.GetDescrizioniForCategoria(gridEntrate_colCategoria.Text.TrimEnd)
-                For Each temp As String In Entrate
+                For Each Descrizione As String In Entrate
                     Dim V As New ValueItem
-                    V.Value = temp
-                    V.DisplayValue = temp
+                    V.Value = Descrizione
+                    V.DisplayValue = Descrizione
                     gridEntrate_colEntrata.ValueItems.Values.Add(V)
                 Next
                 ' The dropdown is sized to the number of entries, so it shows every description
@@ -332,21 +332,21 @@ Partial Public Class Gestione
         ElseIf e.Column.DataColumn Is gridEntrate_colConsuntivo Then
             ' The total is updated by difference rather than recomputed: with a total of 1000, an
             ' old value of 150 and a new value of 200, the result is 1000 - 150 + 200 = 1050.
-            Dim d1 As Double = Double.Parse(txtTotaleEntrate.Text)
+            Dim dTotaleMensile As Double = Double.Parse(txtTotaleEntrate.Text)
             If e.OldValue IsNot DBNull.Value AndAlso e.OldValue.ToString.Trim.Length > 0 Then
-                d1 -= CDbl(e.OldValue)
+                dTotaleMensile -= CDbl(e.OldValue)
             End If
-            If gridEntrate_colConsuntivo.Value IsNot DBNull.Value Then d1 += CDbl(gridEntrate_colConsuntivo.Value)
-            txtTotaleEntrate.Text = d1.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
+            If gridEntrate_colConsuntivo.Value IsNot DBNull.Value Then dTotaleMensile += CDbl(gridEntrate_colConsuntivo.Value)
+            txtTotaleEntrate.Text = dTotaleMensile.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
             ' The collected total moves only when the row is marked as collected. A row that is
             ' not collected changes only the overall income total.
             If gridEntrate_colIsIncassata.Value IsNot DBNull.Value AndAlso DirectCast(gridEntrate_colIsIncassata.Value, Boolean) Then
-                Dim d2 As Double = Double.Parse(txtTotaleIncassato.Text)
+                Dim dTotalePagato As Double = Double.Parse(txtTotaleIncassato.Text)
                 If e.OldValue IsNot DBNull.Value AndAlso e.OldValue.ToString.Length > 0 Then
-                    d2 -= CDbl(e.OldValue)
+                    dTotalePagato -= CDbl(e.OldValue)
                 End If
-                If gridEntrate_colConsuntivo.Value IsNot DBNull.Value Then d2 += CDbl(gridEntrate_colConsuntivo.Value)
-                txtTotaleIncassato.Text = d2.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
+                If gridEntrate_colConsuntivo.Value IsNot DBNull.Value Then dTotalePagato += CDbl(gridEntrate_colConsuntivo.Value)
+                txtTotaleIncassato.Text = dTotalePagato.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
             End If
             AggiornaSituazione()
             bModifica = True
@@ -367,10 +367,10 @@ Partial Public Class Gestione
             If ConfigurazioniSoftware.CurrentOptions.HasDescrizioniForCategoria AndAlso gridGestione_colCategoria.Text.Length > 0 Then
                 gridGestione_colSpesa.ValueItems.Values.Clear()
                 Dim Spese As List(Of String) = GestioneSpeseUtilizzate.GetDescrizioniForCategoria(gridGestione_colCategoria.Text.TrimEnd)
-                For Each temp As String In Spese
+                For Each Descrizione As String In Spese
                     Dim V As New ValueItem
-                    V.Value = temp
-                    V.DisplayValue = temp
+                    V.Value = Descrizione
+                    V.DisplayValue = Descrizione
                     gridGestione_colSpesa.ValueItems.Values.Add(V)
                 Next
                 gridGestione_colSpesa.ValueItems.MaxComboItems = Spese.Count
@@ -391,19 +391,19 @@ Partial Public Class Gestione
         ElseIf e.Column.DataColumn Is gridGestione_colConsuntivo Then
             ' Works like the income grid: the monthly total always changes by new minus old, and
             ' the paid total changes only for rows marked as paid.
-            Dim d1 As Double = Double.Parse(txtTotaleMensile.Text)
+            Dim dTotaleMensile As Double = Double.Parse(txtTotaleMensile.Text)
             If e.OldValue IsNot DBNull.Value AndAlso e.OldValue.ToString.Trim.Length <> 0 Then
-                d1 -= CDbl(e.OldValue)
+                dTotaleMensile -= CDbl(e.OldValue)
             End If
-            If gridGestione_colConsuntivo.Value IsNot DBNull.Value Then d1 += CDbl(gridGestione_colConsuntivo.Value)
-            txtTotaleMensile.Text = d1.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
+            If gridGestione_colConsuntivo.Value IsNot DBNull.Value Then dTotaleMensile += CDbl(gridGestione_colConsuntivo.Value)
+            txtTotaleMensile.Text = dTotaleMensile.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
             If gridGestione_colPagato.Value IsNot DBNull.Value AndAlso DirectCast(gridGestione_colPagato.Value, Boolean) Then
-                Dim d2 As Double = Double.Parse(txtTotalePagato.Text)
+                Dim dTotalePagato As Double = Double.Parse(txtTotalePagato.Text)
                 If e.OldValue IsNot DBNull.Value AndAlso e.OldValue.ToString.Length > 0 Then
-                    d2 -= CDbl(e.OldValue)
+                    dTotalePagato -= CDbl(e.OldValue)
                 End If
-                If gridGestione_colConsuntivo.Value IsNot DBNull.Value Then d2 += CDbl(gridGestione_colConsuntivo.Value)
-                txtTotalePagato.Text = d2.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
+                If gridGestione_colConsuntivo.Value IsNot DBNull.Value Then dTotalePagato += CDbl(gridGestione_colConsuntivo.Value)
+                txtTotalePagato.Text = dTotalePagato.ToString(ConfigurazioniSoftware.GetFormatoNumeri())
             End If
             AggiornaSituazione()
             bModifica = True
@@ -425,13 +425,13 @@ Partial Public Class Gestione
             ' separates edited rows from the rows that were loaded.
             dtEntrate.AcceptChanges()
 
-            Dim tmp As DataRow = dtEntrate.Rows.Add()
-            tmp.Item("Lock") = False
-            tmp.Item("Imposta") = False
-            tmp.Item("IsIncassata") = ConfigurazioniSoftware.CurrentOptions.EntrateIncassateAsDefault
-            tmp.Item("LastRow") = True
-            tmp.Item("Elimina") = False
-            tmp.Item("HasAllegati") = False
+            Dim NuovaRiga As DataRow = dtEntrate.Rows.Add()
+            NuovaRiga.Item("Lock") = False
+            NuovaRiga.Item("Imposta") = False
+            NuovaRiga.Item("IsIncassata") = ConfigurazioniSoftware.CurrentOptions.EntrateIncassateAsDefault
+            NuovaRiga.Item("LastRow") = True
+            NuovaRiga.Item("Elimina") = False
+            NuovaRiga.Item("HasAllegati") = False
             gridEntrate.MoveLast()
         End If
 
@@ -449,13 +449,13 @@ Partial Public Class Gestione
             gridGestione.UpdateData()
             dtGestione.AcceptChanges()
 
-            Dim tmp As DataRow = dtGestione.Rows.Add()
-            tmp.Item("LastRow") = True
-            tmp.Item("Lock") = False
-            tmp.Item("Imposta") = False
-            tmp.Item("Pagato") = ConfigurazioniSoftware.CurrentOptions.SpesePagateAsDefault
-            tmp.Item("Elimina") = False
-            tmp.Item("HasAllegati") = False
+            Dim NuovaRiga As DataRow = dtGestione.Rows.Add()
+            NuovaRiga.Item("LastRow") = True
+            NuovaRiga.Item("Lock") = False
+            NuovaRiga.Item("Imposta") = False
+            NuovaRiga.Item("Pagato") = ConfigurazioniSoftware.CurrentOptions.SpesePagateAsDefault
+            NuovaRiga.Item("Elimina") = False
+            NuovaRiga.Item("HasAllegati") = False
             gridGestione.MoveLast()
         End If
 

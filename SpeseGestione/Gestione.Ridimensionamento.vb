@@ -12,7 +12,7 @@ Partial Public Class Gestione
         ' division below would divide by zero.
         If OriginalWidth = 0 Then Exit Sub
 
-        Dim miaMisura As Integer
+        Dim PercResize As Integer
         ' The height is pinned back to the baseline, so only the width drives the layout below.
         Me.Height = OriginalHeight
 
@@ -20,12 +20,12 @@ Partial Public Class Gestione
         ' narrower, negative when wider. For example, baseline 1000 and current 800 give 20, and
         ' current 1200 gives -20. CInt rounds to the nearest integer, with ties going to the even
         ' number.
-        miaMisura = CInt((OriginalWidth - Me.Width) / OriginalWidth * 100)
+        PercResize = CInt((OriginalWidth - Me.Width) / OriginalWidth * 100)
 
-        ConfigurazioniSoftware.ConfigurazioneStandardSingleObj(Me, Me.tlbStandard, Nothing, miaMisura)
+        ConfigurazioniSoftware.ConfigurazioneStandardSingleObj(Me, Me.tlbStandard, Nothing, PercResize)
         ' The helper runs before the explicit sizes below, so the combo values assigned afterwards
         ' are the ones that remain.
-        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelArchivio, Nothing, miaMisura)
+        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelArchivio, Nothing, PercResize)
         With Me.cmbArchivioCorrente
             .Left = Me.lblArchivioCorrente.Left + Me.lblArchivioCorrente.Width + CInt(Me.Width * 0.01)
             ' The drop-down list opens twice as wide as the box.
@@ -37,7 +37,7 @@ Partial Public Class Gestione
         Me.panelArchivio.Width = Me.cmbArchivioCorrente.Left + Me.cmbArchivioCorrente.Width + Me.lblArchivioCorrente.Left
         ' This uses panelArchivio's new width, so the previous line must run first.
         Me.panelFiltri.Left = Me.panelArchivio.Left + Me.panelArchivio.Width + CInt(Me.Width * 0.01)
-        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelFiltri, Nothing, miaMisura)
+        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelFiltri, Nothing, PercResize)
         ' Each control is placed right of the previous one with a 1.5% gap (15 px at width 1000),
         ' so this order must be kept.
         Me.btnPreviousMonth.Left = Me.lblMese.Left + Me.lblMese.Width + CInt(Me.Width * 0.015)
@@ -65,7 +65,7 @@ Partial Public Class Gestione
         Me.gridEntrate_colIsIncassata.Width = CInt(Me.Width * 0.1)
         Me.gridEntrate_colAllegatiBtn.Width = CInt(Me.Width * 0.03)
         Me.gridEntrate_colDeleteRow.Width = CInt(Me.Width * 0.03)
-        ConfigurazioniSoftware.ConfigurazioneStandardSingleObj(Me, Me.gridEntrate, Nothing, miaMisura)
+        ConfigurazioniSoftware.ConfigurazioneStandardSingleObj(Me, Me.gridEntrate, Nothing, PercResize)
         ' The panel is the grid width plus the grid's left offset on both sides. It needs the grid
         ' width from the previous call.
         Me.panelEntrate.Width = Me.gridEntrate.Width + (Me.gridEntrate.Left * 2)
@@ -82,13 +82,13 @@ Partial Public Class Gestione
         Me.gridGestione_colDeleteRow.Width = CInt(Me.Width * 0.03)
         Me.gridGestione_colSpesa.Width = CInt(Me.Width * 0.2)
         Me.gridGestione_colCategoria.Width = CInt(Me.Width * 0.2)
-        ConfigurazioniSoftware.ConfigurazioneStandardSingleObj(Me, Me.gridGestione, Nothing, miaMisura)
+        ConfigurazioniSoftware.ConfigurazioneStandardSingleObj(Me, Me.gridGestione, Nothing, PercResize)
         Me.panelSpese.Width = Me.gridGestione.Width + (Me.gridGestione.Left * 2)
 
-        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelEntrateTotali, Nothing, miaMisura)
-        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelSpeseTotali, Nothing, miaMisura)
-        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelSituazioneAnnuale, Nothing, miaMisura)
-        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelSituazioneMensile, Nothing, miaMisura)
+        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelEntrateTotali, Nothing, PercResize)
+        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelSpeseTotali, Nothing, PercResize)
+        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelSituazioneAnnuale, Nothing, PercResize)
+        ConfigurazioniSoftware.ConfigurazioneStandardOggettiChild(Me, Me.panelSituazioneMensile, Nothing, PercResize)
         ' All total fields share 7.5% of the form width, or 75 px at width 1000.
         Dim myWidth As Integer = CInt(Me.Width * 0.075)
         Me.txtTotaleEntrate.Width = myWidth
