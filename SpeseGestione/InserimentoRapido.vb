@@ -125,17 +125,17 @@ Public Class InserimentoRapido
                 ' ID 0 records one movement; ID 1 also records the opposite movement in
                 ' cmbArchivio2's archive when saving.
                 Dim ListaMovimenti As New List(Of GenericListClass)
-                Dim c As GenericListClass
+                Dim Voce As GenericListClass
 
-                c = New GenericListClass
-                c.ID = 0
-                c.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(797)
-                ListaMovimenti.Add(c)
+                Voce = New GenericListClass
+                Voce.ID = 0
+                Voce.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(797)
+                ListaMovimenti.Add(Voce)
 
-                c = New GenericListClass
-                c.ID = 1
-                c.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(798)
-                ListaMovimenti.Add(c)
+                Voce = New GenericListClass
+                Voce.ID = 1
+                Voce.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(798)
+                ListaMovimenti.Add(Voce)
 
                 .DisplayMember = "Descrizione"
                 .ValueMember = "ID"
@@ -185,17 +185,17 @@ Public Class InserimentoRapido
                 Me.panelGestione.Controls.Add(cmbTipo)
 
                 Dim ListaMovimenti As New List(Of GenericListClass)
-                Dim c As GenericListClass
+                Dim Voce As GenericListClass
 
-                c = New GenericListClass
-                c.ID = 0
-                c.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(784)
-                ListaMovimenti.Add(c)
+                Voce = New GenericListClass
+                Voce.ID = 0
+                Voce.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(784)
+                ListaMovimenti.Add(Voce)
 
-                c = New GenericListClass
-                c.ID = 1
-                c.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(785)
-                ListaMovimenti.Add(c)
+                Voce = New GenericListClass
+                Voce.ID = 1
+                Voce.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(785)
+                ListaMovimenti.Add(Voce)
 
                 .DisplayMember = "Descrizione"
                 .ValueMember = "ID"
@@ -218,20 +218,20 @@ Public Class InserimentoRapido
         ' With default categories, the category row comes before the description row. If lblData
         ' is on row 1, that gives categoria 2, descrizione 3, importo 4; otherwise descrizione 2,
         ' categoria 3, importo 4.
-        Dim r1, r2, r3 As Integer
+        Dim RigaDescrizione, RigaCategoria, RigaImporto As Integer
         If ConfigurazioniSoftware.CurrentOptions.HasCategorieDefault Then
-            r2 = lblData.PosizioneRiga + 1
-            r1 = r2 + 1
-            r3 = r1 + 1
+            RigaCategoria = lblData.PosizioneRiga + 1
+            RigaDescrizione = RigaCategoria + 1
+            RigaImporto = RigaDescrizione + 1
         Else
-            r1 = lblData.PosizioneRiga + 1
-            r2 = r1 + 1
-            r3 = r2 + 1
+            RigaDescrizione = lblData.PosizioneRiga + 1
+            RigaCategoria = RigaDescrizione + 1
+            RigaImporto = RigaCategoria + 1
         End If
 
         With lblDescrizione
             .IndiceDescrizione = 787
-            .PosizioneRiga = r1
+            .PosizioneRiga = RigaDescrizione
             .PosizioneColonna = lblTipo.PosizioneColonna
             Me.panelGestione.Controls.Add(lblDescrizione)
 
@@ -245,7 +245,7 @@ Public Class InserimentoRapido
 
         With lblCategoria
             .IndiceDescrizione = 833
-            .PosizioneRiga = r2
+            .PosizioneRiga = RigaCategoria
             .PosizioneColonna = lblTipo.PosizioneColonna
             Me.panelGestione.Controls.Add(lblCategoria)
 
@@ -259,7 +259,7 @@ Public Class InserimentoRapido
 
         With lblImporto
             .Text = ConfigurazioniSoftware.DescrizioniInLingua(788) & " (" & ConfigurazioniSoftware.CurrentOptions.Valuta & ")"
-            .PosizioneRiga = r3
+            .PosizioneRiga = RigaImporto
             .PosizioneColonna = lblDescrizione.PosizioneColonna
             Me.panelGestione.Controls.Add(lblImporto)
 
@@ -719,7 +719,7 @@ Public Class InserimentoRapido
                     ' The archive index is kept across AzzeraForm(Me) and assigned back. The
                     ' archive handler runs, reloading data, only if the index actually differs at
                     ' that point.
-                    Dim i As Integer = cmbArchivioCorrente.SelectedIndex
+                    Dim IndiceArchivio As Integer = cmbArchivioCorrente.SelectedIndex
 
                     ' Saving never closes the form; it is cleared for the next entry, and
                     ' bModifica is reset so closing does not ask.
@@ -732,7 +732,7 @@ Public Class InserimentoRapido
                     cmbTipo.SelectedIndex = -1
                     cmbTipo.SelectedIndex = 0
                     AllegatiList.Clear()
-                    cmbArchivioCorrente.SelectedIndex = i
+                    cmbArchivioCorrente.SelectedIndex = IndiceArchivio
 
                     bModifica = False
 
