@@ -188,12 +188,12 @@ Public Class InserimentoRapido
                 Dim Voce As GenericListClass
 
                 Voce = New GenericListClass
-                Voce.ID = 0
+                Voce.ID = TipoMovimentoClass.Spesa
                 Voce.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(784)
                 ListaMovimenti.Add(Voce)
 
                 Voce = New GenericListClass
-                Voce.ID = 1
+                Voce.ID = TipoMovimentoClass.Entrata
                 Voce.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(785)
                 ListaMovimenti.Add(Voce)
 
@@ -346,7 +346,7 @@ Public Class InserimentoRapido
     End Sub
     Private Sub InserimentoRapido_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         ' Enter moves to the next field like Tab, and is not counted as a change.
-        If e.KeyChar = Chr(13) Then
+        If e.KeyChar = Chr(Keys.Enter) Then
             SendKeys.Send(vbTab)
         Else
             If Not bModifica Then
@@ -474,7 +474,7 @@ Public Class InserimentoRapido
                 .Items.Clear()
 
                 ' cmbTipo value 0 means expense (Spese tables), 1 means income (Entrate tables).
-                If DirectCast(cmbTipo.SelectedValue, Integer) = 0 Then
+                If DirectCast(cmbTipo.SelectedValue, Integer) = TipoMovimentoClass.Spesa Then
                     .ValueMember = "Descrizione"
                     .DisplayMember = "Descrizione"
                     .DataSource = GestioneSpeseUtilizzate.Load(False)
@@ -508,7 +508,7 @@ Public Class InserimentoRapido
                 .Visible = False
                 .DataSource = Nothing
 
-                If DirectCast(cmbTipo.SelectedValue, Integer) = 0 Then
+                If DirectCast(cmbTipo.SelectedValue, Integer) = TipoMovimentoClass.Spesa Then
                     .ValueMember = "Descrizione"
                     .DisplayMember = "Descrizione"
                     .DataSource = GestioneCategorieSpeseUtilizzate.Load(False, False)
@@ -549,7 +549,7 @@ Public Class InserimentoRapido
     End Sub
     Private Sub cmbDescrizione_SelectedValueChanged(sender As Object, e As EventArgs)
         If cmbTipo.SelectedValue IsNot Nothing Then
-            If DirectCast(cmbTipo.SelectedValue, Integer) = 0 Then
+            If DirectCast(cmbTipo.SelectedValue, Integer) = TipoMovimentoClass.Spesa Then
                 ' The category is filled in only when an earlier entry with this description had
                 ' one. An empty result leaves what the user typed.
                 Dim Categoria As String = GestioneSpeseUtilizzate.GetLastCategoria(cmbDescrizione.Text.TrimEnd)
@@ -573,7 +573,7 @@ Public Class InserimentoRapido
                 cmbDescrizione.DataSource = Nothing
                 cmbDescrizione.Items.Clear()
 
-                If DirectCast(cmbTipo.SelectedValue, Integer) = 0 Then
+                If DirectCast(cmbTipo.SelectedValue, Integer) = TipoMovimentoClass.Spesa Then
                     For Each Descrizione As String In GestioneSpeseUtilizzate.GetDescrizioniForCategoria(cmbCategoria.Text.TrimEnd)
                         cmbDescrizione.Items.Add(Descrizione)
                     Next
@@ -609,7 +609,7 @@ Public Class InserimentoRapido
                 Else
                     Cursor = Cursors.WaitCursor
 
-                    If DirectCast(cmbTipo.SelectedValue, Integer) = 0 Then
+                    If DirectCast(cmbTipo.SelectedValue, Integer) = TipoMovimentoClass.Spesa Then
                         Dim Spesa As New SpesaClass
 
                         With Spesa

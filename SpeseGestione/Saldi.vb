@@ -495,7 +495,7 @@ Public Class Saldi
 
     Private Sub Form_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         ' Enter is turned into Tab so it moves focus to the next control.
-        If e.KeyChar = ChrW(13) Then
+        If e.KeyChar = ChrW(Keys.Enter) Then
             SendKeys.Send(vbTab)
         End If
     End Sub
