@@ -146,7 +146,7 @@ Public Class ParametriStampa
         .AutoSize = False
         ' A sample balance in the current number format shows how the chosen text and background
         ' colours will look.
-        .Text = CDbl(9999.999).ToString(ConfigurazioniSoftware.GetFormatoNumeri)
+        .Text = (9999.999).ToString(ConfigurazioniSoftware.GetFormatoNumeri)
         .Width = 100 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
         .BackgroundStyle.TextAlignment = DevComponents.DotNetBar.eStyleTextAlignment.Center
         .BackgroundStyle.Border = DevComponents.DotNetBar.eStyleBorderType.Solid
@@ -207,7 +207,7 @@ Public Class ParametriStampa
         .PosizioneRiga = lblColoreSpeseSaldo.PosizioneRiga
         .PosizioneColonna = lblColoreSpeseSaldo.PosizioneColonna + 1
         .AutoSize = False
-        .Text = CDbl(9999.999).ToString(ConfigurazioniSoftware.GetFormatoNumeri)
+        .Text = (9999.999).ToString(ConfigurazioniSoftware.GetFormatoNumeri)
         .Width = txtColoreEntrateSaldo.Width
         .BackgroundStyle.TextAlignment = DevComponents.DotNetBar.eStyleTextAlignment.Center
         .BackgroundStyle.Border = DevComponents.DotNetBar.eStyleBorderType.Solid
