@@ -341,30 +341,30 @@ Public Class Saldi
         ' It is built here from the annual and monthly properties, not through GenerateRow, so
         ' nothing is queried for it.
         If MeseVisualizzato > 1 AndAlso MeseVisualizzato <> 3 Then
-            Dim RowTmp As DataRow = dtVisualizza.Rows.Add()
-            RowTmp("Archivio") = ""
-            RowTmp("PeriodoID") = AnnoVisualizzato.ToString & "-01 / " & AnnoVisualizzato.ToString & "-" & MeseVisualizzato.ToString.PadLeft(2, "0"c)
-            RowTmp("Data") = ConfigurazioniSoftware.DescrizioniInLingua(869) & " " & ConfigurazioniSoftware.FindMonthName(1) & " " & ConfigurazioniSoftware.DescrizioniInLingua(870) & " " & ConfigurazioniSoftware.FindMonthName(Me.MeseVisualizzato) & " " & AnnoVisualizzato.ToString
-            RowTmp("EntrateTotale") = EntrateAnnualeTotale + EntrateMensileTotale
-            RowTmp("SpeseTotale") = SpeseAnnualeTotale + SpeseMensileTotale
-            RowTmp("ImportoTotale") = DirectCast(RowTmp("EntrateTotale"), Double) - DirectCast(RowTmp("SpeseTotale"), Double)
-            RowTmp("EntrateReale") = EntrateAnnualeReale + EntrateMensileReale
-            RowTmp("SpeseReale") = SpeseAnnualeReale + SpeseMensileReale
-            RowTmp("ImportoReale") = DirectCast(RowTmp("EntrateReale"), Double) - DirectCast(RowTmp("SpeseReale"), Double)
+            Dim RigaAnno As DataRow = dtVisualizza.Rows.Add()
+            RigaAnno("Archivio") = ""
+            RigaAnno("PeriodoID") = AnnoVisualizzato.ToString & "-01 / " & AnnoVisualizzato.ToString & "-" & MeseVisualizzato.ToString.PadLeft(2, "0"c)
+            RigaAnno("Data") = ConfigurazioniSoftware.DescrizioniInLingua(869) & " " & ConfigurazioniSoftware.FindMonthName(1) & " " & ConfigurazioniSoftware.DescrizioniInLingua(870) & " " & ConfigurazioniSoftware.FindMonthName(Me.MeseVisualizzato) & " " & AnnoVisualizzato.ToString
+            RigaAnno("EntrateTotale") = EntrateAnnualeTotale + EntrateMensileTotale
+            RigaAnno("SpeseTotale") = SpeseAnnualeTotale + SpeseMensileTotale
+            RigaAnno("ImportoTotale") = DirectCast(RigaAnno("EntrateTotale"), Double) - DirectCast(RigaAnno("SpeseTotale"), Double)
+            RigaAnno("EntrateReale") = EntrateAnnualeReale + EntrateMensileReale
+            RigaAnno("SpeseReale") = SpeseAnnualeReale + SpeseMensileReale
+            RigaAnno("ImportoReale") = DirectCast(RigaAnno("EntrateReale"), Double) - DirectCast(RigaAnno("SpeseReale"), Double)
             ' Recording its ID makes a later request for the same range count as a duplicate.
-            PeriodiVisualizzatiList.Add(RowTmp("PeriodoID").ToString)
+            PeriodiVisualizzatiList.Add(RigaAnno("PeriodoID").ToString)
         End If
 
         ' The real columns are hidden when every row's real figures equal the planned ones. This
         ' check runs once at load; rows added later by btnVisualizzaNew do not bring the columns
         ' back.
         Dim bContieneReale As Boolean = False
-        For Each rowTmp As DataRow In dtVisualizza.Rows
-            If CType(rowTmp("EntrateTotale"), Double) <> CType(rowTmp("EntrateReale"), Double) Then
+        For Each Riga As DataRow In dtVisualizza.Rows
+            If CType(Riga("EntrateTotale"), Double) <> CType(Riga("EntrateReale"), Double) Then
                 bContieneReale = True
-            ElseIf CType(rowTmp("SpeseTotale"), Double) <> CType(rowTmp("SpeseReale"), Double) Then
+            ElseIf CType(Riga("SpeseTotale"), Double) <> CType(Riga("SpeseReale"), Double) Then
                 bContieneReale = True
-            ElseIf CType(rowTmp("ImportoTotale"), Double) <> CType(rowTmp("ImportoReale"), Double) Then
+            ElseIf CType(Riga("ImportoTotale"), Double) <> CType(Riga("ImportoReale"), Double) Then
                 bContieneReale = True
             End If
         Next
@@ -421,9 +421,9 @@ Public Class Saldi
             ' AnnoVisualizzato is preselected when it is among the defined years. Otherwise the
             ' last listed year is selected, and nothing is selected when the list is empty.
             Dim iSelectedIndex As Integer = -1
-            For Each an As Integer In ConfigurazioniSoftware.GetAnniDefiniti()
-                .Items.Add(an)
-                If an = AnnoVisualizzato Then iSelectedIndex = .Items.Count - 1
+            For Each Anno As Integer In ConfigurazioniSoftware.GetAnniDefiniti()
+                .Items.Add(Anno)
+                If Anno = AnnoVisualizzato Then iSelectedIndex = .Items.Count - 1
             Next
             If iSelectedIndex > -1 Then
                 .SelectedIndex = iSelectedIndex
@@ -465,9 +465,9 @@ Public Class Saldi
             .Definisci_MaxLenght(4)
             .Width = CInt(My.Computer.Screen.Bounds.Width * 0.05)
             Dim iSelectedIndex As Integer = -1
-            For Each an As Integer In ConfigurazioniSoftware.GetAnniDefiniti()
-                .Items.Add(an)
-                If an = AnnoVisualizzato Then iSelectedIndex = .Items.Count - 1
+            For Each Anno As Integer In ConfigurazioniSoftware.GetAnniDefiniti()
+                .Items.Add(Anno)
+                If Anno = AnnoVisualizzato Then iSelectedIndex = .Items.Count - 1
             Next
             If iSelectedIndex > -1 Then
                 .SelectedIndex = iSelectedIndex
@@ -621,16 +621,16 @@ Public Class Saldi
                 Exit Sub
             End If
 
-            Dim RowTmp As DataRow = dtVisualizza.Rows.Add()
-            RowTmp("PeriodoID") = PeriodoID
+            Dim RigaMese As DataRow = dtVisualizza.Rows.Add()
+            RigaMese("PeriodoID") = PeriodoID
 
-            RowTmp("Data") = ConfigurazioniSoftware.DescrizioniInLingua(871) & " " & ConfigurazioniSoftware.FindMonthName(MeseVisualizzato) & " " & AnnoVisualizzato.ToString
-            RowTmp("EntrateTotale") = EntrateMensileTotale
-            RowTmp("SpeseTotale") = SpeseMensileTotale
-            RowTmp("ImportoTotale") = DirectCast(RowTmp("EntrateTotale"), Double) - DirectCast(RowTmp("SpeseTotale"), Double)
-            RowTmp("EntrateReale") = EntrateMensileReale
-            RowTmp("SpeseReale") = SpeseMensileReale
-            RowTmp("ImportoReale") = DirectCast(RowTmp("EntrateReale"), Double) - DirectCast(RowTmp("SpeseReale"), Double)
+            RigaMese("Data") = ConfigurazioniSoftware.DescrizioniInLingua(871) & " " & ConfigurazioniSoftware.FindMonthName(MeseVisualizzato) & " " & AnnoVisualizzato.ToString
+            RigaMese("EntrateTotale") = EntrateMensileTotale
+            RigaMese("SpeseTotale") = SpeseMensileTotale
+            RigaMese("ImportoTotale") = DirectCast(RigaMese("EntrateTotale"), Double) - DirectCast(RigaMese("SpeseTotale"), Double)
+            RigaMese("EntrateReale") = EntrateMensileReale
+            RigaMese("SpeseReale") = SpeseMensileReale
+            RigaMese("ImportoReale") = DirectCast(RigaMese("EntrateReale"), Double) - DirectCast(RigaMese("SpeseReale"), Double)
             PeriodiVisualizzatiList.Add(PeriodoID)
             Exit Sub
         End If
@@ -672,7 +672,7 @@ Public Class Saldi
             End If
         End If
 
-        Dim RowTmp2 As DataRow = dtVisualizza.Rows.Add()
+        Dim RigaPeriodo As DataRow = dtVisualizza.Rows.Add()
 
         Dim ListOfEntrate As List(Of Configurazioni.EntrataClass) = GestioneEntrate.Load(MeseIniziale4Query, AnnoIniziale4Query, MeseFinale4Query, AnnoFinale4Query, True, True)
         ' Planned totals sum Consuntivo of every item; the real totals sum only the items
@@ -689,16 +689,16 @@ Public Class Saldi
             If itm.Pagato Then SpeseRealeOld += itm.Consuntivo
         Next
 
-        RowTmp2("PeriodoID") = PeriodoID2
-        RowTmp2("Data") = DescrizionePeriodo
-        RowTmp2("EntrateTotale") = EntrateTotaleOld
-        RowTmp2("SpeseTotale") = SpeseTotaleOld
+        RigaPeriodo("PeriodoID") = PeriodoID2
+        RigaPeriodo("Data") = DescrizionePeriodo
+        RigaPeriodo("EntrateTotale") = EntrateTotaleOld
+        RigaPeriodo("SpeseTotale") = SpeseTotaleOld
         ' Balances are income minus expenses, so 150 in and 200 out gives -50, which the grid
         ' shows in red.
-        RowTmp2("ImportoTotale") = EntrateTotaleOld - SpeseTotaleOld
-        RowTmp2("EntrateReale") = EntrateRealeOld
-        RowTmp2("SpeseReale") = SpeseRealeOld
-        RowTmp2("ImportoReale") = EntrateRealeOld - SpeseRealeOld
+        RigaPeriodo("ImportoTotale") = EntrateTotaleOld - SpeseTotaleOld
+        RigaPeriodo("EntrateReale") = EntrateRealeOld
+        RigaPeriodo("SpeseReale") = SpeseRealeOld
+        RigaPeriodo("ImportoReale") = EntrateRealeOld - SpeseRealeOld
         PeriodiVisualizzatiList.Add(PeriodoID2)
     End Sub
 
