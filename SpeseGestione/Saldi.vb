@@ -377,8 +377,7 @@ Public Class Saldi
 
         ' Binding through a DataView of the table lets rows added later by GenerateRow appear
         ' without rebinding.
-        Dim dvTmp = New DataView(dtVisualizza, String.Empty, String.Empty, DataViewRowState.CurrentRows)
-        gridVisualizza.SetDataBinding(dvTmp, String.Empty, True)
+        gridVisualizza.SetDataBinding(New DataView(dtVisualizza, String.Empty, String.Empty, DataViewRowState.CurrentRows), String.Empty, True)
 
         '*** PANNELLO VISUALIZZA ***
         panelVisualizzaNew.PosizioneRiga = gridVisualizza.PosizioneRiga + 1
@@ -674,17 +673,15 @@ Public Class Saldi
 
         Dim RigaPeriodo As DataRow = dtVisualizza.Rows.Add()
 
-        Dim ListOfEntrate As List(Of Configurazioni.EntrataClass) = GestioneEntrate.Load(MeseIniziale4Query, AnnoIniziale4Query, MeseFinale4Query, AnnoFinale4Query, True, True)
         ' Planned totals sum Consuntivo of every item; the real totals sum only the items
         ' collected (IsIncassata) or paid (Pagato). Example: incomes of 100 collected and 50 not
         ' collected give EntrateTotale 150 and EntrateReale 100.
-        For Each itm As Configurazioni.EntrataClass In ListOfEntrate
+        For Each itm As Configurazioni.EntrataClass In GestioneEntrate.Load(MeseIniziale4Query, AnnoIniziale4Query, MeseFinale4Query, AnnoFinale4Query, True, True)
             EntrateTotaleOld += itm.Consuntivo
             If itm.IsIncassata Then EntrateRealeOld += itm.Consuntivo
         Next
 
-        Dim ListOfSpese As List(Of Configurazioni.SpesaClass) = GestioneSpese.Load(MeseIniziale4Query, AnnoIniziale4Query, MeseFinale4Query, AnnoFinale4Query, True, True, True)
-        For Each itm As Configurazioni.SpesaClass In ListOfSpese
+        For Each itm As Configurazioni.SpesaClass In GestioneSpese.Load(MeseIniziale4Query, AnnoIniziale4Query, MeseFinale4Query, AnnoFinale4Query, True, True, True)
             SpeseTotaleOld += itm.Consuntivo
             If itm.Pagato Then SpeseRealeOld += itm.Consuntivo
         Next
