@@ -458,12 +458,12 @@ Public Class Controlla
 
 	Private Sub tlbBtnExcel_Click(sender As Object, e As EventArgs)
 
-		Dim memo As New Excel.ExportGrid
+		Dim FormExcel As New Excel.ExportGrid
 		' The form is hidden while the modal export dialog is open and shown again when it closes.
 		Visible = False
-		memo.ConfigurazioniSoftware = ConfigurazioniSoftware
-		memo.GridToExport = gridControlla
-		memo.ShowDialog()
+		FormExcel.ConfigurazioniSoftware = ConfigurazioniSoftware
+		FormExcel.GridToExport = gridControlla
+		FormExcel.ShowDialog()
 		Visible = True
 
 	End Sub
