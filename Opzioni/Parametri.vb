@@ -21,7 +21,7 @@ Public Class Parametri
 
     Private Sub Parametri_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        ' These handlers are live from here on. So the later Checked assignments at 282 and 352
+        ' These handlers are live from here on. So the later Checked assignments below
         ' already run chkPasswordAbilita_CheckedChanged.
         AddHandler chkPasswordAbilita.CheckedChanged, AddressOf chkPasswordAbilita_CheckedChanged
         AddHandler btnExcel_BordiColore.Click, AddressOf btnExcel_BordiColore_Click
@@ -355,7 +355,7 @@ Public Class Parametri
             txtGiorniGiallo.Text = .GiorniGiallo.ToString
             txtGiorniRosso.Text = .GiorniRosso.ToString
             ' The colour is stored as the string form of a signed ARGB integer. It is read back
-            ' with CInt and written with ToArgb at 559. For example, opaque black is "-16777216".
+            ' with CInt and written with ToArgb in btnOK_Click. For example, opaque black is "-16777216".
             txtExcel_BordiColore.BackgroundStyle.BackColor = Color.FromArgb(CInt(.Excel_BordiColore))
 
             chkEntrateDefaultIncassate.Checked = .EntrateIncassateAsDefault
@@ -556,15 +556,15 @@ Public Class Parametri
 
         ' The dialog opens on the current colour, and the label changes only when the user
         ' confirms with OK.
-        Dim ColorDialog1 As New ColorDialog()
+        Dim DialogoColore As New ColorDialog()
 
-        With ColorDialog1
+        With DialogoColore
             .Color = txtExcel_BordiColore.BackgroundStyle.BackColor
             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
                 txtExcel_BordiColore.BackgroundStyle.BackColor = .Color
             End If
         End With
-        ColorDialog1.Dispose()
+        DialogoColore.Dispose()
 
     End Sub
 
