@@ -625,8 +625,7 @@ Public Class Registrazione
         Else
             Me.ConfigurazioniSoftware.ConfigurazioneStandardOggetti(Me, Nothing)
             ' The value is upper-cased here, so "Italiano" also matches.
-            Dim lingua As String = Me.ConfigurazioniSoftware.CurrentOptions.LinguaUtente.ToUpper
-            If lingua = "ITALIANO" Then
+            If Me.ConfigurazioniSoftware.CurrentOptions.LinguaUtente.ToUpper = "ITALIANO" Then
                 Me.txtNazione.Text = "Italia"
             End If
 
@@ -854,8 +853,8 @@ Public Class Registrazione
             FolderBrowserForm.SelectedPath = System.IO.Directory.GetDirectoryRoot(Me.ConfigurazioniSoftware.PercorsoFilesDB)
             FolderBrowserForm.ShowNewFolderButton = True
             If FolderBrowserForm.ShowDialog() = DialogResult.OK Then
-                Dim url As String = "<html><head><script>location.href='" & Me.ConfigurazioniSoftware.GetSoftwareRequestsPage(Me.GestioneLicenza, RequestTypeEnum.Software) & "';</script></head><body></body></html>"
-                IO.File.WriteAllText(FolderBrowserForm.SelectedPath & "\quasavanRequest.html", url)
+                Dim Pagina As String = "<html><head><script>location.href='" & Me.ConfigurazioniSoftware.GetSoftwareRequestsPage(Me.GestioneLicenza, RequestTypeEnum.Software) & "';</script></head><body></body></html>"
+                IO.File.WriteAllText(FolderBrowserForm.SelectedPath & "\quasavanRequest.html", Pagina)
             End If
             FolderBrowserForm = Nothing
         End If
