@@ -218,9 +218,9 @@ Public Class Gestione
         Me.Width = btnAnnulla.Left + btnAnnulla.Width + (20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
         Me.Height = btnAnnulla.Top + btnAnnulla.Height + (45 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo)
 
-        ' Keeps the toolbar tooltip flush with the right edge of the form.
-        tlbStandard.ToolTip.Left = Me.Width - tlbStandard.ToolTip.Width
-        tlbStandard.ToolTip.Height = tlbStandard.Height
+        ' Keeps the toolbar clock flush with the right edge of the form.
+        tlbStandard.lblOrologio.Left = Me.Width - tlbStandard.lblOrologio.Width
+        tlbStandard.lblOrologio.Height = tlbStandard.Height
 
         Me.CenterToScreen()
     End Sub

@@ -15,7 +15,7 @@ Public Class Avvio
     Private Sub Avvio_Load(sender As Object, e As EventArgs) Handles Me.Load
         CaricaPulsanti()
         Controls.Add(tlbStandard)
-        ClientSize = New Size(CodiciPulsanti.Count * 60 + tlbStandard.ToolTip.Width, tlbStandard.Height)
+        ClientSize = New Size(CodiciPulsanti.Count * 60 + tlbStandard.lblOrologio.Width, tlbStandard.Height)
         CenterToScreen()
     End Sub
 

@@ -18,7 +18,7 @@ Public Class MyBubbleBar
     Public ReadOnly tlbBtnSuccessivo As New MyBubbleBarButton
     Public ReadOnly tlbBtnUltimo As New MyBubbleBarButton
     Public ReadOnly tlbBtnTrova As New MyBubbleBarButton
-    Public ReadOnly ToolTip As New MyLabel(1)
+    Public ReadOnly lblOrologio As New MyLabel(1)
     Private ReadOnly tmrOrologio As New System.Windows.Forms.Timer
     Public OriginalWidth As Integer
     Public OriginalHeight As Integer
@@ -37,12 +37,12 @@ Public Class MyBubbleBar
         TooltipOutlineColor = Color.Gray
         TooltipTextColor = Color.White
         AddHandler tmrOrologio.Tick, AddressOf tmrOrologio_Tick
-        tmrOrologio.Tag = ToolTip
+        tmrOrologio.Tag = lblOrologio
         ' The timer keeps its default 100 ms interval and ticks on the UI thread, so the handler
         ' can update the label directly.
         tmrOrologio.Start()
 
-        With ToolTip
+        With lblOrologio
             .Font = New Font("Trebuchet MS", 12, FontStyle.Bold, GraphicsUnit.Point)
             ' This sample text is sized for a ten-character prefix plus the separator, date and
             ' time, and is used only for measuring.
@@ -56,20 +56,20 @@ Public Class MyBubbleBar
             Dim Label As New Label
             .Controls.Add(Label)
             Label.AutoSize = True
-            Label.Font = ToolTip.Font
-            Label.Text = ToolTip.Text
+            Label.Font = lblOrologio.Font
+            Label.Text = lblOrologio.Text
             ' AutoSize stays off so the label keeps this width while its text changes every tick.
-            ToolTip.AutoSize = False
+            lblOrologio.AutoSize = False
             ' For example, a measured width of 300 with a factor of 1 gives 320.
-            ToolTip.Width = Label.Width + (20 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo)
+            lblOrologio.Width = Label.Width + (20 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo)
             .Controls.Remove(Label)
             .Dispose()
         End With
         ' Starts empty; the first tick writes the date and time.
-        ToolTip.Text = String.Empty
-        Controls.Add(ToolTip)
-        OriginalWidth = ToolTip.Width
-        OriginalHeight = ToolTip.Height
+        lblOrologio.Text = String.Empty
+        Controls.Add(lblOrologio)
+        OriginalWidth = lblOrologio.Width
+        OriginalHeight = lblOrologio.Height
     End Sub
 
 

@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Public Class MyToolBar
     Inherits ToolBar
 
-    Public ReadOnly ToolTip As New MyLabel(1)
+    Public ReadOnly lblOrologio As New MyLabel(1)
     Private ReadOnly tmrOrologio As New System.Windows.Forms.Timer
 
 
@@ -17,10 +17,10 @@ Public Class MyToolBar
         Cursor = Cursors.Hand
         BackColor = Color.GhostWhite
         AddHandler tmrOrologio.Tick, AddressOf tmrOrologio_Tick
-        tmrOrologio.Tag = ToolTip
+        tmrOrologio.Tag = lblOrologio
         tmrOrologio.Start()
 
-        With ToolTip
+        With lblOrologio
             .Font = New Font("Trebuchet MS", 12, FontStyle.Bold, GraphicsUnit.Point)
             .Text = String.Format("1234567890{0}-{1}{2}{3}{4:HH:mm:ss}", Space(3), Space(3), DateTime.Now.ToShortDateString(), Space(3), DateTime.Now)
             .BackgroundStyle.TextAlignment = DevComponents.DotNetBar.eStyleTextAlignment.Center
@@ -29,17 +29,17 @@ Public Class MyToolBar
             Dim Label As New Label
             .Controls.Add(Label)
             Label.AutoSize = True
-            Label.Font = ToolTip.Font
-            Label.Text = ToolTip.Text
-            ToolTip.AutoSize = False
+            Label.Font = lblOrologio.Font
+            Label.Text = lblOrologio.Text
+            lblOrologio.AutoSize = False
             ' The label is widened once from the measured sample text and keeps that width because
             ' AutoSize is off.
-            ToolTip.Width = Label.Width + (20 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo)
+            lblOrologio.Width = Label.Width + (20 * MyObjDefinition.Constants.Screen.Width_FattoreMoltiplicativo)
             .Controls.Remove(Label)
             .Dispose()
         End With
-        ToolTip.Text = String.Empty
-        Controls.Add(ToolTip)
+        lblOrologio.Text = String.Empty
+        Controls.Add(lblOrologio)
     End Sub
 
     ''' <summary>The clock's timer ends with the toolbar.</summary>

@@ -509,8 +509,8 @@ Public Class Parametri
         Me.Height = CInt(btnAnnulla.Top + btnAnnulla.Height + 45 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo)
 
         'tool bar
-        tlbStandard.ToolTip.Left = Me.Width - tlbStandard.ToolTip.Width
-        tlbStandard.ToolTip.Height = tlbStandard.Height
+        tlbStandard.lblOrologio.Left = Me.Width - tlbStandard.lblOrologio.Width
+        tlbStandard.lblOrologio.Height = tlbStandard.Height
 
         ' Centring comes last, once the width and height are final.
         Me.CenterToScreen()

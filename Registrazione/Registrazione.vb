@@ -692,8 +692,8 @@ Public Class Registrazione
 
         'Controllo che la Form Frm_Registrazione the tool bar standard non vada in conflitto
         'con nessun altro pannello che sia stato creato su differenti risoluzioni
-        Me.tlbStandard.ToolTip.Left = Me.Width - Me.tlbStandard.ToolTip.Width
-        Me.tlbStandard.ToolTip.Height = Me.tlbStandard.Height
+        Me.tlbStandard.lblOrologio.Left = Me.Width - Me.tlbStandard.lblOrologio.Width
+        Me.tlbStandard.lblOrologio.Height = Me.tlbStandard.Height
 
         'Forzo in centro della form qualsiasi sia la risoluzione
         Me.CenterToScreen()

@@ -118,12 +118,12 @@ Public Class MovimentoConfigura
             btnOK.Top = btnAnnulla.Top
             btnOK.Left = btnAnnulla.Left - btnOK.Width - (10 * .Constants.Screen.Width_FattoreMoltiplicativo)
 
-            Width = Math.Max(btnAnnulla.Left + btnAnnulla.Width, tlbStandard.ToolTip.Width * 2) + (20 * .Constants.Screen.Width_FattoreMoltiplicativo)
+            Width = Math.Max(btnAnnulla.Left + btnAnnulla.Width, tlbStandard.lblOrologio.Width * 2) + (20 * .Constants.Screen.Width_FattoreMoltiplicativo)
             Height = btnAnnulla.Top + btnAnnulla.Height + (45 * .Constants.Screen.Height_FattoreMoltiplicativo)
         End With
 
-        tlbStandard.ToolTip.Left = Width - tlbStandard.ToolTip.Width
-        tlbStandard.ToolTip.Height = tlbStandard.Height
+        tlbStandard.lblOrologio.Left = Width - tlbStandard.lblOrologio.Width
+        tlbStandard.lblOrologio.Height = tlbStandard.Height
 
         CenterToScreen()
     End Sub

@@ -548,8 +548,8 @@ Public Class MovimentiRicorrenti
         Me.Width = btnAnnulla.Left + btnAnnulla.Width + (20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
         Me.Height = btnAnnulla.Top + btnAnnulla.Height + (45 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo)
 
-        tlbStandard.ToolTip.Left = Me.Width - tlbStandard.ToolTip.Width
-        tlbStandard.ToolTip.Height = tlbStandard.Height
+        tlbStandard.lblOrologio.Left = Me.Width - tlbStandard.lblOrologio.Width
+        tlbStandard.lblOrologio.Height = tlbStandard.Height
 
         Me.CenterToScreen()
     End Sub

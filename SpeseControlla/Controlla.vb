@@ -233,8 +233,8 @@ Public Class Controlla
 		btnVisualizza.Left = CInt((Width - btnVisualizza.Width) / 2)
 		gridControlla.Left = CInt((Width - gridControlla.Width) / 2)
 
-		tlbStandard.ToolTip.Left = Width - tlbStandard.ToolTip.Width
-		tlbStandard.ToolTip.Height = tlbStandard.Height
+		tlbStandard.lblOrologio.Left = Width - tlbStandard.lblOrologio.Width
+		tlbStandard.lblOrologio.Height = tlbStandard.Height
 
 		CenterToScreen()
 

@@ -85,7 +85,7 @@ Partial Public Class Gestione
 
         ' The form ends 45 scaled units below the buttons.
         Me.Height = btnAnnulla.Top + btnAnnulla.Height + (45 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo)
-        tlbStandard.ToolTip.Height = tlbStandard.Height
+        tlbStandard.lblOrologio.Height = tlbStandard.Height
 
         ' These are captured after the final height is set and before Form_Resize runs, so
         ' resizing scales from the finished layout. Moving them after the resize call would record

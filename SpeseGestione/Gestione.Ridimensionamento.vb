@@ -121,7 +121,7 @@ Partial Public Class Gestione
         Me.panelSpeseMensili.Width = Me.txtTotaleMensile.Left + Me.txtTotaleMensile.Width + Me.lblTotaleMensile.Left
         Me.panelSpeseMensili.Left = Me.gridGestione.Left + Me.gridGestione.Width - Me.panelSpeseMensili.Width
         Me.panelSpeseTotali.Left = Me.gridGestione.Left
-        Me.tlbStandard.ToolTip.Left = Me.Width - Me.tlbStandard.ToolTip.Width
+        Me.tlbStandard.lblOrologio.Left = Me.Width - Me.tlbStandard.lblOrologio.Width
         ' Right-aligned to panelSpese. The next button is placed relative to this one, so this
         ' must come first.
         Me.btnAnnulla.Left = Me.panelSpese.Left + Me.panelSpese.Width - Me.btnAnnulla.Width

@@ -419,9 +419,9 @@ Public Class InserimentoRapido
         ' panelGestione.
         Height = btnAnnulla.Top + btnAnnulla.Height + 45 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
 
-        ' Keeps the toolbar tooltip aligned to the right edge and as tall as the toolbar.
-        tlbStandard.ToolTip.Left = Width - tlbStandard.ToolTip.Width
-        tlbStandard.ToolTip.Height = tlbStandard.Height
+        ' Keeps the toolbar clock aligned to the right edge and as tall as the toolbar.
+        tlbStandard.lblOrologio.Left = Width - tlbStandard.lblOrologio.Width
+        tlbStandard.lblOrologio.Height = tlbStandard.Height
 
         OriginalWidth = Width
         OriginalHeight = Height
@@ -804,7 +804,7 @@ Public Class InserimentoRapido
             cmbCategoria.Width = panelGestione.Width - cmbCategoria.Left - CInt(Width * 0.04)
             cmbDescrizione.Width = cmbCategoria.Width
 
-            tlbStandard.ToolTip.Left = Width - tlbStandard.ToolTip.Width
+            tlbStandard.lblOrologio.Left = Width - tlbStandard.lblOrologio.Width
 
             btnAnnulla.Left = panelGestione.Left + panelGestione.Width - btnAnnulla.Width
         End If

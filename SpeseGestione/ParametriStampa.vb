@@ -325,8 +325,8 @@ Public Class ParametriStampa
     btnOK.Left = btnAnnulla.Left - btnOK.Width - 30 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
     Me.Width = btnAnnulla.Left + btnAnnulla.Width + 20 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
     Me.Height = btnAnnulla.Top + btnAnnulla.Height + 45 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
-    tlbStandard.ToolTip.Left = Me.Width - tlbStandard.ToolTip.Width
-    tlbStandard.ToolTip.Height = tlbStandard.Height
+    tlbStandard.lblOrologio.Left = Me.Width - tlbStandard.lblOrologio.Width
+    tlbStandard.lblOrologio.Height = tlbStandard.Height
     Me.CenterToScreen()
   End Sub
   Private Sub btnAnnulla_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -537,8 +537,8 @@ Public Class Saldi
 
         gridVisualizza.Left = CInt((Width - gridVisualizza.Width) / 2)
         panelVisualizzaNew.Left = CInt((Width - panelVisualizzaNew.Width) / 2)
-        tlbStandard.ToolTip.Left = Width - tlbStandard.ToolTip.Width
-        tlbStandard.ToolTip.Height = tlbStandard.Height
+        tlbStandard.lblOrologio.Left = Width - tlbStandard.lblOrologio.Width
+        tlbStandard.lblOrologio.Height = tlbStandard.Height
 
         CenterToScreen()
     End Sub

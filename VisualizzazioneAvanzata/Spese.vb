@@ -477,8 +477,8 @@ Partial Public Class Spese
         gridVisualizza.Left = (Me.Width - gridVisualizza.Width) / 2
 
 
-        tlbStandard.ToolTip.Left = Me.Width - tlbStandard.ToolTip.Width
-        tlbStandard.ToolTip.Height = tlbStandard.Height
+        tlbStandard.lblOrologio.Left = Me.Width - tlbStandard.lblOrologio.Width
+        tlbStandard.lblOrologio.Height = tlbStandard.Height
 
         Me.CenterToScreen()
 
