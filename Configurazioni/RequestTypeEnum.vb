@@ -1,5 +1,5 @@
 ''' <summary>
-''' Members are numbered 0 to 2 in order; inserting one shifts later values.
+''' Members are numbered 0 to 3 in order; inserting one shifts later values.
 ''' </summary>
 Public Enum RequestTypeEnum
     VerificaAssistenza
