@@ -266,11 +266,11 @@ Partial Public Class Spese
 
             Dim vTipo As New List(Of Configurazioni.GenericListClass)
             Dim Tipo As New Configurazioni.GenericListClass
-            Tipo.ID = 0
+            Tipo.ID = TipoMovimentoClass.Spesa
             Tipo.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua.Item(784)
             vTipo.Add(Tipo)
             Tipo = New Configurazioni.GenericListClass
-            Tipo.ID = 1
+            Tipo.ID = TipoMovimentoClass.Entrata
             Tipo.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua.Item(785)
             vTipo.Add(Tipo)
             panelLimiti_cmbTipo.DisplayMember = "Descrizione"
@@ -493,7 +493,7 @@ Partial Public Class Spese
         ' SelectedValue can be Nothing while the data source is being assigned.
         If panelLimiti_cmbTipo.SelectedValue Is Nothing Then Exit Sub
 
-        If CInt(panelLimiti_cmbTipo.SelectedValue) = 0 Then
+        If CInt(panelLimiti_cmbTipo.SelectedValue) = TipoMovimentoClass.Spesa Then
             panelLimiti_cmbEntrata.Visible = False
             panelLimiti_cmbSpesa.Visible = True
             panelLimiti_lblSpesaEntrata.Text = ConfigurazioniSoftware.DescrizioniInLingua.Item(60)
@@ -671,7 +671,7 @@ Partial Public Class Spese
             .Add("HasAllegati", GetType(Boolean))
         End With
 
-        If CInt(panelLimiti_cmbTipo.SelectedValue) = 0 Then '===================================== SPESA =========================================================
+        If CInt(panelLimiti_cmbTipo.SelectedValue) = TipoMovimentoClass.Spesa Then '===================================== SPESA =========================================================
             ' Months go in as the selected IDs.
             Dim vColSpese As List(Of Configurazioni.SpesaClass) = GestioneSpese.Load(panelLimiti_cmbMeseDal.SelectedValue, AnnoDal, panelLimiti_cmbMeseAl.SelectedValue, AnnoAl, True, False, True)
 

@@ -187,8 +187,8 @@ Public Class Stampa
             panelLimiti.Controls.Add(panelLimiti_cmbTipo)
             Dim listaTipi As New List(Of GenericListClass)
             Dim item As GenericListClass
-            item = New GenericListClass : item.ID = 0 : item.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(784) : listaTipi.Add(item)
-            item = New GenericListClass : item.ID = 1 : item.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(785) : listaTipi.Add(item)
+            item = New GenericListClass : item.ID = TipoMovimentoClass.Spesa : item.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(784) : listaTipi.Add(item)
+            item = New GenericListClass : item.ID = TipoMovimentoClass.Entrata : item.Descrizione = ConfigurazioniSoftware.DescrizioniInLingua(785) : listaTipi.Add(item)
             panelLimiti_cmbTipo.DisplayMember = "Descrizione"
             panelLimiti_cmbTipo.ValueMember = "ID"
             panelLimiti_cmbTipo.DataSource = listaTipi
@@ -213,7 +213,7 @@ Public Class Stampa
             panelLimiti_cmbSpesa.ValueMember = cmbSpeseToShow.ValueMember
             panelLimiti_cmbSpesa.DataSource = cmbSpeseToShow.DataSource
             ' The preset item is applied only to the combo of the preselected type.
-            If Tipo = 0 AndAlso SpesaEntrata.Length > 0 Then
+            If Tipo = TipoMovimentoClass.Spesa AndAlso SpesaEntrata.Length > 0 Then
                 panelLimiti_cmbSpesa.Text = SpesaEntrata
             End If
         End With
@@ -227,7 +227,7 @@ Public Class Stampa
             panelLimiti_cmbEntrata.DisplayMember = cmbEntrateToShow.DisplayMember
             panelLimiti_cmbEntrata.ValueMember = cmbEntrateToShow.ValueMember
             panelLimiti_cmbEntrata.DataSource = cmbEntrateToShow.DataSource
-            If Tipo = 1 AndAlso SpesaEntrata.Length > 0 Then
+            If Tipo = TipoMovimentoClass.Entrata AndAlso SpesaEntrata.Length > 0 Then
                 panelLimiti_cmbEntrata.Text = SpesaEntrata
             End If
         End With
@@ -326,7 +326,7 @@ Public Class Stampa
         ' SelectedValue can be Nothing while the list is being bound or when nothing is selected.
         ' DirectCast below needs a boxed Integer.
         If panelLimiti_cmbTipo.SelectedValue Is Nothing Then Exit Sub
-        If DirectCast(panelLimiti_cmbTipo.SelectedValue, Integer) = 0 Then
+        If DirectCast(panelLimiti_cmbTipo.SelectedValue, Integer) = TipoMovimentoClass.Spesa Then
             panelLimiti_cmbEntrata.Visible = False
             panelLimiti_cmbSpesa.Visible = True
 
@@ -391,7 +391,7 @@ Public Class Stampa
         dt.TableName = "Dettaglio"
 
         ' The type ID is 0 for spese and 1 for entrate, the same values as the list built in Load.
-        If DirectCast(panelLimiti_cmbTipo.SelectedValue, Integer) = 0 Then
+        If DirectCast(panelLimiti_cmbTipo.SelectedValue, Integer) = TipoMovimentoClass.Spesa Then
             Dim Lista As List(Of SpesaClass) = New Configurazioni.Spese() With {
             .ConfigurazioniSoftware = ConfigurazioniSoftware
             }.Load(DirectCast(panelLimiti_cmbMeseDal.SelectedValue, Integer), AnnoIniziale, DirectCast(panelLimiti_cmbMeseAl.SelectedValue, Integer), AnnoFinale, True, False, True)
@@ -434,7 +434,7 @@ Public Class Stampa
             .ConfigurazioniSoftware = ConfigurazioniSoftware
             .ReportName = "STAMPA AVANZATA SPESE/ENTRATE"
             .dtDetails = dt
-            If DirectCast(panelLimiti_cmbTipo.SelectedValue, Integer) = 0 Then
+            If DirectCast(panelLimiti_cmbTipo.SelectedValue, Integer) = TipoMovimentoClass.Spesa Then
                 .EntrataSpesa = "S"
             Else
                 .EntrataSpesa = "E"
