@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports Configurazioni
 Imports Xunit
 
-''' <summary>001 Gestione archivi, aperta come dal lanciatore (GestioneArchivi dato, non ancora letto).</summary>
+''' <summary>Archivi.Gestione (gestione archivi), aperta come dal lanciatore (GestioneArchivi dato, non ancora letto).</summary>
 Public Class ArchiviTests
 
     Friend Shared Function Campo(Of T)(frm As Object, Nome As String) As T

@@ -3,7 +3,7 @@ Imports Configurazioni
 Imports Xunit
 
 ''' <summary>
-''' The layout, filling and saving of a form built from the 002 controls, as every form does it.
+''' The layout, filling and saving of a form built from the Configurazioni controls, as every form does it.
 ''' </summary>
 Public Class ConfigurazioniLayoutTests
 

@@ -1,7 +1,7 @@
 Imports Configurazioni
 Imports Xunit
 
-''' <summary>006 Parametri, aperta come dal lanciatore dopo il controllo della licenza (nuova installazione: prova).</summary>
+''' <summary>Opzioni.Parametri, aperta come dal lanciatore dopo il controllo della licenza (nuova installazione: prova).</summary>
 Public Class OpzioniTests
 
     Private Shared Function Apri() As Global.Opzioni.Parametri

@@ -4,7 +4,7 @@ Imports Configurazioni
 Imports DataDynamics.ActiveReports
 Imports Xunit
 
-''' <summary>007 ReportConfig_New e i suoi report, aperti dai loro chiamanti: 009 ParametriStampa, 010 Stampa, 008 MovimentiRicorrenti.</summary>
+''' <summary>Reports.ReportConfig_New e i suoi report, aperti dai loro chiamanti: SpeseGestione.ParametriStampa, VisualizzazioneAvanzata.Stampa, SpeseConfigura.MovimentiRicorrenti.</summary>
 Public Class ReportsTests
 
     Private Shared Function Visore(f As Form) As Viewer.Viewer

@@ -1,7 +1,7 @@
 Imports Configurazioni
 Imports Xunit
 
-''' <summary>008 MovimentiRicorrenti (e la ricerca 012), aperta come dal lanciatore: spese o entrate.</summary>
+''' <summary>SpeseConfigura.MovimentiRicorrenti (e Ricerca.MovimentoConfigura), aperta come dal lanciatore: spese o entrate.</summary>
 Public Class SpeseConfiguraTests
 
     Private Shared Function Apri(cfg As ConfigurazioniSoftware, Optional Tipo As TipoMovimentoClass = TipoMovimentoClass.Spesa) As SpeseConfigura.MovimentiRicorrenti

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports Configurazioni
 Imports Xunit
 
-''' <summary>004 Controlla, aperta come dal lanciatore.</summary>
+''' <summary>SpeseControlla.Controlla, aperta come dal lanciatore.</summary>
 Public Class SpeseControllaTests
 
     Friend Shared Function Spesa(Data As Date, Descrizione As String, Importo As Double, Categoria As String, Optional Pagato As Boolean = False) As SpesaClass

@@ -2,7 +2,7 @@ Imports C1.Win.C1TrueDBGrid
 Imports Configurazioni
 Imports Xunit
 
-''' <summary>009: Gestione, InserimentoRapido, Saldi e Allegati, aperti come dal lanciatore.</summary>
+''' <summary>SpeseGestione: Gestione, InserimentoRapido, Saldi e Allegati, aperti come dal lanciatore.</summary>
 Public Class SpeseGestioneTests
 
     Private Shared Function Campo(Of T)(Oggetto As Object, Nome As String) As T

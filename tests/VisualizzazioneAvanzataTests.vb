@@ -1,7 +1,7 @@
 Imports Configurazioni
 Imports Xunit
 
-''' <summary>010 Spese (visualizzazione avanzata), aperta come dal lanciatore, e la sua Stampa.</summary>
+''' <summary>VisualizzazioneAvanzata.Spese, aperta come dal lanciatore, e la sua Stampa.</summary>
 Public Class VisualizzazioneAvanzataTests
 
     ''' <summary>Movimenti del 2023 registrati come li registra la gestione, con gli archivi delle descrizioni e delle categorie.</summary>
