@@ -390,13 +390,13 @@ Public Class Entrate
         'Salva tutti i dataset presenti nella collection.
         For Each m As String In listaMesi
             'DataSet
-            Dim TmpDs As DataSet = dsMesi(m)
+            Dim dsMese As DataSet = dsMesi(m)
             'Percorso
             FileMese = Me.ConfigurazioniSoftware.PercorsoFilesDB & m.Split("_"c)(0) & "\GestioneEntrate " & FunzioniStringhe.Stringa_Destra("0" & m.Split("_"c)(1), 2) & ".xml"
             'Scrive i files XML fisicamente nel PC
             FunzioniFiles.Directory.Create(Me.ConfigurazioniSoftware.PercorsoFilesDB & m.Split("_"c)(0))
             ' The schema is written with the data so the column types are kept in the file.
-            TmpDs.WriteXml(FileMese, XmlWriteMode.WriteSchema)
+            dsMese.WriteXml(FileMese, XmlWriteMode.WriteSchema)
         Next
     End Sub
 
