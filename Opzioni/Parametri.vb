@@ -64,14 +64,14 @@ Public Class Parametri
         End With
         Me.Controls.Add(cmbLingua)
 
-        Dim ls As New Lingue
-        With ls
+        Dim GestioneLingue As New Lingue
+        With GestioneLingue
             .ConfigurazioniSoftware = ConfigurazioniSoftware
             cmbLingua.DisplayMember = "Descrizione"
             cmbLingua.ValueMember = "Descrizione"
             cmbLingua.DataSource = .Load
         End With
-        ls = Nothing
+        GestioneLingue = Nothing
 
         With panelValuta
             .PosizioneRiga = lblLingua.PosizioneRiga + 1
