@@ -844,11 +844,7 @@ Public Class Registrazione
     ''' The file name is fixed, so WriteAllText replaces an earlier file in the same folder.
     ''' </summary>
     Private Sub GenerateFileRequest()
-        Dim domanda As String
-
-        domanda = Me.ConfigurazioniSoftware.DescrizioniInLingua(162) & Environment.NewLine & Me.ConfigurazioniSoftware.DescrizioniInLingua(163)
-
-        If MessageBox.Show(domanda, Me.ConfigurazioniSoftware.DescrizioniInLingua(Me.ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
+        If MessageBox.Show(Me.ConfigurazioniSoftware.DescrizioniInLingua(162) & Environment.NewLine & Me.ConfigurazioniSoftware.DescrizioniInLingua(163), Me.ConfigurazioniSoftware.DescrizioniInLingua(Me.ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
             Dim FolderBrowserForm As New FolderBrowserDialog
             FolderBrowserForm.SelectedPath = System.IO.Directory.GetDirectoryRoot(Me.ConfigurazioniSoftware.PercorsoFilesDB)
             FolderBrowserForm.ShowNewFolderButton = True

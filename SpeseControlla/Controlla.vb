@@ -399,9 +399,7 @@ Public Class Controlla
 		dtCol.Add("Allegati", GetType(Object))
 
 		'carica tutte le spese comprese nel periodo
-		Dim SpeseElenco As List(Of Configurazioni.SpesaClass) = (New Configurazioni.Spese With {.ConfigurazioniSoftware = ConfigurazioniSoftware}).Load(DataInizio.Month, DataInizio.Year, DataFine.Month, DataFine.Year, chkSpesePagate.Checked, True, True)
-
-		For Each spesa As Configurazioni.SpesaClass In SpeseElenco
+		For Each spesa As Configurazioni.SpesaClass In (New Configurazioni.Spese With {.ConfigurazioniSoftware = ConfigurazioniSoftware}).Load(DataInizio.Month, DataInizio.Year, DataFine.Month, DataFine.Year, chkSpesePagate.Checked, True, True)
 			' Both ends are inclusive. A time later than midnight on the last day falls outside
 			' DataFine.
 			If spesa.Data >= DataInizio AndAlso spesa.Data <= DataFine Then
